@@ -1,0 +1,178 @@
+Imports Zendaria.Enums
+Imports Grid
+Imports Resources2
+
+Namespace App.Grid
+Partial Friend Class ReportPanel
+    Inherits UserControl
+
+    Friend Sub FindNextMatch(ByVal text As String, ByVal direction As mEnums.VDirectionEnum)
+        Dim startRow As Integer
+        Dim passCount As Integer
+        Dim foundRow As Integer
+        Dim savedColumn As Integer
+
+        If Cursor Is Nothing Then Exit Sub
+        startRow = Cursor.Row()
+        ' Rows 0 to 4 are never searched, so a cursor above row 5 starts the search at row 5.
+        If startRow < 5 Then
+            startRow = 5
+        End If
+        passCount = 0
+        ' At most two passes: one from the cursor, then one wrap to row 5 going down or to the
+        ' last id going up. A second miss shows the message and leaves the cursor unchanged.
+        Do
+            Dim index As Integer = FindMatchIndex(Me, text, Cursor.Column(), startRow, mEnums.FindMatchEnum.Containts, direction)
+            If index >= 0 Then
+                foundRow = index
+                Exit Do
+            End If
+            If passCount <> 0 Then
+                MsgBox(StringTable.GetString(91422), MsgBoxStyle.Information)
+                Exit Sub
+            End If
+            passCount += 1
+            If direction = mEnums.VDirectionEnum.Down Then
+                startRow = 5
+            ElseIf direction = mEnums.VDirectionEnum.Up Then
+                startRow = GetLastId()
+            End If
+        Loop
+
+        ' The column is read from the old cursor before it is replaced, so the match keeps the
+        ' current column.
+        savedColumn = GetBcaValue(Cursor)
+        Cursor = New TableCell(-1, -1, 0, 0)
+        SetBcdValue(Cursor, foundRow)
+        SetBcbValue(Cursor, savedColumn)
+        SetBchValue(Cursor, 1)
+        SetBcfValue(Cursor, 1)
+        Cursor.Bounds(GetBoundsFor(Me, Cursor))
+        IsVerticalUpdate = False
+        SavedIndex = foundRow
+        IsFviSet(Me)
+        passCount = 0
+    End Sub
+
+    Private Sub ConfirmClose(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+        ' Cancels only the first close after the flag is set, then resets it so the next close
+        ' goes through.
+        If _contextMenuShown Then
+            _contextMenuShown = False
+            e.Cancel = True
+        End If
+    End Sub
+
+    Private Sub RefreshGridData(ByVal sender As Object, ByVal e As EventArgs) Handles mnuS_OK.Click, mnuS_Error.Click, mnus_Clear.Click
+        Try
+            If Cursor Is Nothing Then Exit Sub
+            ' Rows 0 to 4 cannot be marked.
+            If Cursor.Row() <= 4 Then Exit Sub
+
+            Dim state As String = StringTable.GetString(91496)
+            Dim itemName As Object = CallByName(sender, StringTable.GetString(91516), CallType.Get)
+            If CompareObjectsEqual(itemName, GetItemName(GetOkMenuItem(Me)), False) Then
+                state = StringTable.GetString(91528)
+            ElseIf CompareObjectsEqual(itemName, CType(GetWarningMenu(Me), ToolStripItem).Name, False) Then
+                state = StringTable.GetString(91536)
+            ElseIf CompareObjectsEqual(itemName, CType(GetErrorMenu(Me), ToolStripItem).Name, False) Then
+                state = StringTable.GetString(91556)
+            ElseIf CompareObjectsEqual(itemName, mnus_Clear.Name, False) Then
+                state = ""
+            End If
+
+            If state = StringTable.GetString(91570) Then Exit Sub
+            If _dataTable Is Nothing Then Exit Sub
+            If CType(GetTableRows(_dataTable), DataRowCollection).Count = 0 Then Exit Sub
+
+            Dim firstRow As Integer = GetFuuValue(Me, Cursor.Row())
+            ' When the selection ends before its start, the range shrinks to the single row
+            ' firstRow.
+            Dim lastRow As Integer = FindIndexBefore(Cursor.Row())
+            ' Nothing is marked when the selection starts above row 5.
+            If firstRow >= 5 Then
+                If lastRow < firstRow Then
+                    lastRow = firstRow
+                End If
+                Dim parts As String() = New String() {StringTable.GetString(91590), CStr(firstRow), StringTable.GetString(91616), CStr(lastRow), StringTable.GetString(91650)}
+                Dim rows As DataRow() = CType(SelectRowsWithSort(_dataTable, JoinStrings(parts), StringTable.GetString(91656)), DataRow())
+                If rows Is Nothing Then Exit Sub
+                If rows.Length = 0 Then Exit Sub
+                For i As Integer = 0 To rows.Length - 1
+                    SetColumnValueByName(rows(i), StringTable.GetString(91676), state)
+                    ' The flag is 0 when the matching show box is checked, otherwise -1. Clearing
+                    ' the mark always sets it to 0.
+                    Select Case state
+                        Case StringTable.GetString(91690)
+                            rows(i)(StringTable.GetString(91698)) = IIf(chkHienCV_Dung.Checked, 0, -1)
+                        Case StringTable.GetString(91714)
+                            rows(i)(StringTable.GetString(91728)) = IIf(chkHienCV_Sai.Checked, 0, -1)
+                        Case StringTable.GetString(91744)
+                            rows(i)(StringTable.GetString(91764)) = IIf(IsCheckedBox(chkHienCV_ChuaTD), 0, -1)
+                        Case ""
+                            rows(i)(StringTable.GetString(91780)) = 0
+                    End Select
+                Next
+            End If
+            RedrawGrid()
+        Catch ex As Exception
+            RecordProjectError(ex)
+        End Try
+    End Sub
+
+    Private Sub ReloadView(ByVal sender As Object, ByVal e As EventArgs) Handles CutMenuItem.Click
+        Try
+            ExecuteStepF(Me)
+            IsFviSet(Me)
+        Catch ex As Exception
+            RecordProjectError(ex)
+        End Try
+    End Sub
+
+    Private Sub ProcessPendingUpdates(ByVal sender As Object, ByVal e As EventArgs)
+        Try
+            ApplyPendingUpdates()
+        Catch ex As Exception
+            RecordProjectError(ex)
+        End Try
+    End Sub
+
+    Private Sub InitializeData(ByVal sender As Object, ByVal e As EventArgs)
+        Try
+            LoadData()
+            RedrawGrid()
+        Catch ex As Exception
+            ' Unlike the other handlers, a failed load clears the error state instead of recording
+            ' the error.
+            ClearProjectErrorState()
+        End Try
+    End Sub
+
+    Private Sub ResetState(ByVal sender As Object, ByVal e As EventArgs)
+        EditRecord(False)
+    End Sub
+
+    Private Sub ApplyChanges(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_RowRemove.Click
+        ConfirmAndSave()
+    End Sub
+
+    Private Sub ApplyColumnWidths(ByVal sender As Object, ByVal e As EventArgs) Handles chk_HienCotHS.CheckedChanged
+        Try
+            If IsCheckedBox(chk_HienCotHS) Then
+                ' Both arrays hold 24 widths and differ only in the last three, which are 50 when
+                ' checked and 0 otherwise.
+                Me._columnWidths2 = New Integer() {40, 35, 85, 540, 65, 0, 0, 0, 0, 0, 0, 0, 85, 80, 0, 80, 80, 0, 0, 0, 0, 50, 50, 50}
+            Else
+                Me._columnWidths2 = New Integer() {40, 35, 85, 540, 65, 0, 0, 0, 0, 0, 0, 0, 85, 80, 0, 80, 80, 0, 0, 0, 0, 0, 0, 0}
+            End If
+            _painter.SetColumnWidths(_columnWidths2, TotalWidth, ColumnCount)
+            ' The key map is rebuilt after the new widths are set and before redrawing.
+            RebuildKeyMap(-1)
+            RedrawGrid()
+        Catch ex As Exception
+            RecordProjectError(ex)
+        End Try
+    End Sub
+
+End Class
+End Namespace

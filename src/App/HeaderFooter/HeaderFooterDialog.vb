@@ -1,0 +1,63 @@
+Imports System.Windows.Forms
+Namespace App.HeaderFooter
+Partial Class HeaderFooterDialog
+
+    Dim _Return As String
+    Public Property Format() As String
+        Get
+            Return _Return
+        End Get
+        Set(ByVal value As String)
+            _Return = value
+            Dim a() As String
+            ' An empty value leaves all three boxes as they are. Parts past the third are dropped,
+            ' and missing parts leave their box unchanged, so "A|B" sets Left to A and Center to B
+            ' only.
+            If _Return <> "" Then
+                a = Split(_Return, "|")
+                txt_Left.Text = a(0)
+                If a.Length() >= 2 Then
+                    txt_Center.Text = a(1)
+                End If
+                If a.Length() >= 3 Then
+                    txt_Right.Text = a(2)
+                End If
+            End If
+        End Set
+    End Property
+    ''' <summary>
+    ''' Until a box gets focus, inserts go to this TextBox, which is not on the form.
+    ''' </summary>
+    Private _TBX As TextBox = New TextBox()
+    Private Sub cmdX_CRLF_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdX_Page.Click, cmdX_Pages.Click, cmdX_Date.Click, cmdX_File.Click, cmdX_Path.Click, cmdX_Time.Click
+        Dim tB As TextBox
+        Try
+            Dim FldVariable As String = CStr(sender.[Object])
+            FldVariable = FldVariable.Substring(5)
+            _TBX.SelectedText = "A" & FldVariable & "A"
+            tB = _TBX
+            tB.SelectionStart += ("A" & FldVariable & "A").Length()
+            _TBX.SelectionLength = 0
+            _TBX.Focus()
+        Catch ex As Exception
+        End Try
+    End Sub
+ 
+    Private Sub cmd_Cancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmd_Cancel.Click
+        Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
+    End Sub
+    Private Sub cmd_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_OK.Click
+        ' A "|" typed inside a box moves later text into the next part when this value is loaded
+        ' again.
+        _Return = (txt_Left.Text & "|" & txt_Center.Text & "|" & txt_Right.Text)
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+    End Sub
+    Private Sub txt_Left_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles txt_Left.GotFocus, txt_Center.GotFocus, txt_Right.GotFocus
+        ' Keeps the last focused box, since clicking an insert button takes focus away from it.
+        _TBX = CType(sender, TextBox)
+    End Sub
+    Private Sub Txt_Tr_Le_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txt_Left.TextChanged
+
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,186 @@
+Imports Records2
+
+Namespace Cache
+    Friend Class EntryIndex
+        Private mRootName As String
+        Private mEntries As Hashtable
+
+        Public Function GetRootName() As String
+            Return Me.mRootName
+        End Function
+        Public Sub SetRootName(ByVal dec As String)
+            Me.mRootName = dec
+        End Sub
+        Public Function GetEntries() As Hashtable
+            Return Me.mEntries
+        End Function
+        Public Sub SetEntries(ByVal dec As Hashtable)
+            Me.mEntries = dec
+        End Sub
+
+        Public Function GetEntry(ByVal MaCauHoi As String) As SegmentRecord
+            Return If(Me.mEntries Is Nothing, Nothing, If(Me.mEntries.ContainsKey(MaCauHoi) = True, CType(mEntries.Item(key:=MaCauHoi), SegmentRecord), Nothing))
+        End Function
+        ''' <summary>
+        ''' Stores the value as given, so Nothing is kept under the key.
+        ''' </summary>
+        Public Sub AddEntry(ByVal MaCauHoi As String, ByVal value As SegmentRecord)
+            If Me.mEntries Is Nothing Then Me.mEntries = New Hashtable
+            If Me.mEntries.ContainsKey(key:=MaCauHoi) = True Then
+                Me.mEntries.Item(key:=MaCauHoi) = value
+            Else
+                Me.mEntries.Add(MaCauHoi, value)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Returns Nothing when the key is absent but "" when the key holds Nothing, so callers can
+        ''' tell the two apart.
+        ''' </summary>
+        Public Function GetValue(ByVal MaCauHoi As String) As String
+            If Me.mEntries Is Nothing Then Return Nothing
+            If Me.mEntries.ContainsKey(MaCauHoi) = False Then Return Nothing
+            Dim cc As SegmentRecord = CType(mEntries.Item(key:=MaCauHoi), SegmentRecord)
+            If cc Is Nothing Then Return ""
+            Return cc.ComposeText()
+        End Function
+        Public Sub SetValue(ByVal MaCauHoi As String, ByVal dec As String)
+            If Me.mEntries Is Nothing Then Me.mEntries = New Hashtable
+            Dim cc As SegmentRecord = New SegmentRecord(dec)
+            If Me.mEntries.ContainsKey(MaCauHoi) = True Then
+                Me.mEntries.Item(key:=MaCauHoi) = cc
+            Else
+                Me.mEntries.Add(key:=MaCauHoi, value:=cc)
+            End If
+        End Sub
+
+        Public Function CountEntries() As Integer
+            Return If(Me.mEntries Is Nothing, 0, Me.mEntries.Count)
+        End Function
+
+        ''' <summary>
+        ''' Returns Nothing, not an empty array, when there are no entries. Keys line up with
+        ''' GetValues while the table is unchanged.
+        ''' </summary>
+        Public Function GetKeys() As String()
+            If Me.CountEntries() = 0 Then Return Nothing
+            Dim re((Me.CountEntries()) - 1) As String
+            Me.mEntries.Keys.CopyTo(re, 0)
+            Return re
+        End Function
+        Public Function GetEntryArray() As SegmentRecord()
+            If Me.CountEntries() = 0 Then Return Nothing
+            Dim re((Me.CountEntries()) - 1) As SegmentRecord
+            Me.mEntries.Values.CopyTo(re, 0)
+            Return re
+        End Function
+        Public Function GetValues() As String()
+            Dim arr As SegmentRecord() = Nothing
+            Dim re As String() = Nothing
+
+            If Me.CountEntries() = 0 Then Return Nothing
+            ReDim arr((Me.CountEntries()) - 1)
+            Me.mEntries.Values.CopyTo(arr, 0)
+            ReDim re(0 To (arr.Length - 1))
+
+            For i As Integer = 0 To arr.Length - 1
+                re(i) = arr(i).ComposeText()
+            Next
+            arr = Nothing
+            Return re
+        End Function
+
+
+        Private Sub Reset()
+            Me.mRootName = ""
+            Me.mEntries = New Hashtable
+        End Sub
+
+        ''' <summary>
+        ''' Keys the record by its own Segment4 value rather than a given code and replaces any
+        ''' record already under it; an empty Segment4 is refused.
+        ''' </summary>
+        Public Function StoreEntry(ByVal dec As SegmentRecord) As Boolean
+            If dec Is Nothing Then Return False
+            If dec.GetSegment4() = "" Then Return False
+            If Me.mEntries Is Nothing Then Me.mEntries = New Hashtable
+            If Me.mEntries.ContainsKey(dec.GetSegment4()) = True Then
+                Me.mEntries.Item(key:=dec.GetSegment4()) = dec
+            Else
+                Me.mEntries.Add(key:=dec.GetSegment4(), value:=dec)
+            End If
+            Return True
+        End Function
+        ''' <summary>
+        ''' Returns the Boolean from StoreEntry boxed as Object.
+        ''' </summary>
+        Public Function CreateEntry(ByVal info As String, ByVal pk As String, ByVal val As String, ByVal exp As String, ByVal comp As String, ByVal ExpId As String, ByVal CompID As String, ByVal ComponentPath As String, ByVal PartitionID As String, ByVal CapacityID As String) As Object
+            Dim rec As SegmentRecord = New SegmentRecord(info, pk, val, exp, comp, ExpId, CompID, ComponentPath, PartitionID, CapacityID)
+            Return Me.StoreEntry(rec)
+        End Function
+        Public Function RemoveEntry(ByVal info As String) As Boolean
+            If Me.mEntries Is Nothing Then Return False
+            If Me.mEntries.ContainsKey(info) = False Then Return False
+            Me.mEntries.Remove(info)
+            Return True
+        End Function
+        Public Function HasEntry(ByVal info As String) As Boolean
+            If Me.mEntries Is Nothing Then Return False
+            Return Me.mEntries.ContainsKey(info)
+        End Function
+
+
+        ''' <summary>
+        ''' Root "R" with answers "A" and "B" gives R, an empty field, A, B, because eCR follows the
+        ''' root and also precedes each answer. Answer order follows the Hashtable and is not fixed.
+        ''' </summary>
+        Public Function BuildPath() As String
+            Dim arr As String()
+            Dim re As String = Me.mRootName & Reporting.Separators.eCR
+
+            arr = Me.GetValues()
+            If arr Is Nothing Then Return re
+            If arr.Length = 0 Then Return re
+
+            For i As Integer = 0 To arr.Length - 1
+                re &= Reporting.Separators.eCR & arr(i)
+            Next
+            Return re
+        End Function
+
+
+        ''' <summary>
+        ''' Clears the sheet before checking the input, so an empty string leaves no root name and
+        ''' no answers and returns False. The first field is the root name; each later field is kept
+        ''' only if its Segment4 key is not empty.
+        ''' </summary>
+        Public Function LoadFrom(ByVal Info As String) As Boolean
+            Me.Reset()
+            Dim arr As String()
+            Dim cc As SegmentRecord
+            If Info = "" Then Return False
+            arr = Split(Info, Reporting.Separators.eCR)
+            Me.mRootName = arr(0)
+            If arr.Length > 1 Then
+                For i As Integer = 1 To arr.Length - 1
+                    cc = New SegmentRecord(arr(i))
+                    If cc.GetSegment4() <> "" Then
+                        ' Hashtable.Add throws on a repeated key, so the text must not hold two
+                        ' records with the same Segment4 key.
+                        Me.mEntries.Add(cc.GetSegment4(), cc)
+                    End If
+                Next
+            End If
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Only a table never created gives the empty-string store; an empty table after Reset
+        ''' takes the second branch.
+        ''' </summary>
+        Public Function CreateWriter() As v.ConfigStore
+            If Me.mEntries Is Nothing Then Return New v.ConfigStore("")
+            Return New v.ConfigStore(Me.mEntries, True)
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,237 @@
+Namespace Printing
+Partial Friend Class PageLayout
+    Friend UnitScale As Single        'Hệ số chuyển đổi từ cm sang inches. (1cm = 0.393602 inches, 1 inches = 2.54 cm)
+    Friend LeftMarginFactor As Single
+    Friend TopMarginFactor As Single
+    Friend RightMarginFactor As Single
+    Friend BottomMarginFactor As Single
+    Friend HeaderFactor As Single
+    Friend SpacingFactor As Single
+    Private m_Printing As Boolean
+    Friend HeaderText As String
+    Friend FooterText As String
+    Friend Caption As String
+    Friend Subtitle As String
+    
+    Friend ColumnCount As Integer
+    Friend RowIndex As Integer
+    Friend PrintFields As Hashtable
+    Friend PageSpacing As Integer
+    Friend ShowBorders As Boolean
+    Friend PrinterName As String
+    Private m_PrintArea As System.Drawing.RectangleF
+    Friend PrintRange As System.Drawing.Printing.PrintRange
+    Friend XOffset As Single
+    Friend YOffset As Single
+    Friend FromPage As Integer
+    Friend ToPage As Integer
+    Friend Collate As Boolean
+    Friend UseColor As Boolean
+    Friend Copies As Integer
+
+    Public Sub New()
+        RegisterInstance(Me)
+        ' Converts centimetres to hundredths of an inch, the unit System.Drawing.Printing uses.
+        ' For example, the default left margin of 2 cm becomes 2 × 39.360268 ≈ 78.7 units.
+        UnitScale = 39.360268F
+        LeftMarginFactor = 2.0F
+        TopMarginFactor = 0.5F
+        RightMarginFactor = 1.0F
+        BottomMarginFactor = 1.0F
+        HeaderFactor = 0.0F
+        SpacingFactor = 0.0F
+        m_Printing = False
+        HeaderText = Resources2.StringTable.GetString(64206)
+        FooterText = Resources2.StringTable.GetString(64226)
+        Caption = ""
+        Subtitle = ""
+        ColumnCount = 1
+        RowIndex = 0
+        PrintFields = New Hashtable
+        PageSpacing = 1
+        ShowBorders = False
+        PrinterName = ""
+        m_PrintArea = New System.Drawing.RectangleF
+        PrintRange = System.Drawing.Printing.PrintRange.CurrentPage
+        XOffset = 0.0F
+        YOffset = 0.0F
+        FromPage = 0
+        ToPage = 0
+        Collate = False
+        UseColor = False
+        Copies = 1
+    End Sub
+
+    Friend Function LeftEdge() As Single
+        ' Which offset is added depends on IsPrinting, because the axes swap between the two
+        ' orientations. IIf evaluates both branches, which is harmless here because they are plain
+        ' fields.
+        Return CSng(LeftMarginFactor * UnitScale + IIf(Reporting.Separators.ApplyOffset, IIf(IsPrinting(), YOffset, XOffset), 0))
+    End Function
+
+    Friend Function TopEdge() As Single
+        Return CSng(TopMarginFactor * UnitScale + IIf(Reporting.Separators.ApplyOffset, IIf(IsPrinting(), XOffset, YOffset), 0))
+    End Function
+
+    Friend Function BottomEdge() As Single
+        ' The edge is an Integer, so any fraction of the margin is lost to CInt rounding before
+        ' the result is returned as Single.
+        Dim edge As Integer = CInt(RightMarginFactor * UnitScale)
+        If IsPrinting() Then
+            ' The strip of page beyond the print area is added only when it is positive. An empty
+            ' or oversized print area adds nothing.
+            If GetPageHeight() - GetPrintArea().Bottom > 0 Then
+                edge = CInt(edge + (GetPageHeight() - GetPrintArea().Bottom))
+            End If
+        Else
+            If GetPageHeight() - GetPrintArea().Right > 0 Then
+                edge = CInt(edge + (GetPageHeight() - GetPrintArea().Right))
+            End If
+        End If
+        Return edge
+    End Function
+
+    Friend Function RightEdge() As Single
+        Dim edge As Integer = CInt(BottomMarginFactor * UnitScale)
+        If IsPrinting() Then
+            If GetPageWidth() - GetPrintArea().Right > 0 Then
+                edge = CInt(edge + (GetPageWidth() - GetPrintArea().Right))
+            End If
+        Else
+            If GetPageWidth() - GetPrintArea().Bottom > 0 Then
+                edge = CInt(edge + (GetPageWidth() - GetPrintArea().Bottom))
+            End If
+        End If
+        Return edge
+    End Function
+
+    Friend Function HeaderEdge() As Single
+        Dim edge As Integer = CInt(HeaderFactor * UnitScale)
+        If IsPrinting() Then
+            edge = CInt(edge + XOffset)
+        Else
+            edge = CInt(edge + YOffset)
+        End If
+        Return edge
+    End Function
+
+    Friend Function GetSpacing() As Single
+        Return SpacingFactor * UnitScale
+    End Function
+
+    Friend Function GetTotalWidth() As Single
+        Return TopEdge() + RightEdge()
+    End Function
+
+    Friend Function GetTotalHeight() As Single
+        Return LeftEdge() + BottomEdge()
+    End Function
+
+    Public Function IsPrinting() As Boolean
+        Return m_Printing
+    End Function
+
+    Public Sub SetPrinting(ByVal value As Boolean)
+        m_Printing = value
+    End Sub
+
+    ''' <summary>
+    ''' Height and width come from the opposite paper dimensions depending on IsPrinting. Every edge
+    ''' and guide calculation below depends on this swap.
+    ''' </summary>
+    Public Function GetPageHeight() As Integer
+        If IsPrinting() Then
+            Return bo.AppState.CurrentPaperSize.Height
+        Else
+            Return bo.AppState.CurrentPaperSize.Width
+        End If
+    End Function
+
+    Public Function GetPageWidth() As Integer
+        If IsPrinting() Then
+            Return bo.AppState.CurrentPaperSize.Width
+        Else
+            Return bo.AppState.CurrentPaperSize.Height
+        End If
+    End Function
+
+    ''' <summary>
+    ''' When printing, the Width of this Size is the paper height. This is the reverse of the order
+    ''' GetPageWidth and GetPageHeight use.
+    ''' </summary>
+    Public Function GetPageSize() As Size
+        If IsPrinting() Then
+            Return New Size(bo.AppState.CurrentPaperSize.Height, bo.AppState.CurrentPaperSize.Width)
+        Else
+            Return New Size(bo.AppState.CurrentPaperSize.Width, bo.AppState.CurrentPaperSize.Height)
+        End If
+    End Function
+
+    Public Function GetPrintRectangle() As Rectangle
+        ' The width is the page height minus the left and bottom edges, and the height is the page
+        ' width minus the top and right edges. The result can be negative if the margins exceed
+        ' the page.
+        Return New Rectangle(CInt(LeftEdge()), CInt(TopEdge()), CInt(GetPageHeight() - GetTotalHeight()), CInt(GetPageWidth() - GetTotalWidth()))
+    End Function
+
+    Friend Sub BuildPrintFields()
+        Try
+            Dim fields As New Hashtable
+            Dim area As RectangleF
+            Dim pageHeight As Integer
+            Dim pageWidth As Integer
+            Dim position As Integer
+            With bo.AppState.CurrentPrintOptions
+                area = .GetPrintArea()
+                pageHeight = .GetPageHeight()
+                pageWidth = .GetPageWidth()
+                ' This reads the shared CurrentPrintOptions, not this instance. Each guide is a
+                ' band 4 units thick that starts 1 unit before its position.
+                position = CInt(.HeaderFactor * .UnitScale + IIf(.IsPrinting(), area.Top, area.Left))
+                fields.Add(Resources2.StringTable.GetString(64290), New Rectangle(0, position - 1, pageHeight, 4))
+                ' This guide sits 20 units further down than the bottom-margin guide built from
+                ' the same margin.
+                position = CInt(-.BottomMarginFactor * .UnitScale + 20 + IIf(.IsPrinting(), area.Right, area.Bottom))
+                fields.Add(Resources2.StringTable.GetString(64306), New Rectangle(0, position - 1, pageHeight, 4))
+                position = CInt(.LeftMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Top, area.Left))
+                fields.Add(Resources2.StringTable.GetString(64322), New Rectangle(position - 1, 0, 4, pageWidth))
+                position = CInt(-.RightMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Bottom, area.Right))
+                fields.Add(Resources2.StringTable.GetString(64346), New Rectangle(position - 1, 0, 4, pageWidth))
+                position = CInt(.TopMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Left, area.Top))
+                fields.Add(Resources2.StringTable.GetString(64372), New Rectangle(0, position - 1, pageHeight, 4))
+                position = CInt(-.BottomMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Right, area.Bottom))
+                fields.Add(Resources2.StringTable.GetString(64394), New Rectangle(0, position - 1, pageHeight, 4))
+            End With
+            ' The hashtable is replaced only after all six guides have been added. If a duplicate
+            ' key makes Add throw, the error is logged and the previous PrintFields stays in
+            ' place.
+            bo.AppState.CurrentPrintOptions.PrintFields = fields
+        Catch ex As Exception
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(64422), "")
+        End Try
+    End Sub
+
+    Friend Function GetPrintArea() As RectangleF
+        Return m_PrintArea
+    End Function
+
+    Friend Sub SetPrintArea(ByVal value As RectangleF)
+        m_PrintArea = value
+    End Sub
+
+    Friend Function BuildPrinterSettings() As System.Drawing.Printing.PrinterSettings
+        Dim settings As New System.Drawing.Printing.PrinterSettings
+        With settings
+            .PrinterName = PrinterName
+            .Collate = Collate
+            ' CShort throws OverflowException when Copies is above 32767.
+            .Copies = CShort(Copies)
+            .PrintRange = PrintRange
+            .FromPage = FromPage
+            .ToPage = ToPage
+        End With
+        Return settings
+    End Function
+
+End Class
+End Namespace
