@@ -11,7 +11,7 @@ Friend Module AppState
     ''' <summary>
     ''' Sizes are in hundredths of an inch, so 827 x 1169 is 8.27 x 11.69 inches, A4.
     ''' </summary>
-    Friend PaperSize_Default As PaperSize = New PaperSize(Resources2.StringTable.gpu(73976), 827, 1169)
+    Friend PaperSize_Default As PaperSize = New PaperSize(Resources2.StringTable.GetString(73976), 827, 1169)
     Friend KHONG_CO_PHAN_MEM_GO_CHU_THAP_PHAN_VAN_TAY As Boolean = False
 
     Private FLAG_CLOSE_AFTER_PRINT As Boolean = False
@@ -42,7 +42,7 @@ Friend Module AppState
 
             FLAG_CLOSE_AFTER_PRINT = True
         Catch ex1 As Exception
-            Logging.ErrorLogger.dit(ex1, Resources2.StringTable.gpu(73984), "")
+            Logging.ErrorLogger.LogError(ex1, Resources2.StringTable.GetString(73984), "")
         End Try
     End Sub
 
@@ -58,14 +58,14 @@ Friend Module AppState
             fo_BaoCaoTuDo_View.SetDocument(New Zendaria.Zendaria.ZendariaPrint.prTienLuong(My.Forms.MainForm.UTienLuong1.GridTL1.GetTable()))
 
             If fo_BaoCaoTuDo_View.GetDocument() IsNot Nothing Then
-                CurrentPrintOptions.ColumnCount = CInt(CallByName(fo_BaoCaoTuDo_View.GetDocument(), Resources2.StringTable.gpu(74026), CallType.Get))
+                CurrentPrintOptions.ColumnCount = CInt(CallByName(fo_BaoCaoTuDo_View.GetDocument(), Resources2.StringTable.GetString(74026), CallType.Get))
             End If
 
             fo_BaoCaoTuDo_View.ShowDialog()
             ' True only means the dialog closed without an exception.
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(74048), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(74048), "")
             Return False
         End Try
     End Function
@@ -80,7 +80,7 @@ Friend Module AppState
             fo.ShowDialog()
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(74086), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(74086), "")
             Return False
         End Try
     End Function
@@ -95,7 +95,7 @@ Friend Module AppState
             PrinterSettings.InstalledPrinters.CopyTo(str, 0)
             Return str
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(74140), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(74140), "")
             Return Nothing
         End Try
     End Function

@@ -6,7 +6,7 @@ Partial Friend Class LunarCalendar
         stemNames = New String() {"Giáp", "Ất", "Bính", "Đinh", "Mậu", "Kỷ", "Canh", "Tân", "Nhâm", "Quý"}
         branchNames = New String() {"Tý", "Sửu", "Dần", "Mão", "Thìn", "Tỵ", "Ngọ", "Mùi", "Thân", "Dậu", "Tuất", "Hợi"}
         weekdayNames = New String() {"Chủ nhật", "Thứ hai", "Thứ ba", "Thứ tư", "Thứ năm", "Thứ sáu", "Thứ bảy"}
-        termNames = New String() {Resources2.StringTable.gpu(57798), Resources2.StringTable.gpu(57820), Resources2.StringTable.gpu(57844), Resources2.StringTable.gpu(57860), Resources2.StringTable.gpu(57876), Resources2.StringTable.gpu(57896), Resources2.StringTable.gpu(57920), Resources2.StringTable.gpu(57936), Resources2.StringTable.gpu(57956), Resources2.StringTable.gpu(57974), Resources2.StringTable.gpu(57992), Resources2.StringTable.gpu(58008), Resources2.StringTable.gpu(58026), Resources2.StringTable.gpu(58046), Resources2.StringTable.gpu(58062), Resources2.StringTable.gpu(58088), Resources2.StringTable.gpu(58108), Resources2.StringTable.gpu(58132), Resources2.StringTable.gpu(58154), Resources2.StringTable.gpu(58174), Resources2.StringTable.gpu(58194), Resources2.StringTable.gpu(58212), Resources2.StringTable.gpu(58232), Resources2.StringTable.gpu(58250)}
+        termNames = New String() {Resources2.StringTable.GetString(57798), Resources2.StringTable.GetString(57820), Resources2.StringTable.GetString(57844), Resources2.StringTable.GetString(57860), Resources2.StringTable.GetString(57876), Resources2.StringTable.GetString(57896), Resources2.StringTable.GetString(57920), Resources2.StringTable.GetString(57936), Resources2.StringTable.GetString(57956), Resources2.StringTable.GetString(57974), Resources2.StringTable.GetString(57992), Resources2.StringTable.GetString(58008), Resources2.StringTable.GetString(58026), Resources2.StringTable.GetString(58046), Resources2.StringTable.GetString(58062), Resources2.StringTable.GetString(58088), Resources2.StringTable.GetString(58108), Resources2.StringTable.GetString(58132), Resources2.StringTable.GetString(58154), Resources2.StringTable.GetString(58174), Resources2.StringTable.GetString(58194), Resources2.StringTable.GetString(58212), Resources2.StringTable.GetString(58232), Resources2.StringTable.GetString(58250)}
     End Sub
 
     Public Structure DateParts
@@ -21,7 +21,7 @@ Partial Friend Class LunarCalendar
         End Sub
 
         Public Function FormatDate() As String
-            Return Day & Resources2.StringTable.gpu(58432) & Month & Resources2.StringTable.gpu(58438) & Year
+            Return Day & Resources2.StringTable.GetString(58432) & Month & Resources2.StringTable.GetString(58438) & Year
         End Function
     End Structure
 
@@ -44,11 +44,11 @@ Partial Friend Class LunarCalendar
         Public PreviousTerm As DateParts
 
         Public Function FormatSolarLine() As String
-            Return Resources2.StringTable.gpu(58444) & SolarDate.Day & Resources2.StringTable.gpu(58458) & SolarDate.Month & Resources2.StringTable.gpu(58476) & DayPillar
+            Return Resources2.StringTable.GetString(58444) & SolarDate.Day & Resources2.StringTable.GetString(58458) & SolarDate.Month & Resources2.StringTable.GetString(58476) & DayPillar
         End Function
 
         Public Function FormatTermText() As String
-            Return PreviousTerm.Day & Resources2.StringTable.gpu(58490) & PreviousTerm.Month & Resources2.StringTable.gpu(58496) & DayPillar
+            Return PreviousTerm.Day & Resources2.StringTable.GetString(58490) & PreviousTerm.Month & Resources2.StringTable.GetString(58496) & DayPillar
         End Function
     End Structure
 
@@ -372,9 +372,9 @@ Partial Friend Class LunarCalendar
 
     Private Function GetMonthName(ByVal monthValue As Double) As String
         Dim names() As String
-        names = Split(Resources2.StringTable.gpu(58296), Resources2.StringTable.gpu(58410))
+        names = Split(Resources2.StringTable.GetString(58296), Resources2.StringTable.GetString(58410))
         ' monthValue must be 1 to 12, since it indexes names from zero.
-        Dim result As String = Resources2.StringTable.gpu(58416) & names(CInt(monthValue - 1))
+        Dim result As String = Resources2.StringTable.GetString(58416) & names(CInt(monthValue - 1))
         Return result
     End Function
 

@@ -23,7 +23,7 @@ Module TableImport
             ' Text without a single field separator is treated as holding no data lines.
             kt = Not chuoi.Contains(Separators.Separator)
             If kt Then Return False
-            Dim D() As String = Split(chuoi, Separators.cxz, -1, CompareMethod.Binary)
+            Dim D() As String = Split(chuoi, Separators.RecordSeparator, -1, CompareMethod.Binary)
             Dim m As Integer = o.Columns.Count
             For j As Integer = 0 To (D.Length - 1)
                 Dim S3() As String = Split(D(j), Separators.Separator, -1, CompareMethod.Binary)
@@ -41,7 +41,7 @@ Module TableImport
             Next
             Return True
         Catch hh As Exception
-            ErrorLogger.dit(hh, StringTable.gpu(9636), "")
+            ErrorLogger.LogError(hh, StringTable.GetString(9636), "")
             Return False
         End Try
     End Function
@@ -58,7 +58,7 @@ Module TableImport
             If M1.Length = 0 Then Return Nothing
             ' The decryption key is the fixed key with BG appended, so the same BG must be given
             ' that was used when the file was written.
-            M1 = BlobCodec.dce(M1, Separators.cvo & BG, Nothing)
+            M1 = BlobCodec.Decode(M1, Separators.cvo & BG, Nothing)
             If M1 Is Nothing Then Return Nothing
             If M1.Length = 0 Then Return Nothing
             Dim GetStr As String = Encoding.UTF8.GetString(M1)
@@ -84,33 +84,33 @@ Module TableImport
 
             Dim RowID As Integer = 0
             Dim cell As TableCell = New TableCell(-1, -1, 0, 0)
-            SetCaption(cell, StringTable.gpu(9680))
-            SetFont(cell, Separators.cvx)
+            SetCaption(cell, StringTable.GetString(9680))
+            SetFont(cell, Separators.TitleFont)
             SetHorizontalAlignment(cell, StringAlignment.Center)
             SetVerticalAlignment(cell, StringAlignment.Far)
             ' Every row carries 37 values. Index 24 is the row number and index 25 is always 0.
-            Dim dong As Object() = CType(CreateRow("", GetCellValue(cell), "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", CStr(1), CStr(1), CStr(1), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.gpu(9766), ""), Object())
+            Dim dong As Object() = CType(CreateRow("", GetCellValue(cell), "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", CStr(1), CStr(1), CStr(1), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.GetString(9766), ""), Object())
             S.Rows.Add(dong)
             RowID = RowID + 1
 
             cell = New TableCell(-1, -1, 0, 0)
-            SetCaption(cell, StringTable.gpu(9774) & cauHinh.bhf(StringTable.gpu(9800), "", True))
-            cell.Font(Separators.cvy)
+            SetCaption(cell, StringTable.GetString(9774) & cauHinh.bhf(StringTable.GetString(9800), "", True))
+            cell.Font(Separators.SubtitleFont)
             SetHorizontalAlignment(cell, StringAlignment.Center)
             cell.LineAlignment(StringAlignment.Center)
-            dong = Separators.dam("", CStr(GetCellValue(cell)), "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", CStr(IntToText(1)), CStr(1), CStr(1), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.gpu(9814), "")
+            dong = Separators.CreateRow("", CStr(GetCellValue(cell)), "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", CStr(IntToText(1)), CStr(1), CStr(1), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.GetString(9814), "")
             S.Rows.Add(dong)
             RowID = RowID + 1
 
-            dong = CType(CreateRow("", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", CStr(1), IntToText(1), IntToText(1), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.gpu(9822), ""), Object())
+            dong = CType(CreateRow("", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", CStr(1), IntToText(1), IntToText(1), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.GetString(9822), ""), Object())
             AddRow(S.Rows, dong)
             RowID = RowID + 1
             ' The two column heading rows follow the two title rows and one blank row, so data
             ' always starts at row number 5.
-            dong = Separators.dam(StringTable.gpu(9830), StringTable.gpu(9844), StringTable.gpu(9854), StringTable.gpu(9866), StringTable.gpu(9896), StringTable.gpu(9912), "", "", "", "", "", StringTable.gpu(9956), StringTable.gpu(9972), StringTable.gpu(9996), "", "", "", StringTable.gpu(10014), "", "", "", StringTable.gpu(10038), "", "", RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.gpu(10074), "")
+            dong = Separators.CreateRow(StringTable.GetString(9830), StringTable.GetString(9844), StringTable.GetString(9854), StringTable.GetString(9866), StringTable.GetString(9896), StringTable.GetString(9912), "", "", "", "", "", StringTable.GetString(9956), StringTable.GetString(9972), StringTable.GetString(9996), "", "", "", StringTable.GetString(10014), "", "", "", StringTable.GetString(10038), "", "", RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.GetString(10074), "")
             AddRow(GetRows(S), dong)
             RowID = RowID + 1
-            dong = Separators.dam("", "", "", "", "", StringTable.gpu(10082), StringTable.gpu(10098), StringTable.gpu(10112), StringTable.gpu(10122), StringTable.gpu(10134), StringTable.gpu(10144), "", "", StringTable.gpu(10160), StringTable.gpu(10180), StringTable.gpu(10196), StringTable.gpu(10218), StringTable.gpu(10228), StringTable.gpu(10248), StringTable.gpu(10264), StringTable.gpu(10286), StringTable.gpu(10296), StringTable.gpu(10304), StringTable.gpu(10312), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.gpu(10318), "")
+            dong = Separators.CreateRow("", "", "", "", "", StringTable.GetString(10082), StringTable.GetString(10098), StringTable.GetString(10112), StringTable.GetString(10122), StringTable.GetString(10134), StringTable.GetString(10144), "", "", StringTable.GetString(10160), StringTable.GetString(10180), StringTable.GetString(10196), StringTable.GetString(10218), StringTable.GetString(10228), StringTable.GetString(10248), StringTable.GetString(10264), StringTable.GetString(10286), StringTable.GetString(10296), StringTable.GetString(10304), StringTable.GetString(10312), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.GetString(10318), "")
             S.Rows.Add(dong)
             RowID = RowID + 1
 
@@ -124,10 +124,10 @@ Module TableImport
                     For j As Integer = 0 To M4.Length - 1
                         Dim M5 As String() = CType(SplitText(M4(j), Separators.cyi, -1, CompareMethod.Binary), String())
                         If M5.Length >= 2 Then
-                            If M5(0) = StringTable.gpu(10326) Then
+                            If M5(0) = StringTable.GetString(10326) Then
                                 noiDung = M5(1)
                                 dem = dem + 1
-                            ElseIf CompareStrings(M5(0), StringTable.gpu(10364), False) = 0 Then
+                            ElseIf CompareStrings(M5(0), StringTable.GetString(10364), False) = 0 Then
                                 tieuDe = M5(1)
                                 ' A title that contains the field separator keeps only the text
                                 ' before its first occurrence.
@@ -146,18 +146,18 @@ Module TableImport
 
                 ' A section with no content produces no rows, even if it has a title.
                 If noiDung <> "" Then
-                    dong = New Object() {"", 0, StringTable.gpu(10388), tieuDe, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 1, 1, 1, RowID, 0, "", "", "", "", "", "", "", "", "", "", ""}
+                    dong = New Object() {"", 0, StringTable.GetString(10388), tieuDe, "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 1, 1, 1, RowID, 0, "", "", "", "", "", "", "", "", "", "", ""}
                     AddRow(S.Rows, dong)
                     RowID = RowID + 1
                     AppendRows(noiDung, S, RowID)
-                    dong = New Object() {"", 0, StringTable.gpu(10396), StringTable.gpu(10406), "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 1, 1, 1, RowID, 0, "", "", "", "", "", "", "", "", "", "", ""}
+                    dong = New Object() {"", 0, StringTable.GetString(10396), StringTable.GetString(10406), "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", 1, 1, 1, RowID, 0, "", "", "", "", "", "", "", "", "", "", ""}
                     S.Rows.Add(dong)
                     RowID = RowID + 1
                 End If
             Next
             Return S
         Catch Jex As Exception
-            ErrorLogger.dit(Jex, StringTable.gpu(10436), "")
+            ErrorLogger.LogError(Jex, StringTable.GetString(10436), "")
             Return Nothing
         End Try
     End Function
@@ -187,7 +187,7 @@ Module TableImport
     End Function
 
     Friend Function ResolveItem(ByVal du_lieu As Object) As Object
-        Return CType(du_lieu, My.MyProject.MyForms).GetMainFormInstance()
+        Return My.Forms.MainForm
     End Function
 
     Friend Function GetSalary(ByVal du_lieu As Object) As Object
@@ -223,7 +223,7 @@ Module TableImport
     End Function
 
     Friend Function CreateRow(ByVal du_lieu As Object, ByVal du_lieu2 As Object, ByVal du_lieu3 As Object, ByVal du_lieu4 As Object, ByVal du_lieu5 As Object, ByVal du_lieu6 As Object, ByVal du_lieu7 As Object, ByVal du_lieu8 As Object, ByVal du_lieu9 As Object, ByVal du_lieu10 As Object, ByVal du_lieu11 As Object, ByVal du_lieu12 As Object, ByVal du_lieu13 As Object, ByVal du_lieu14 As Object, ByVal du_lieu15 As Object, ByVal du_lieu16 As Object, ByVal du_lieu17 As Object, ByVal du_lieu18 As Object, ByVal du_lieu19 As Object, ByVal du_lieu20 As Object, ByVal du_lieu21 As Object, ByVal du_lieu22 As Object, ByVal du_lieu23 As Object, ByVal du_lieu24 As Object, ByVal du_lieu25 As Integer, ByVal du_lieu26 As Integer, ByVal du_lieu27 As Object, ByVal du_lieu28 As Object, ByVal du_lieu29 As Object, ByVal du_lieu30 As Object, ByVal du_lieu31 As Object, ByVal du_lieu32 As Object, ByVal du_lieu33 As Object, ByVal du_lieu34 As Object, ByVal du_lieu35 As Object, ByVal du_lieu36 As Object, ByVal du_lieu37 As Object) As Object
-        Return Separators.dam(CStr(du_lieu), CStr(du_lieu2), CStr(du_lieu3), CStr(du_lieu4), CStr(du_lieu5), CStr(du_lieu6), CStr(du_lieu7), CStr(du_lieu8), CStr(du_lieu9), CStr(du_lieu10), CStr(du_lieu11), CStr(du_lieu12), CStr(du_lieu13), CStr(du_lieu14), CStr(du_lieu15), CStr(du_lieu16), CStr(du_lieu17), CStr(du_lieu18), CStr(du_lieu19), CStr(du_lieu20), CStr(du_lieu21), CStr(du_lieu22), CStr(du_lieu23), CStr(du_lieu24), du_lieu25, du_lieu26, CStr(du_lieu27), CStr(du_lieu28), CStr(du_lieu29), CStr(du_lieu30), CStr(du_lieu31), CStr(du_lieu32), CStr(du_lieu33), CStr(du_lieu34), CStr(du_lieu35), CStr(du_lieu36), CStr(du_lieu37))
+        Return Separators.CreateRow(CStr(du_lieu), CStr(du_lieu2), CStr(du_lieu3), CStr(du_lieu4), CStr(du_lieu5), CStr(du_lieu6), CStr(du_lieu7), CStr(du_lieu8), CStr(du_lieu9), CStr(du_lieu10), CStr(du_lieu11), CStr(du_lieu12), CStr(du_lieu13), CStr(du_lieu14), CStr(du_lieu15), CStr(du_lieu16), CStr(du_lieu17), CStr(du_lieu18), CStr(du_lieu19), CStr(du_lieu20), CStr(du_lieu21), CStr(du_lieu22), CStr(du_lieu23), CStr(du_lieu24), du_lieu25, du_lieu26, CStr(du_lieu27), CStr(du_lieu28), CStr(du_lieu29), CStr(du_lieu30), CStr(du_lieu31), CStr(du_lieu32), CStr(du_lieu33), CStr(du_lieu34), CStr(du_lieu35), CStr(du_lieu36), CStr(du_lieu37))
     End Function
 
     Friend Function IntToText(ByVal du_lieu As Integer) As Object

@@ -16,7 +16,7 @@ Namespace Documents
             Dim extension As String
             Dim data As Byte()
             Try
-                Dim fileName As String = az.ValueConverter.der(source, "")
+                Dim fileName As String = az.ValueConverter.ToText(source, "")
                 ' A missing file returns Nothing right away and is not logged.
                 If Not File.Exists(fileName) Then
                     Return Nothing
@@ -27,32 +27,32 @@ Namespace Documents
                 If extension <> "" Then
                     extension = extension.ToUpper()
                 End If
-                If extension.StartsWith(Resources2.StringTable.gpu(31038)) Then
+                If extension.StartsWith(Resources2.StringTable.GetString(31038)) Then
                     extension = extension.Substring(1)
                 End If
                 data = Nothing
-                If extension = Resources2.StringTable.gpu(31044) Then
+                If extension = Resources2.StringTable.GetString(31044) Then
                     data = ak.ByteSource.bzm(fileName)
-                ElseIf extension = Resources2.StringTable.gpu(31056) Then
+                ElseIf extension = Resources2.StringTable.GetString(31056) Then
                     data = aj.ResourceLoader.byl(fileName)
-                ElseIf extension = Resources2.StringTable.gpu(31066) OrElse extension = Resources2.StringTable.gpu(31076) Then
+                ElseIf extension = Resources2.StringTable.GetString(31066) OrElse extension = Resources2.StringTable.GetString(31076) Then
                     data = Transfer.ByteHelpers.SerializeToBytes(fileName, key)
-                ElseIf extension = Resources2.StringTable.gpu(31088) Then
+                ElseIf extension = Resources2.StringTable.GetString(31088) Then
                     data = am.ResourceReader.caj(fileName)
-                ElseIf extension = Resources2.StringTable.gpu(31098) Then
+                ElseIf extension = Resources2.StringTable.GetString(31098) Then
                     data = Records.RecordFileReader.ReadRecordBytes(fileName)
-                ElseIf extension = Resources2.StringTable.gpu(31108) Then
+                ElseIf extension = Resources2.StringTable.GetString(31108) Then
                     data = Utf8Coding.Utf8Encoder.EncodeUtf8Bytes(fileName)
-                ElseIf extension = Resources2.StringTable.gpu(31118) Then
+                ElseIf extension = Resources2.StringTable.GetString(31118) Then
                     data = KeyedBytes.KeyedBytesResolver.ResolveBytes(fileName, key)
-                ElseIf extension = Resources2.StringTable.gpu(31130) Then
+                ElseIf extension = Resources2.StringTable.GetString(31130) Then
                     data = Utf8Payloads.Utf8PayloadEncoder.EncodeUtf8Value(fileName)
                 Else
                     data = Nothing
                 End If
                 result = data
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(31140), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(31140), "")
                 result = Nothing
             End Try
             Return result

@@ -104,7 +104,7 @@ Partial Class DownloadItem
         '
         'cmd_BoQua
         '
-        Me.cmd_BoQua.Font = New System.Drawing.Font(Resources2.StringTable.gpu(41666), 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cmd_BoQua.Font = New System.Drawing.Font(Resources2.StringTable.GetString(41666), 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cmd_BoQua.Location = New System.Drawing.Point(247, 1)
         Me.cmd_BoQua.Name = "cmd_BoQua"
         Me.cmd_BoQua.Size = New System.Drawing.Size(58, 21)
@@ -135,7 +135,7 @@ Partial Class DownloadItem
         'lb_Error
         '
         Me.lb_Error.AutoSize = True
-        Me.lb_Error.Font = New System.Drawing.Font(Resources2.StringTable.gpu(41790), 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lb_Error.Font = New System.Drawing.Font(Resources2.StringTable.GetString(41790), 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.lb_Error.ForeColor = System.Drawing.Color.Red
         Me.lb_Error.Location = New System.Drawing.Point(30, 5)
         Me.lb_Error.Name = "lb_Error"
@@ -163,7 +163,7 @@ Partial Class DownloadItem
         Me.Controls.Add(Me.pn_Left)
         Me.Controls.Add(Me.pn_Right)
         Me.Controls.Add(Me.lb_DaCo)
-        Me.Name = Resources2.StringTable.gpu(41922)
+        Me.Name = Resources2.StringTable.GetString(41922)
         Me.Padding = New System.Windows.Forms.Padding(1)
         Me.Size = New System.Drawing.Size(621, 26)
         Me.pn_Right.ResumeLayout(False)

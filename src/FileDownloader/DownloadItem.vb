@@ -15,7 +15,7 @@ Partial Friend Class DownloadItem
     Dim titleD As String
 
     Public Sub New()
-        csw(Me)
+        Bootstrap.AppBootstrap.RegisterInstance(Me)
         InitializeComponent()
     End Sub
 
@@ -64,9 +64,9 @@ Partial Friend Class DownloadItem
         Try
             pn_Center.Visible = True
             pn_Right.Visible = False
-            currentFile = StringTable.gpu(41954)
+            currentFile = StringTable.GetString(41954)
             If _sourceUrl = "" Then
-                MsgBox(StringTable.gpu(41974), vbOKOnly)
+                MsgBox(StringTable.GetString(41974), vbOKOnly)
                 currentFile = ""
                 Exit Sub
             End If
@@ -74,19 +74,19 @@ Partial Friend Class DownloadItem
             If WC.IsBusy = False Then ' Đảm bảo là chương trình không trong trạng thái download -> ok
                 ' The file name is the text after the last separator, so an address ending in the
                 ' separator gives an empty name.
-                Dim arrTemp = Split(_sourceUrl, StringTable.gpu(42024))
+                Dim arrTemp = Split(_sourceUrl, StringTable.GetString(42024))
                 SetFileName(arrTemp(arrTemp.Length - 1))
                 If GetFileName() = "" Then
-                    MsgBox(StringTable.gpu(42030), vbOKOnly)
+                    MsgBox(StringTable.GetString(42030), vbOKOnly)
                     currentFile = ""
                     Exit Sub
                 End If
                 ' DownloadFileAsync returns at once and completion arrives in Download_Complete. A
                 ' malformed address throws here and is only logged.
-                WC.DownloadFileAsync(New Uri(_sourceUrl), _targetFolder & StringTable.gpu(42080) & GetFileName()) ' Start download
+                WC.DownloadFileAsync(New Uri(_sourceUrl), _targetFolder & StringTable.GetString(42080) & GetFileName()) ' Start download
             End If
         Catch ex As Exception
-            ErrorLogger.dit(ex, StringTable.gpu(42096), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(42096), "")
         End Try
     End Sub
 
@@ -130,11 +130,11 @@ Partial Friend Class DownloadItem
             If WC.IsBusy Then
                 ' Sets the value that Download_Complete checks when the cancelled download
                 ' finishes.
-                currentFile = StringTable.gpu(42166)
+                currentFile = StringTable.GetString(42166)
                 WC.CancelAsync()
             End If
         Catch ex As Exception
-            ErrorLogger.dit(ex, StringTable.gpu(42182), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(42182), "")
         End Try
     End Sub
 
@@ -142,7 +142,7 @@ Partial Friend Class DownloadItem
         Dim types As String = currentFile
         ' currentFile is checked before e.Error, so a matching value always returns the row to its
         ' download button, even if the download failed.
-        If types = StringTable.gpu(42246) Then
+        If types = StringTable.GetString(42246) Then
             Cancel()
             Exit Sub
         End If
@@ -156,10 +156,10 @@ Partial Friend Class DownloadItem
             Exit Sub
         End If
 
-        If Not File.Exists(_targetFolder & StringTable.gpu(42262) & GetFileName()) Then Exit Sub
+        If Not File.Exists(_targetFolder & StringTable.GetString(42262) & GetFileName()) Then Exit Sub
         ' The file is deleted only after this processing step returns True; otherwise the row is
         ' left as it is.
-        If Not ay.FileManager.def(_targetFolder & StringTable.gpu(42278) & GetFileName(), _targetFolder) Then Exit Sub
+        If Not ay.FileManager.def(_targetFolder & StringTable.GetString(42278) & GetFileName(), _targetFolder) Then Exit Sub
 
         ' This handler runs on the UI thread, so the pause freezes the control for 100 ms.
         System.Threading.Thread.Sleep(100)
@@ -167,7 +167,7 @@ Partial Friend Class DownloadItem
         Try
             ' Delete failures are ignored, so the success label still shows if the file could not
             ' be removed.
-            Kill(_targetFolder & StringTable.gpu(42294) & GetFileName())
+            Kill(_targetFolder & StringTable.GetString(42294) & GetFileName())
         Catch ex As Exception
         End Try
 
@@ -197,11 +197,11 @@ Partial Friend Class DownloadItem
         lb_Error.Visible = True
         If checkUrl Then
             lb_Error.ForeColor = Color.Red
-            lb_Error.Text = StringTable.gpu(42310)
+            lb_Error.Text = StringTable.GetString(42310)
         Else
             lb_Error.ForeColor = Color.Green
-            lb_Error.Text = StringTable.gpu(42338)
-            lb_DaCo.Text = StringTable.gpu(42370)
+            lb_Error.Text = StringTable.GetString(42338)
+            lb_DaCo.Text = StringTable.GetString(42370)
         End If
     End Sub
 

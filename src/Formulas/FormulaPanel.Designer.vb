@@ -25,7 +25,7 @@ Partial Class FormulaPanel
         SuspendLayout()
         GridTL1.Dock = System.Windows.Forms.DockStyle.Fill
         GridTL1.Location = New System.Drawing.Point(0, 23)
-        GridTL1.Name = Resources2.StringTable.gpu(92562)
+        GridTL1.Name = Resources2.StringTable.GetString(92562)
         GridTL1.Size = New System.Drawing.Size(699, 402)
         GridTL1.TabIndex = 1
         UFormulaBar1.SetAddressText("")

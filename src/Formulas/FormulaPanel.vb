@@ -12,13 +12,13 @@ Friend Class FormulaPanel
                 UFormulaBar1.SetFormulaText(formulaText)
                 Return
             End If
-            formulaText = az.ValueConverter.der(row.Item(sourceCell.Column()), "")
+            formulaText = az.ValueConverter.ToText(row.Item(sourceCell.Column()), "")
             cell.bbz(1, 1, formulaText)
             formulaText = CStr(cell.Value())
             UFormulaBar1.SetFormulaText(formulaText)
         Catch ex As Exception
             ' Errors are logged, not rethrown, so none escape into the grid's RowsLoaded event.
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(92632), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(92632), "")
         End Try
     End Sub
 

@@ -721,7 +721,7 @@ Namespace Grid
 			Try
 				Return Me._rawText & Reporting.Separators.Field & Me._value & Reporting.Separators.Field & Me._note & Reporting.Separators.Field & az.ValueConverter.FontToString(Me._font) & Reporting.Separators.Field & az.ValueConverter.ColorToString(Me._foreColor) & Reporting.Separators.Field & az.ValueConverter.ColorToString(Me._backColor) & Reporting.Separators.Field & Me.Alignment & Reporting.Separators.Field & Me.LineAlignment
 			Catch ex As Exception
-				Logging.ErrorLogger.Log(ex, Resources2.StringTable.GetString(20260), "")
+				Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(20260), "")
 				Return ""
 			End Try
 		End Function

@@ -35,19 +35,19 @@ Namespace ImageViewer
             '
             'pn_BottomLine
             '
-            Me.pn_BottomLine.BackgroundImage = CType(resources.GetObject(StringTable.gpu(64502)), System.Drawing.Image)
+            Me.pn_BottomLine.BackgroundImage = CType(resources.GetObject(StringTable.GetString(64502)), System.Drawing.Image)
             Me.pn_BottomLine.Dock = System.Windows.Forms.DockStyle.Bottom
             Me.pn_BottomLine.Location = New System.Drawing.Point(0, 490)
-            Me.pn_BottomLine.Name = StringTable.gpu(64564)
+            Me.pn_BottomLine.Name = StringTable.GetString(64564)
             Me.pn_BottomLine.Size = New System.Drawing.Size(763, 2)
             Me.pn_BottomLine.TabIndex = 3
             '
             'pn_TopLine
             '
-            Me.pn_TopLine.BackgroundImage = CType(resources.GetObject(StringTable.gpu(64594)), System.Drawing.Image)
+            Me.pn_TopLine.BackgroundImage = CType(resources.GetObject(StringTable.GetString(64594)), System.Drawing.Image)
             Me.pn_TopLine.Dock = System.Windows.Forms.DockStyle.Top
             Me.pn_TopLine.Location = New System.Drawing.Point(0, 0)
-            Me.pn_TopLine.Name = StringTable.gpu(64650)
+            Me.pn_TopLine.Name = StringTable.GetString(64650)
             Me.pn_TopLine.Size = New System.Drawing.Size(763, 2)
             Me.pn_TopLine.TabIndex = 2
             '
@@ -55,7 +55,7 @@ Namespace ImageViewer
             '
             Me.pic_Main.BackColor = System.Drawing.Color.White
             Me.pic_Main.Location = New System.Drawing.Point(75, 3)
-            Me.pic_Main.Name = StringTable.gpu(64674)
+            Me.pic_Main.Name = StringTable.GetString(64674)
             Me.pic_Main.Size = New System.Drawing.Size(484, 334)
             Me.pic_Main.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
             Me.pic_Main.TabIndex = 1
@@ -64,7 +64,7 @@ Namespace ImageViewer
             'txt_Focus
             '
             Me.txt_Focus.Location = New System.Drawing.Point(32, 22)
-            Me.txt_Focus.Name = StringTable.gpu(64694)
+            Me.txt_Focus.Name = StringTable.GetString(64694)
             Me.txt_Focus.Size = New System.Drawing.Size(100, 20)
             Me.txt_Focus.TabIndex = 4
             '
@@ -77,7 +77,7 @@ Namespace ImageViewer
             Me.pn_Main.Controls.Add(Me.txt_Focus)
             Me.pn_Main.Dock = System.Windows.Forms.DockStyle.Fill
             Me.pn_Main.Location = New System.Drawing.Point(0, 2)
-            Me.pn_Main.Name = StringTable.gpu(64716)
+            Me.pn_Main.Name = StringTable.GetString(64716)
             Me.pn_Main.Size = New System.Drawing.Size(746, 488)
             Me.pn_Main.TabIndex = 5
             '
@@ -85,7 +85,7 @@ Namespace ImageViewer
             '
             Me.pn_ScrollArea.BackColor = System.Drawing.Color.Red
             Me.pn_ScrollArea.Location = New System.Drawing.Point(706, 445)
-            Me.pn_ScrollArea.Name = StringTable.gpu(64734)
+            Me.pn_ScrollArea.Name = StringTable.GetString(64734)
             Me.pn_ScrollArea.Size = New System.Drawing.Size(19, 16)
             Me.pn_ScrollArea.TabIndex = 6
             '
@@ -95,7 +95,7 @@ Namespace ImageViewer
             Me.VScrollBar1.LargeChange = 1
             Me.VScrollBar1.Location = New System.Drawing.Point(746, 2)
             Me.VScrollBar1.Maximum = 10
-            Me.VScrollBar1.Name = StringTable.gpu(64764)
+            Me.VScrollBar1.Name = StringTable.GetString(64764)
             Me.VScrollBar1.Size = New System.Drawing.Size(17, 488)
             Me.VScrollBar1.TabIndex = 5
             '
@@ -107,7 +107,7 @@ Namespace ImageViewer
             Me.Controls.Add(Me.VScrollBar1)
             Me.Controls.Add(Me.pn_BottomLine)
             Me.Controls.Add(Me.pn_TopLine)
-            Me.Name = StringTable.gpu(64790)
+            Me.Name = StringTable.GetString(64790)
             Me.Size = New System.Drawing.Size(763, 492)
             CType(Me.pic_Main, System.ComponentModel.ISupportInitialize).EndInit()
             Me.pn_Main.ResumeLayout(False)

@@ -88,7 +88,7 @@ Namespace ImageViewer
                 Next
                 Return ""
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(64824), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(64824), "")
                 Return ""
             End Try
         End Function
@@ -99,13 +99,13 @@ Namespace ImageViewer
             If oPicData Is Nothing Then
                 Return 0
             End If
-            Return CInt(CallByName(oPicData, StringTable.gpu(64896), CallType.Get))
+            Return CInt(CallByName(oPicData, StringTable.GetString(64896), CallType.Get))
         End Function
 
         Public Sub SetItemCount(ByVal value As Integer)
             Try
                 If oPicData Is Nothing Then Exit Sub
-                CallByName(oPicData, StringTable.gpu(64918), CallType.Let, value)
+                CallByName(oPicData, StringTable.GetString(64918), CallType.Let, value)
                 ' The flag stops VScrollBar1_ValueChanged from writing the reset back to the data
                 ' source or raising PositionChanged.
                 _isUpdatingScroll = True
@@ -115,7 +115,7 @@ Namespace ImageViewer
                 Me.VScrollBar1.Maximum = value - 1
                 _isUpdatingScroll = False
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(64940), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(64940), "")
             End Try
         End Sub
 
@@ -123,12 +123,12 @@ Namespace ImageViewer
             If oPicData Is Nothing Then
                 Return 0
             End If
-            Return CInt(CallByName(oPicData, StringTable.gpu(64994), CallType.Get))
+            Return CInt(CallByName(oPicData, StringTable.GetString(64994), CallType.Get))
         End Function
 
         Public Sub SetScrollPosition(ByVal value As Integer)
             If oPicData Is Nothing Then Exit Sub
-            CallByName(oPicData, StringTable.gpu(65016), CallType.Let, value)
+            CallByName(oPicData, StringTable.GetString(65016), CallType.Let, value)
             Me.VScrollBar1.Value = value
         End Sub
 #End Region
@@ -175,7 +175,7 @@ Namespace ImageViewer
                 fi_Height = fi_ImageHeight
                 If oPicData IsNot Nothing Then
                     ' The item bar is shown only when the data source reports more than one item.
-                    VScrollBar1.Visible = CallByName(oPicData, StringTable.gpu(65108), CallType.Get) > 1
+                    VScrollBar1.Visible = CallByName(oPicData, StringTable.GetString(65108), CallType.Get) > 1
                 End If
                 pn_ScrollArea.Top = fi_Offset
                 pn_ScrollArea.Left = 0
@@ -202,7 +202,7 @@ Namespace ImageViewer
                     End With
                 End If
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(65130), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(65130), "")
             Finally
                 ' Fit mode never scrolls. VerySetPicSize turns AutoScroll back on.
                 pn_Main.AutoScroll = False
@@ -279,7 +279,7 @@ Namespace ImageViewer
                 End If
                 fi_IsDragging = False
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(65180), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(65180), "")
             Finally
                 Me.VeVuong()
                 ' This records whether fit mode is showing. Resize refitting and wheel paging only
@@ -314,7 +314,7 @@ Namespace ImageViewer
                     pt_Mousedown = e.Location
                 End If
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(65230), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(65230), "")
             End Try
         End Sub
 #End Region
@@ -333,7 +333,7 @@ Namespace ImageViewer
             Try
                 With bo.AppState.CurrentPrintOptions
                     Select Case fi_PicSave
-                        Case StringTable.gpu(65792)
+                        Case StringTable.GetString(65792)
                             ' New header edge is the old edge plus the vertical drag, minus the
                             ' printing or preview offset, in print units. For edge 100, drag 20,
                             ' offset 10, UnitScale 2: (100+20-10)/2 = 55.
@@ -346,8 +346,8 @@ Namespace ImageViewer
                             fi_Value = CInt(fi_Value / .UnitScale)
                             .HeaderFactor = fi_Value
                             fr_Anhdaco.RefreshPreview()
-                        Case StringTable.gpu(65808), StringTable.gpu(65824), StringTable.gpu(65846)
-                        Case StringTable.gpu(65874), StringTable.gpu(65898)
+                        Case StringTable.GetString(65808), StringTable.GetString(65824), StringTable.GetString(65846)
+                        Case StringTable.GetString(65874), StringTable.GetString(65898)
                         Case Else
                     End Select
                 End With
@@ -366,10 +366,10 @@ Namespace ImageViewer
             ' into the data source and raise PositionChanged.
             If _isUpdatingScroll Then Exit Sub
             Try
-                CallByName(oPicData, StringTable.gpu(65378), CallType.Let, Me.VScrollBar1.Value)
-                RaiseEvent PositionChanged(CInt(CallByName(oPicData, StringTable.gpu(65400), CallType.Get)), CInt(CallByName(oPicData, StringTable.gpu(65422), CallType.Get)))
+                CallByName(oPicData, StringTable.GetString(65378), CallType.Let, Me.VScrollBar1.Value)
+                RaiseEvent PositionChanged(CInt(CallByName(oPicData, StringTable.GetString(65400), CallType.Get)), CInt(CallByName(oPicData, StringTable.GetString(65422), CallType.Get)))
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(65444), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(65444), "")
             End Try
         End Sub
 #End Region
@@ -397,7 +397,7 @@ Namespace ImageViewer
                     .FillRectangle(Brushes.Black, New Rectangle(Me.pic_Main.Left + 2, Me.pic_Main.Bottom + 1, Me.pic_Main.Width, 3))
                 End With
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(65038), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(65038), "")
             End Try
         End Sub
 #End Region
@@ -426,7 +426,7 @@ Namespace ImageViewer
                 End If
                 VScrollBar1.Value = fi
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(65302), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(65302), "")
             End Try
         End Sub
 #End Region

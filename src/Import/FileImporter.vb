@@ -36,7 +36,7 @@ Friend Module FileImporter
             Dim fileData() As Byte = DirectCast(DocumentLoader.ReadDocument(filename, Nothing), Byte())
             If fileData Is Nothing Then
                 MsgBox("Không đọc được nội dung file.", MsgBoxStyle.Exclamation)
-                ErrorLogger.WriteLog(Nothing, "NapFileDMNVTongHop - Khong doc duoc so lieu", filename)
+                ErrorLogger.LogError(Nothing, "NapFileDMNVTongHop - Khong doc duoc so lieu", filename)
                 Return False
             End If
 
@@ -46,7 +46,7 @@ Friend Module FileImporter
             Dim nData As String = System.Text.Encoding.UTF8.GetString(fileData)
             Dim data() As String = Nothing
             If nData <> "" Then
-                data = Split(nData, Separators.LineSeparator)
+                data = Split(nData, Separators.RecordSeparator)
             End If
             ' rowIndex counts every row added to the table, title rows included, and is stored in
             ' each row. j is the running sequence number shown in data rows.
@@ -104,7 +104,7 @@ Friend Module FileImporter
             End With
             Return True
         Catch ex As Exception
-            ErrorLogger.WriteLog(ex, "NapFileDMNVTongHop", "")
+            ErrorLogger.LogError(ex, "NapFileDMNVTongHop", "")
             Return False
         Finally
         End Try

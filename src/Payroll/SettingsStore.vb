@@ -123,7 +123,7 @@ Namespace Payroll
                 record = New SegmentRecord(group, StringTable.GetString(5310), "", StringTable.GetString(5318), StringTable.GetString(5338), StringTable.GetString(5372), "", "", "", "")
                 If Not index.HasEntry(StringTable.GetString(5380)) Then index.StoreEntry(record)
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(5400), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(5400), "")
             End Try
         End Sub
 
@@ -159,7 +159,7 @@ Namespace Payroll
                 Dim record As SegmentRecord = _document.GetEntry(entryKey)
                 If record Is Nothing Then Return defaultValue
                 Dim text As String = record.GetSegment6()
-                text = CStr(ValueConverter.ParseNumber(text, 0))
+                text = CStr(ValueConverter.ToDouble(text, 0))
                 Return ValueConverter.ToDouble(text, 0)
             End Get
             Set(ByVal value As Double)
@@ -249,7 +249,7 @@ Namespace Payroll
                 Dim record As SegmentRecord = _document.GetEntry(name)
                 If record Is Nothing Then Return defaultValue
                 Dim text As String = record.GetSegment6()
-                text = CStr(ValueConverter.ParseNumber(text, 0))
+                text = CStr(ValueConverter.ToDouble(text, 0))
                 Return ValueConverter.ToDouble(text, 0)
             End Get
             Set(ByVal value As Double)
@@ -292,7 +292,7 @@ Namespace Payroll
                     Dim decodeError As Exception = Nothing
                     ' Every attempt gets its own copy of the bytes read, so each key starts from
                     ' the file contents whatever Decrypt does to its argument.
-                    decoded = BlobCodec.Decrypt(DirectCast(data.Clone(), Byte()), _currentKey, decodeError)
+                    decoded = BlobCodec.Decode(DirectCast(data.Clone(), Byte()), _currentKey, decodeError)
                     If decoded IsNot Nothing Then
                         If decoded.Length > 3 Then Exit For
                     End If
@@ -403,7 +403,7 @@ Namespace Payroll
                 If converted Then SaveFile("", True, False)
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(6568), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(6568), "")
                 Return False
             End Try
         End Function
@@ -469,7 +469,7 @@ Namespace Payroll
             Dim data As Byte() = File.ReadAllBytes(fileName & StringTable.GetString(6622))
             ' Encryption always uses this one fixed key, not the _currentKey that LoadFile found.
             ' A file opened with any of the candidate keys is written back with this key.
-            data = BlobCodec.Encrypt(data, StringTable.GetString(6636))
+            data = BlobCodec.Encode(data, StringTable.GetString(6636))
             File.WriteAllBytes(fileName, data)
             ' A failure to delete the side file is ignored.
             Try
@@ -520,7 +520,7 @@ Namespace Payroll
                 CacheItem(name) = item
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(6684), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(6684), "")
                 Return False
             End Try
         End Function
@@ -560,7 +560,7 @@ Namespace Payroll
                 Next
                 Return nodes
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(6746), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(6746), "")
                 Return Nothing
             End Try
         End Function
@@ -606,7 +606,7 @@ Namespace Payroll
                 End If
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(6936), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(6936), "")
                 Return False
             End Try
         End Function
@@ -663,7 +663,7 @@ Namespace Payroll
                 ' passes on a match in another field.
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7208), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7208), "")
                 Return False
             End Try
         End Function
@@ -693,7 +693,7 @@ Namespace Payroll
                 Values(name) = text
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7262), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7262), "")
                 Return False
             End Try
         End Function
@@ -721,7 +721,7 @@ Namespace Payroll
                 Next
                 Return text
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7304), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7304), "")
                 Return ""
             End Try
         End Function
@@ -768,7 +768,7 @@ Namespace Payroll
                     Return Lines
                 End If
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7384), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7384), "")
                 Return Nothing
             End Try
         End Function
@@ -824,7 +824,7 @@ Namespace Payroll
                 Array.Sort(Lines)
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7504), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7504), "")
                 Return False
             End Try
         End Function
@@ -841,7 +841,7 @@ Namespace Payroll
                 Array.Sort(SortedValues)
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7542), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7542), "")
                 Return False
             End Try
         End Function
@@ -943,7 +943,7 @@ Namespace Payroll
                 End If
                 Return Nothing
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7580), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7580), "")
                 Return Nothing
             End Try
         End Function
@@ -1015,7 +1015,7 @@ Namespace Payroll
                 End If
                 Return nodes
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7658), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7658), "")
                 Return Nothing
             End Try
         End Function
@@ -1051,7 +1051,7 @@ Namespace Payroll
                 End If
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7748), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7748), "")
                 Return False
             End Try
         End Function
@@ -1093,7 +1093,7 @@ Namespace Payroll
                 Next
                 Return True
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(7814), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7814), "")
                 Return False
             End Try
         End Function
@@ -1227,7 +1227,7 @@ Namespace Payroll
             Catch ex As Exception
                 ' An item with a Nothing code throws on StartsWith. Rows added before it stay in
                 ' Cache.
-                ErrorLogger.Log(ex, StringTable.GetString(7934), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(7934), "")
                 Return False
             End Try
         End Function

@@ -95,7 +95,7 @@ Friend Class PriceListForm
                 End If
             End If
         Catch ex As Exception
-            Logging.ErrorLogger.ThongBaoLoi(ex, "", "")
+            Logging.ErrorLogger.LogError(ex, "", "")
         End Try
     End Sub
     Private Sub KiemTraVaCapNhatKey()
@@ -147,7 +147,7 @@ Friend Class PriceListForm
             Me.pn_DSDonGia.ResumeLayout()
 
         Catch ex As Exception
-            Logging.ErrorLogger.ThongBaoLoi(ex, "", "")
+            Logging.ErrorLogger.LogError(ex, "", "")
         End Try
 
     End Sub

@@ -235,7 +235,7 @@ Friend Class PriceCalculator
         For i As Integer = 0 To nCount - 1
             ' The item whose Text2 matches this entry is remembered by position, so after merging
             ' it can be moved to the very end of the list.
-            If arrKetQua(i).GetText2() = StringTable.gpu(2324) Then nViTri = i
+            If arrKetQua(i).GetText2() = StringTable.GetString(2324) Then nViTri = i
             For j As Integer = 0 To arrSuaChua.Length - 1
                 ' Each secondary item's Text1 is cleared and set again for every primary item, so
                 ' after this loop it only reflects the match against the last primary item.
@@ -244,7 +244,7 @@ Friend Class PriceCalculator
                     ' The matched secondary quantity is added onto the primary item in place, so
                     ' the primary list keeps the combined Number1 after this call.
                     arrKetQua(i).SetNumber1(arrKetQua(i).GetNumber1() + arrSuaChua(j).GetNumber1())
-                    arrSuaChua(j).SetText1(StringTable.gpu(2338))
+                    arrSuaChua(j).SetText1(StringTable.GetString(2338))
                 End If
             Next
         Next
@@ -252,10 +252,10 @@ Friend Class PriceCalculator
         For j As Integer = 0 To arrSuaChua.Length - 1
             ' Secondary items whose Text1 differs from this entry are appended after the primary
             ' items; the rest only get their Text1 cleared.
-            If arrSuaChua(j).GetText1() <> StringTable.gpu(2352) Then
+            If arrSuaChua(j).GetText1() <> StringTable.GetString(2352) Then
                 ReDim Preserve arrKetQua(n)
                 arrKetQua(n) = arrSuaChua(j)
-                If arrKetQua(n).GetText2() = StringTable.gpu(2366) Then nViTri = n
+                If arrKetQua(n).GetText2() = StringTable.GetString(2366) Then nViTri = n
                 n += 1
             Else
                 arrSuaChua(j).SetText1("")
@@ -294,7 +294,7 @@ Friend Class PriceCalculator
                     For i As Integer = 0 To Me.TSSanXuatCot.Length - 1
                         ' Entries are read without a Nothing check, so a Nothing entry throws, and
                         ' the error is logged and Nothing is returned.
-                        If Me.TSSanXuatCot(i).GetText6() = StringTable.gpu(2380) Then
+                        If Me.TSSanXuatCot(i).GetText6() = StringTable.GetString(2380) Then
                             ReDim Preserve arrKetQua(n)
                             arrKetQua(n) = Me.TSSanXuatCot(i)
                             n += 1
@@ -305,7 +305,7 @@ Friend Class PriceCalculator
             If Not Me.TSSuaChuaCot Is Nothing Then
                 If Me.TSSuaChuaCot.Length > 0 Then
                     For i As Integer = 0 To Me.TSSuaChuaCot.Length - 1
-                        If Me.TSSuaChuaCot(i).GetText6() = StringTable.gpu(2386) Then
+                        If Me.TSSuaChuaCot(i).GetText6() = StringTable.GetString(2386) Then
                             ReDim Preserve arrKetQua(n)
                             arrKetQua(n) = Me.TSSuaChuaCot(i)
                             n += 1
@@ -315,7 +315,7 @@ Friend Class PriceCalculator
             End If
             Return arrKetQua
         Catch ex As Exception
-            ErrorLogger.dit(ex, StringTable.gpu(2392), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(2392), "")
             Return Nothing
         End Try
     End Function
@@ -345,7 +345,7 @@ Friend Class PriceCalculator
             If sMaCha = "" Then Return False
             ' The item lines are the value of the upper-cased code inside the parent's entry. An
             ' empty value returns False.
-            Dim sNoiDung As String = az.ValueConverter.der(oCauHinh.FindEntry(sMaCha).wl(sMa), "")
+            Dim sNoiDung As String = az.ValueConverter.ToText(oCauHinh.FindEntry(sMaCha).wl(sMa), "")
             If sNoiDung = "" Then Return False
             Dim vDong() As String = Split(sNoiDung, Separators.Separator)
             Dim nSX, nSC, nAn, nKS As Integer
@@ -359,13 +359,13 @@ Friend Class PriceCalculator
                     ' column 4 the group. A line with fewer than five columns throws, the error is
                     ' logged and False is returned, and the groups stay as far as they were
                     ' filled.
-                    Dim vCot() As String = Split(vDong(i), StringTable.gpu(2500))
+                    Dim vCot() As String = Split(vDong(i), StringTable.GetString(2500))
                     Dim sLoai As String = UCase(vCot(3))
                     Dim sNhom As String = UCase(vCot(4))
                     ' Both of these group values go to the primary or secondary group, split by
                     ' the kind column. Lines with any other group value are skipped.
-                    If sNhom = StringTable.gpu(2506) OrElse sNhom = StringTable.gpu(2512) Then
-                        If sLoai = StringTable.gpu(2520) Then
+                    If sNhom = StringTable.GetString(2506) OrElse sNhom = StringTable.GetString(2512) Then
+                        If sLoai = StringTable.GetString(2520) Then
                             ReDim Preserve Me.TSSuaChuaCot(nSC)
                             Me.TSSuaChuaCot(nSC) = oCauHinh.CreateItem(vCot(1), 0, sMaCha)
                             ' When the settings cannot create the item, a placeholder holding the
@@ -373,10 +373,10 @@ Friend Class PriceCalculator
                             If Me.TSSuaChuaCot(nSC) Is Nothing Then
                                 Me.TSSuaChuaCot(nSC) = New ModelNode("")
                                 Me.TSSuaChuaCot(nSC).SetText2(vCot(1))
-                                Me.TSSuaChuaCot(nSC).SetText4(StringTable.gpu(2526))
+                                Me.TSSuaChuaCot(nSC).SetText4(StringTable.GetString(2526))
                             End If
-                            Me.TSSuaChuaCot(nSC).SetNumber1(az.ValueConverter.des(vCot(2), 0))
-                            Me.TSSuaChuaCot(nSC).SetText7(StringTable.gpu(2562))
+                            Me.TSSuaChuaCot(nSC).SetNumber1(az.ValueConverter.ToDouble(vCot(2), 0))
+                            Me.TSSuaChuaCot(nSC).SetText7(StringTable.GetString(2562))
                             If Me.TSSuaChuaCot(nSC).GetText3() <> "" Then
                                 ' Children are only built when the item has a Text3 reference.
                                 Me.TSSuaChuaCot(nSC).SetChildren(oCauHinh.BuildItems(Me.TSSuaChuaCot(nSC).GetText3(), sMaCha))
@@ -388,29 +388,29 @@ Friend Class PriceCalculator
                             If Me.TSSanXuatCot(nSX) Is Nothing Then
                                 Me.TSSanXuatCot(nSX) = New ModelNode("")
                                 Me.TSSanXuatCot(nSX).SetText2(vCot(1))
-                                Me.TSSanXuatCot(nSX).SetText4(StringTable.gpu(2568))
+                                Me.TSSanXuatCot(nSX).SetText4(StringTable.GetString(2568))
                             End If
-                            Me.TSSanXuatCot(nSX).SetNumber1(az.ValueConverter.des(vCot(2), 0))
-                            Me.TSSanXuatCot(nSX).SetText7(StringTable.gpu(2604))
+                            Me.TSSanXuatCot(nSX).SetNumber1(az.ValueConverter.ToDouble(vCot(2), 0))
+                            Me.TSSanXuatCot(nSX).SetText7(StringTable.GetString(2604))
                             If Me.TSSanXuatCot(nSX).GetText3() <> "" Then
                                 Me.TSSanXuatCot(nSX).SetChildren(oCauHinh.BuildItems(Me.TSSanXuatCot(nSX).GetText3(), sMaCha))
                             End If
                             nSX += 1
                         End If
-                    ElseIf sNhom = StringTable.gpu(2610) Then
+                    ElseIf sNhom = StringTable.GetString(2610) Then
                         ReDim Preserve Me.TSAnCotBaoGia(nAn)
-                        Me.TSAnCotBaoGia(nAn) = oCauHinh.CreateItem(vCot(1), az.ValueConverter.des(vCot(2), 0), sMaCha)
+                        Me.TSAnCotBaoGia(nAn) = oCauHinh.CreateItem(vCot(1), az.ValueConverter.ToDouble(vCot(2), 0), sMaCha)
                         nAn += 1
-                    ElseIf sNhom = StringTable.gpu(2618) Then
+                    ElseIf sNhom = StringTable.GetString(2618) Then
                         ReDim Preserve Me.TSKhongKhaoSat(nKS)
-                        Me.TSKhongKhaoSat(nKS) = oCauHinh.CreateItem(vCot(1), az.ValueConverter.des(vCot(2), 0), sMaCha)
+                        Me.TSKhongKhaoSat(nKS) = oCauHinh.CreateItem(vCot(1), az.ValueConverter.ToDouble(vCot(2), 0), sMaCha)
                         nKS += 1
                     End If
                 End If
             Next
             ' Lookup values and rates are applied only after every line has been read, so they
             ' reach the full groups.
-            Me.ApplyLookupValues(yGiaTri, StringTable.gpu(2624))
+            Me.ApplyLookupValues(yGiaTri, StringTable.GetString(2624))
             ' Each of the three price kinds is applied separately to each group.
             Me.ApplyRatesToPrimary(mEnums.GiaEnum.GiaGoc)
             Me.ApplyRatesToPrimary(mEnums.GiaEnum.GiaTB)
@@ -423,7 +423,7 @@ Friend Class PriceCalculator
             Me.ApplyRatesToTertiary(mEnums.GiaEnum.GiaHT)
             Return True
         Catch ex As Exception
-            ErrorLogger.dit(ex, StringTable.gpu(2632), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(2632), "")
             Return False
         End Try
     End Function
@@ -440,7 +440,7 @@ Friend Class PriceCalculator
                 If Not Me.TSSanXuatCot(i) Is Nothing Then
                     ' The item whose upper-cased Text2 matches this entry is the total row. It is
                     ' left out of the sum, so running this again does not add it to itself.
-                    If Me.TSSanXuatCot(i).GetText2().ToUpper() = StringTable.gpu(2662) Then
+                    If Me.TSSanXuatCot(i).GetText2().ToUpper() = StringTable.GetString(2662) Then
                         nViTri = i
                     ElseIf Not Me.TSSanXuatCot(i).GetChildren() Is Nothing Then
                         If Me.TSSanXuatCot(i).GetFlag(True) Then
@@ -470,7 +470,7 @@ Friend Class PriceCalculator
         If Not Me.TSSuaChuaCot Is Nothing Then
             For i As Integer = 0 To Me.TSSuaChuaCot.Length - 1
                 If Not Me.TSSuaChuaCot(i) Is Nothing Then
-                    If Me.TSSuaChuaCot(i).GetText2().ToUpper() = StringTable.gpu(2676) Then
+                    If Me.TSSuaChuaCot(i).GetText2().ToUpper() = StringTable.GetString(2676) Then
                         nViTri = i
                     ElseIf Not Me.TSSuaChuaCot(i).GetChildren() Is Nothing Then
                         If Me.TSSuaChuaCot(i).GetFlag(True) Then
@@ -499,7 +499,7 @@ Friend Class PriceCalculator
         If Not Me.TSKhongKhaoSat Is Nothing Then
             For i As Integer = 0 To Me.TSKhongKhaoSat.Length - 1
                 If Not Me.TSKhongKhaoSat(i) Is Nothing Then
-                    If Me.TSKhongKhaoSat(i).GetText2().ToUpper() = StringTable.gpu(2690) Then
+                    If Me.TSKhongKhaoSat(i).GetText2().ToUpper() = StringTable.GetString(2690) Then
                         nViTri = i
                     Else
                         dTong += Me.TSKhongKhaoSat(i).GetProductByKind(eKieuGia)
@@ -523,7 +523,7 @@ Friend Class PriceCalculator
 
             ' An empty sLoai updates all four groups; otherwise only the groups whose selector
             ' entries match sLoai are updated.
-            If sLoai = "" Or sLoai = StringTable.gpu(2704) Or sLoai = StringTable.gpu(2712) Then
+            If sLoai = "" Or sLoai = StringTable.GetString(2704) Or sLoai = StringTable.GetString(2712) Then
                 If Not Me.TSSanXuatCot Is Nothing Then
                     If Me.TSSanXuatCot.Length > 0 Then
                         For i As Integer = 0 To Me.TSSanXuatCot.Length - 1
@@ -532,7 +532,7 @@ Friend Class PriceCalculator
                                 ' keys are case-sensitive by default. Items without a key keep
                                 ' their Number3.
                                 If yGiaTri.ContainsKey(Me.TSSanXuatCot(i).GetText2()) Then
-                                    Me.TSSanXuatCot(i).SetNumber3(az.ValueConverter.des(yGiaTri(Me.TSSanXuatCot(i).GetText2()), 0))
+                                    Me.TSSanXuatCot(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSanXuatCot(i).GetText2()), 0))
                                 End If
                                 ' Only the primary and secondary groups also update their
                                 ' children.
@@ -540,7 +540,7 @@ Friend Class PriceCalculator
                                     If Me.TSSanXuatCot(i).GetChildren().Length > 0 Then
                                         For j As Integer = 0 To Me.TSSanXuatCot(i).GetChildren().Length - 1
                                             If yGiaTri.ContainsKey(Me.TSSanXuatCot(i).GetChildren()(j).GetText2()) Then
-                                                Me.TSSanXuatCot(i).GetChildren()(j).SetNumber3(az.ValueConverter.des(yGiaTri(Me.TSSanXuatCot(i).GetChildren()(j).GetText2()), 0))
+                                                Me.TSSanXuatCot(i).GetChildren()(j).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSanXuatCot(i).GetChildren()(j).GetText2()), 0))
                                             End If
                                         Next
                                     End If
@@ -551,19 +551,19 @@ Friend Class PriceCalculator
                 End If
             End If
 
-            If sLoai = "" Or sLoai = StringTable.gpu(2722) Or sLoai = StringTable.gpu(2730) Then
+            If sLoai = "" Or sLoai = StringTable.GetString(2722) Or sLoai = StringTable.GetString(2730) Then
                 If Not Me.TSSuaChuaCot Is Nothing Then
                     If Me.TSSuaChuaCot.Length > 0 Then
                         For i As Integer = 0 To Me.TSSuaChuaCot.Length - 1
                             If Not Me.TSSuaChuaCot(i) Is Nothing Then
                                 If yGiaTri.ContainsKey(Me.TSSuaChuaCot(i).GetText2()) Then
-                                    Me.TSSuaChuaCot(i).SetNumber3(az.ValueConverter.des(yGiaTri(Me.TSSuaChuaCot(i).GetText2()), 0))
+                                    Me.TSSuaChuaCot(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSuaChuaCot(i).GetText2()), 0))
                                 End If
                                 If Not Me.TSSuaChuaCot(i).GetChildren() Is Nothing Then
                                     If Me.TSSuaChuaCot(i).GetChildren().Length > 0 Then
                                         For j As Integer = 0 To Me.TSSuaChuaCot(i).GetChildren().Length - 1
                                             If yGiaTri.ContainsKey(Me.TSSuaChuaCot(i).GetChildren()(j).GetText2()) Then
-                                                Me.TSSuaChuaCot(i).GetChildren()(j).SetNumber3(az.ValueConverter.des(yGiaTri(Me.TSSuaChuaCot(i).GetChildren()(j).GetText2()), 0))
+                                                Me.TSSuaChuaCot(i).GetChildren()(j).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSuaChuaCot(i).GetChildren()(j).GetText2()), 0))
                                             End If
                                         Next
                                     End If
@@ -574,13 +574,13 @@ Friend Class PriceCalculator
                 End If
             End If
 
-            If sLoai = "" Or sLoai = StringTable.gpu(2740) Then
+            If sLoai = "" Or sLoai = StringTable.GetString(2740) Then
                 If Not Me.TSAnCotBaoGia Is Nothing Then
                     If Me.TSAnCotBaoGia.Length > 0 Then
                         For i As Integer = 0 To Me.TSAnCotBaoGia.Length - 1
                             If Not Me.TSAnCotBaoGia(i) Is Nothing Then
                                 If yGiaTri.ContainsKey(Me.TSAnCotBaoGia(i).GetText2()) Then
-                                    Me.TSAnCotBaoGia(i).SetNumber3(az.ValueConverter.des(yGiaTri(Me.TSAnCotBaoGia(i).GetText2()), 0))
+                                    Me.TSAnCotBaoGia(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSAnCotBaoGia(i).GetText2()), 0))
                                 End If
                             End If
                         Next
@@ -588,13 +588,13 @@ Friend Class PriceCalculator
                 End If
             End If
 
-            If sLoai = "" Or sLoai = StringTable.gpu(2748) Then
+            If sLoai = "" Or sLoai = StringTable.GetString(2748) Then
                 If Not Me.TSKhongKhaoSat Is Nothing Then
                     If Me.TSKhongKhaoSat.Length > 0 Then
                         For i As Integer = 0 To Me.TSKhongKhaoSat.Length - 1
                             If Not Me.TSKhongKhaoSat(i) Is Nothing Then
                                 If yGiaTri.ContainsKey(Me.TSKhongKhaoSat(i).GetText2()) Then
-                                    Me.TSKhongKhaoSat(i).SetNumber3(az.ValueConverter.des(yGiaTri(Me.TSKhongKhaoSat(i).GetText2()), 0))
+                                    Me.TSKhongKhaoSat(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSKhongKhaoSat(i).GetText2()), 0))
                                 End If
                             End If
                         Next
@@ -604,7 +604,7 @@ Friend Class PriceCalculator
 
             Return True
         Catch ex As Exception
-            ErrorLogger.dit(ex, StringTable.gpu(2754), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(2754), "")
             Return False
         End Try
     End Function
@@ -621,7 +621,7 @@ Friend Class PriceCalculator
                 For i As Integer = 0 To Me.TSSanXuatCot.Length - 1
                     If Not Me.TSSanXuatCot(i) Is Nothing Then
                         Dim oTaiSan As ModelNode = Me.TSSanXuatCot(i)
-                        If oTaiSan.GetText6() = StringTable.gpu(2788) Then
+                        If oTaiSan.GetText6() = StringTable.GetString(2788) Then
                             If Not oTaiSan.GetChildren() Is Nothing Then
                                 If oTaiSan.GetChildren().Length > 0 Then
                                     ' VB evaluates And before Or. When bChiKhiRong is False every
@@ -655,7 +655,7 @@ Friend Class PriceCalculator
                 For i As Integer = 0 To Me.TSSuaChuaCot.Length - 1
                     If Not Me.TSSuaChuaCot(i) Is Nothing Then
                         Dim oTaiSan As ModelNode = Me.TSSuaChuaCot(i)
-                        If oTaiSan.GetText6() = StringTable.gpu(2794) Then
+                        If oTaiSan.GetText6() = StringTable.GetString(2794) Then
                             If Not oTaiSan.GetChildren() Is Nothing Then
                                 If oTaiSan.GetChildren().Length > 0 Then
                                     If bChiKhiRong And oTaiSan.GetNumber2() = 0 Or Not bChiKhiRong Then
@@ -690,7 +690,7 @@ Friend Class PriceCalculator
             If Not Me.TSSanXuatCot Is Nothing Then
                 For i As Integer = 0 To Me.TSSanXuatCot.Length - 1
                     If Not Me.TSSanXuatCot(i) Is Nothing Then
-                        sNhom = sNhom & StringTable.gpu(2800) & Me.TSSanXuatCot(i).BuildTreeText()
+                        sNhom = sNhom & StringTable.GetString(2800) & Me.TSSanXuatCot(i).BuildTreeText()
                     End If
                 Next
                 ' Substring(2) drops the first two characters of the joined text. If a group is
@@ -703,37 +703,37 @@ Friend Class PriceCalculator
             If Not Me.TSSuaChuaCot Is Nothing Then
                 For i As Integer = 0 To Me.TSSuaChuaCot.Length - 1
                     If Not Me.TSSuaChuaCot(i) Is Nothing Then
-                        sNhom = sNhom & StringTable.gpu(2808) & Me.TSSuaChuaCot(i).BuildTreeText()
+                        sNhom = sNhom & StringTable.GetString(2808) & Me.TSSuaChuaCot(i).BuildTreeText()
                     End If
                 Next
                 sNhom = sNhom.Substring(2)
             End If
             ' The four group sections are always joined in the same order, even when a group is
             ' empty, so section positions stay fixed.
-            sKetQua = sKetQua & StringTable.gpu(2816) & sNhom
+            sKetQua = sKetQua & StringTable.GetString(2816) & sNhom
             sNhom = ""
             If Not Me.TSAnCotBaoGia Is Nothing Then
                 For i As Integer = 0 To Me.TSAnCotBaoGia.Length - 1
                     If Not Me.TSAnCotBaoGia(i) Is Nothing Then
-                        sNhom = sNhom & StringTable.gpu(2824) & Me.TSAnCotBaoGia(i).BuildTreeText()
+                        sNhom = sNhom & StringTable.GetString(2824) & Me.TSAnCotBaoGia(i).BuildTreeText()
                     End If
                 Next
                 sNhom = sNhom.Substring(2)
             End If
-            sKetQua = sKetQua & StringTable.gpu(2832) & sNhom
+            sKetQua = sKetQua & StringTable.GetString(2832) & sNhom
             sNhom = ""
             If Not Me.TSKhongKhaoSat Is Nothing Then
                 For i As Integer = 0 To Me.TSKhongKhaoSat.Length - 1
                     If Not Me.TSKhongKhaoSat(i) Is Nothing Then
-                        sNhom = sNhom & StringTable.gpu(2840) & Me.TSKhongKhaoSat(i).BuildTreeText()
+                        sNhom = sNhom & StringTable.GetString(2840) & Me.TSKhongKhaoSat(i).BuildTreeText()
                     End If
                 Next
                 sNhom = sNhom.Substring(2)
             End If
-            sKetQua = sKetQua & StringTable.gpu(2848) & sNhom
+            sKetQua = sKetQua & StringTable.GetString(2848) & sNhom
             Return sKetQua
         Catch ex As Exception
-            ErrorLogger.dit(ex, StringTable.gpu(2856), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(2856), "")
             Return ""
         End Try
     End Function
@@ -754,7 +754,7 @@ Friend Class PriceCalculator
                         If Trim(oTaiSan.GetText2()) <> "" Then
                             ' Field order per line is Text1, Text2, Number1, Text7, Text6, Text8,
                             ' Text9. CStr formats Number1 with the current culture.
-                            sDong = oTaiSan.GetText1() & StringTable.gpu(2880) & oTaiSan.GetText2() & StringTable.gpu(2886) & CStr(oTaiSan.GetNumber1()) & StringTable.gpu(2892) & oTaiSan.GetText7() & StringTable.gpu(2898) & oTaiSan.GetText6() & StringTable.gpu(2904) & oTaiSan.GetText8() & StringTable.gpu(2910) & oTaiSan.GetText9()
+                            sDong = oTaiSan.GetText1() & StringTable.GetString(2880) & oTaiSan.GetText2() & StringTable.GetString(2886) & CStr(oTaiSan.GetNumber1()) & StringTable.GetString(2892) & oTaiSan.GetText7() & StringTable.GetString(2898) & oTaiSan.GetText6() & StringTable.GetString(2904) & oTaiSan.GetText8() & StringTable.GetString(2910) & oTaiSan.GetText9()
                             sKetQua = sKetQua & Separators.Separator & sDong
                         End If
                         oTaiSan = Nothing
@@ -768,7 +768,7 @@ Friend Class PriceCalculator
                     If Not Me.TSSuaChuaCot(i) Is Nothing Then
                         Dim oTaiSan As ModelNode = Me.TSSuaChuaCot(i)
                         If Trim(oTaiSan.GetText2()) <> "" Then
-                            sDong = oTaiSan.GetText1() & StringTable.gpu(2916) & oTaiSan.GetText2() & StringTable.gpu(2922) & CStr(oTaiSan.GetNumber1()) & StringTable.gpu(2928) & oTaiSan.GetText7() & StringTable.gpu(2934) & oTaiSan.GetText6() & StringTable.gpu(2940) & oTaiSan.GetText8() & StringTable.gpu(2946) & oTaiSan.GetText9()
+                            sDong = oTaiSan.GetText1() & StringTable.GetString(2916) & oTaiSan.GetText2() & StringTable.GetString(2922) & CStr(oTaiSan.GetNumber1()) & StringTable.GetString(2928) & oTaiSan.GetText7() & StringTable.GetString(2934) & oTaiSan.GetText6() & StringTable.GetString(2940) & oTaiSan.GetText8() & StringTable.GetString(2946) & oTaiSan.GetText9()
                             sKetQua = sKetQua & Separators.Separator & sDong
                         End If
                         oTaiSan = Nothing
@@ -782,7 +782,7 @@ Friend Class PriceCalculator
                     If Not Me.TSAnCotBaoGia(i) Is Nothing Then
                         Dim oTaiSan As ModelNode = Me.TSAnCotBaoGia(i)
                         If Trim(oTaiSan.GetText2()) <> "" Then
-                            sDong = oTaiSan.GetText1() & StringTable.gpu(2952) & oTaiSan.GetText2() & StringTable.gpu(2958) & CStr(oTaiSan.GetNumber1()) & StringTable.gpu(2964) & oTaiSan.GetText7() & StringTable.gpu(2970) & oTaiSan.GetText6() & StringTable.gpu(2976) & oTaiSan.GetText8() & StringTable.gpu(2982) & oTaiSan.GetText9()
+                            sDong = oTaiSan.GetText1() & StringTable.GetString(2952) & oTaiSan.GetText2() & StringTable.GetString(2958) & CStr(oTaiSan.GetNumber1()) & StringTable.GetString(2964) & oTaiSan.GetText7() & StringTable.GetString(2970) & oTaiSan.GetText6() & StringTable.GetString(2976) & oTaiSan.GetText8() & StringTable.GetString(2982) & oTaiSan.GetText9()
                             sKetQua = sKetQua & Separators.Separator & sDong
                         End If
                         oTaiSan = Nothing
@@ -796,7 +796,7 @@ Friend Class PriceCalculator
                     If Not Me.TSKhongKhaoSat(i) Is Nothing Then
                         Dim oTaiSan As ModelNode = Me.TSKhongKhaoSat(i)
                         If Trim(oTaiSan.GetText2()) <> "" Then
-                            sDong = oTaiSan.GetText1() & StringTable.gpu(2988) & oTaiSan.GetText2() & StringTable.gpu(2994) & CStr(oTaiSan.GetNumber1()) & StringTable.gpu(3000) & oTaiSan.GetText7() & StringTable.gpu(3006) & oTaiSan.GetText6() & StringTable.gpu(3012) & oTaiSan.GetText8() & StringTable.gpu(3018) & oTaiSan.GetText9()
+                            sDong = oTaiSan.GetText1() & StringTable.GetString(2988) & oTaiSan.GetText2() & StringTable.GetString(2994) & CStr(oTaiSan.GetNumber1()) & StringTable.GetString(3000) & oTaiSan.GetText7() & StringTable.GetString(3006) & oTaiSan.GetText6() & StringTable.GetString(3012) & oTaiSan.GetText8() & StringTable.GetString(3018) & oTaiSan.GetText9()
                             sKetQua = sKetQua & Separators.Separator & sDong
                         End If
                         oTaiSan = Nothing

@@ -11,7 +11,7 @@ Partial Friend Class PrintPreviewForm
     Private _isInitializing As Boolean = False
 
     Public Sub New()
-        InitializeInstance(Me)
+        Bootstrap.AppBootstrap.RegisterInstance(Me)
 
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
@@ -269,7 +269,7 @@ Partial Friend Class PrintPreviewForm
                 str = "1"
                 txt_StartPageNum.Text = str
             Else
-                str = CStr(az.ValueConverter.ToNumber(str, 1))
+                str = CStr(az.ValueConverter.ToDouble(str, 1))
             End If
 
             ' The page number is stored and the image reloaded only when the value changes. A

@@ -30,7 +30,7 @@ Partial Friend Class PageLayout
     Friend Copies As Integer
 
     Public Sub New()
-        RegisterInstance(Me)
+        Bootstrap.AppBootstrap.RegisterInstance(Me)
         ' Converts centimetres to hundredths of an inch, the unit System.Drawing.Printing uses.
         ' For example, the default left margin of 2 cm becomes 2 × 39.360268 ≈ 78.7 units.
         UnitScale = 39.360268F

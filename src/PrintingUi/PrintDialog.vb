@@ -57,7 +57,7 @@ Namespace PrintingUi
                     End If
                 End If
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, "Lỗi tại Setting_to_Control", "")
+                Logging.ErrorLogger.LogError(ex, "Lỗi tại Setting_to_Control", "")
             End Try
         End Sub
 #End Region
@@ -85,7 +85,7 @@ Namespace PrintingUi
                     cb_Printers.Items.AddRange(bo.AppState.ezs())
                 End If
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, "Lỗi tại Collate_CheckedChanged", "")
+                Logging.ErrorLogger.LogError(ex, "Lỗi tại Collate_CheckedChanged", "")
             End Try
         End Sub
 
@@ -99,7 +99,7 @@ Namespace PrintingUi
                 End If
                 _printerSettings.Collate = chk_Collate.Checked
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, "Lỗi tại Collate_CheckedChanged_1", "")
+                Logging.ErrorLogger.LogError(ex, "Lỗi tại Collate_CheckedChanged_1", "")
             End Try
         End Sub
 
@@ -107,7 +107,7 @@ Namespace PrintingUi
             Try
                 _printerSettings.Copies = Convert.ToInt16(nud_Copies.Value)
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, "Lỗi tại Copies_ValueChanged", "")
+                Logging.ErrorLogger.LogError(ex, "Lỗi tại Copies_ValueChanged", "")
             End Try
         End Sub
 
@@ -119,7 +119,7 @@ Namespace PrintingUi
                 ' The WMI lookup runs on the next timer tick, not inside this handler.
                 Timer_GetPrinterInfo.Enabled = True
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, "Lỗi tại :  NamePrinters_SelectedIndexChanged", "")
+                Logging.ErrorLogger.LogError(ex, "Lỗi tại :  NamePrinters_SelectedIndexChanged", "")
             End Try
         End Sub
 
@@ -146,16 +146,16 @@ Namespace PrintingUi
                 For Each printer As Object In printers
                     ' With no matching name the labels keep the previous printer's details.
                     If printer.Name = printerName Then
-                        lb_prStatus.Text = Zendaria.Zendaria.ZendariaPrint.prEnums.GetPrinterStatus(CByte(az.ValueConverter.dew(printer.PrinterStatus, 0)))
-                        lb_prType.Text = az.ValueConverter.der(printer.DriverName, "")
-                        lb_prWhere.Text = az.ValueConverter.der(printer.PortName, "")
-                        lb_prComment.Text = az.ValueConverter.der(printer.Comment, "")
+                        lb_prStatus.Text = Zendaria.Zendaria.ZendariaPrint.prEnums.GetPrinterStatus(CByte(az.ValueConverter.ToInteger(printer.PrinterStatus, 0)))
+                        lb_prType.Text = az.ValueConverter.ToText(printer.DriverName, "")
+                        lb_prWhere.Text = az.ValueConverter.ToText(printer.PortName, "")
+                        lb_prComment.Text = az.ValueConverter.ToText(printer.Comment, "")
                         Exit For
                     End If
                 Next
                 printers = Nothing
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, "Lỗi tại TimerGetStatus_Tick", "")
+                Logging.ErrorLogger.LogError(ex, "Lỗi tại TimerGetStatus_Tick", "")
             End Try
         End Sub
 #End Region

@@ -16,7 +16,7 @@ Friend Class ExtractionForm
             DC = New RARNET.Decompressor(Me.ArchivePath)
             DC.UnPackAll(Me.DestinationPath)
         Catch ex As Exception
-            ErrorLogger.Add(ex, "650FDC02114D4E8485364B8ADFFF8E20", "")
+            ErrorLogger.LogError(ex, "650FDC02114D4E8485364B8ADFFF8E20", "")
         End Try
     End Sub
     Private Sub DC_Unpack(ByVal total As Long, ByVal unpacked As Long, ByRef disposition As RARNET.Decompressor.RarDisposition) Handles DC.Unpacking
@@ -54,7 +54,7 @@ Friend Class ExtractionForm
             ' Deferred to the timer so the form appears before unpacking starts.
             TimerStartUp.Enabled = True
         Catch ex As Exception
-            ErrorLogger.Add(ex, "FEA14E73147848CC9E1A61FA5356AC9E", "")
+            ErrorLogger.LogError(ex, "FEA14E73147848CC9E1A61FA5356AC9E", "")
         End Try
     End Sub
 

@@ -31,13 +31,13 @@ Namespace Records
             Try
                 Dim bytes As Byte() = File.ReadAllBytes(filePath)
                 content = Encoding.Default.GetString(bytes)
-                startIndex = content.IndexOf(Resources2.StringTable.gpu(31176))
-                position = content.IndexOf(Resources2.StringTable.gpu(31190))
+                startIndex = content.IndexOf(Resources2.StringTable.GetString(31176))
+                position = content.IndexOf(Resources2.StringTable.GetString(31190))
                 lines = Nothing
                 count = 0
                 ' A marker at index 0, or one that is not found, gives no records.
                 If position > 0 Then
-                    position = position + Resources2.StringTable.gpu(31214).Length
+                    position = position + Resources2.StringTable.GetString(31214).Length
                     ' Steps back one record at a time until position is no more than 286
                     ' characters past startIndex. With startIndex 100 and position 1000, it stops
                     ' at 142.
@@ -75,13 +75,13 @@ Namespace Records
                         code = Trim(lines(i).Substring(0, 10))
                         description = az.ValueConverter.dfc(Trim(lines(i).Substring(10, 200)))
                         dateText = CStr(az.ValueConverter.dfc(Trim(lines(i).Substring(210, 5))))
-                        value1 = CStr(az.ValueConverter.des(Trim(lines(i).Substring(220, 15)), 0))
-                        value2 = CStr(az.ValueConverter.des(Trim(lines(i).Substring(231, 15)), 0))
-                        value3 = CStr(az.ValueConverter.des(Trim(lines(i).Substring(246, 15)), 0))
-                        value4 = CStr(az.ValueConverter.des(Trim(lines(i).Substring(261, 15)), 0))
+                        value1 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(220, 15)), 0))
+                        value2 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(231, 15)), 0))
+                        value3 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(246, 15)), 0))
+                        value4 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(261, 15)), 0))
                         quantity = CStr(1)
-                        value5 = CStr(az.ValueConverter.des(Trim(lines(i).Substring(276, 5)), 0))
-                        value6 = CStr(az.ValueConverter.des(Trim(lines(i).Substring(281, 5)), 0))
+                        value5 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(276, 5)), 0))
+                        value6 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(281, 5)), 0))
 
                         ' Each row has 16 fields, and every field ends with a separator. Fields 4
                         ' to 8 are empty, field 11 is always 0, and the quantity is always 1.
@@ -106,14 +106,14 @@ Namespace Records
                         If i = 0 Then
                             output = row
                         Else
-                            output = output & Reporting.Separators.cxz & row
+                            output = output & Reporting.Separators.RecordSeparator & row
                         End If
                     End If
                 Next
 
-                result = Security.BlobCodec.dcd(Encoding.UTF8.GetBytes(output), Resources2.StringTable.gpu(31238))
+                result = Security.BlobCodec.Encode(Encoding.UTF8.GetBytes(output), Resources2.StringTable.GetString(31238))
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(31278), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(31278), "")
                 result = Nothing
             End Try
             Return result

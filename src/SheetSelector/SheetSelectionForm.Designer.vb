@@ -36,48 +36,48 @@ Partial Class SheetSelectionForm
         Me.GroupBox1.Controls.Add(Me.Label1)
         Me.GroupBox1.Controls.Add(Me.cb_TenSheet)
         Me.GroupBox1.Location = New System.Drawing.Point(12, 12)
-        Me.GroupBox1.Name = Resources2.StringTable.gpu(29312)
+        Me.GroupBox1.Name = Resources2.StringTable.GetString(29312)
         Me.GroupBox1.Size = New System.Drawing.Size(326, 59)
         Me.GroupBox1.TabIndex = 7
         Me.GroupBox1.TabStop = False
-        Me.GroupBox1.Text = Resources2.StringTable.gpu(29334)
+        Me.GroupBox1.Text = Resources2.StringTable.GetString(29334)
         '
         'Label1
         '
         Me.Label1.AutoSize = True
         Me.Label1.Location = New System.Drawing.Point(13, 23)
-        Me.Label1.Name = Resources2.StringTable.gpu(29360)
+        Me.Label1.Name = Resources2.StringTable.GetString(29360)
         Me.Label1.Size = New System.Drawing.Size(38, 13)
         Me.Label1.TabIndex = 1
-        Me.Label1.Text = Resources2.StringTable.gpu(29376)
+        Me.Label1.Text = Resources2.StringTable.GetString(29376)
         '
         'cb_TenSheet
         '
         Me.cb_TenSheet.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cb_TenSheet.Font = New Global.System.Drawing.Font(Resources2.StringTable.gpu(29392), 9.0!, Global.System.Drawing.FontStyle.Bold, Global.System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cb_TenSheet.Font = New Global.System.Drawing.Font(Resources2.StringTable.GetString(29392), 9.0!, Global.System.Drawing.FontStyle.Bold, Global.System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.cb_TenSheet.FormattingEnabled = True
         Me.cb_TenSheet.Location = New System.Drawing.Point(57, 19)
-        Me.cb_TenSheet.Name = Resources2.StringTable.gpu(29408)
+        Me.cb_TenSheet.Name = Resources2.StringTable.GetString(29408)
         Me.cb_TenSheet.Size = New System.Drawing.Size(245, 22)
         Me.cb_TenSheet.TabIndex = 2
         '
         'cmd_OK
         '
         Me.cmd_OK.Location = New System.Drawing.Point(175, 86)
-        Me.cmd_OK.Name = Resources2.StringTable.gpu(29434)
+        Me.cmd_OK.Name = Resources2.StringTable.GetString(29434)
         Me.cmd_OK.Size = New System.Drawing.Size(88, 23)
         Me.cmd_OK.TabIndex = 15
-        Me.cmd_OK.Text = Resources2.StringTable.gpu(29450)
+        Me.cmd_OK.Text = Resources2.StringTable.GetString(29450)
         Me.cmd_OK.UseVisualStyleBackColor = True
         '
         'cmd_Cancel
         '
         Me.cmd_Cancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.cmd_Cancel.Location = New System.Drawing.Point(269, 86)
-        Me.cmd_Cancel.Name = Resources2.StringTable.gpu(29466)
+        Me.cmd_Cancel.Name = Resources2.StringTable.GetString(29466)
         Me.cmd_Cancel.Size = New System.Drawing.Size(75, 23)
         Me.cmd_Cancel.TabIndex = 14
-        Me.cmd_Cancel.Text = Resources2.StringTable.gpu(29490)
+        Me.cmd_Cancel.Text = Resources2.StringTable.GetString(29490)
         Me.cmd_Cancel.UseVisualStyleBackColor = True
         '
         'SheetSelectionForm
@@ -93,11 +93,11 @@ Partial Class SheetSelectionForm
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = Resources2.StringTable.gpu(29506)
+        Me.Name = Resources2.StringTable.GetString(29506)
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
-        Me.Text = Resources2.StringTable.gpu(29548)
+        Me.Text = Resources2.StringTable.GetString(29548)
         Me.GroupBox1.ResumeLayout(False)
         Me.GroupBox1.PerformLayout()
         Me.ResumeLayout(False)

@@ -25,7 +25,7 @@ Friend Class SheetSelectionForm
         Call setsheetTinh()
     End Sub
 
-    Private _ChoPhep_Sheet_TinhTD As String = Resources2.StringTable.gpu(29306)
+    Private _ChoPhep_Sheet_TinhTD As String = Resources2.StringTable.GetString(29306)
 
     Public Function GetSheetFilter() As String
         Return _ChoPhep_Sheet_TinhTD
@@ -80,7 +80,7 @@ Friend Class SheetSelectionForm
                     ' A sheet counts as permitted when the filter contains its name wrapped in the
                     ' two delimiter strings; later matches overwrite i, so the last permitted
                     ' sheet wins.
-                    If _ChoPhep_Sheet_TinhTD.Contains(Resources2.StringTable.gpu(29572) & .Sheets(j).Name & Resources2.StringTable.gpu(29578)) Then i = j
+                    If _ChoPhep_Sheet_TinhTD.Contains(Resources2.StringTable.GetString(29572) & .Sheets(j).Name & Resources2.StringTable.GetString(29578)) Then i = j
                 Next
 
             End With
@@ -89,7 +89,7 @@ Friend Class SheetSelectionForm
             ' If no sheet matched, i stays -1 and the combo is left with no selection.
             cb_TenSheet.SelectedIndex = i
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(29584), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(29584), "")
         End Try
 
     End Sub

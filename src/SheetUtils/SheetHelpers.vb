@@ -28,7 +28,7 @@ Namespace SheetUtils
                 startRow = 0
                 For col = 0 To lastCol
                     For row = startRow To lastRow
-                        flag = Not (az.ValueConverter.der(sheet.Cells(row, col).Value, "") = "")
+                        flag = Not (az.ValueConverter.ToText(sheet.Cells(row, col).Value, "") = "")
                         ' Keeps the lowest row with data in this column. Only rows from the
                         ' previous column's result downward are scanned, so the result never
                         ' decreases from one column to the next.
@@ -43,7 +43,7 @@ Namespace SheetUtils
                 sheet = Nothing
                 result = foundRow
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(30582), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(30582), "")
                 result = -1
             End Try
             Return result
@@ -71,7 +71,7 @@ Namespace SheetUtils
                 startCol = 0
                 For row = 0 To lastRow
                     For col = startCol To lastCol
-                        flag = Not (az.ValueConverter.der(sheet.Cells(row, col).Value, "") = "")
+                        flag = Not (az.ValueConverter.ToText(sheet.Cells(row, col).Value, "") = "")
                         If flag Then foundCol = col
                     Next
                     startCol = foundCol
@@ -81,7 +81,7 @@ Namespace SheetUtils
                 sheet = Nothing
                 result = foundCol
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(30666), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(30666), "")
                 result = -1
             End Try
             Return result
@@ -110,24 +110,24 @@ Namespace SheetUtils
                 Catch ex As Exception
                 End Try
                 parts = New String(10) {}
-                parts(0) = Resources2.StringTable.gpu(30756)
+                parts(0) = Resources2.StringTable.GetString(30756)
                 parts(1) = sheetName
-                parts(2) = Resources2.StringTable.gpu(30764)
+                parts(2) = Resources2.StringTable.GetString(30764)
                 ' Each bound is shifted by one to give the one-based numbers written into the
                 ' reference text. For example, firstRow 0 becomes 1.
                 parts(3) = CStr(firstRow + 1)
-                parts(4) = Resources2.StringTable.gpu(30774)
+                parts(4) = Resources2.StringTable.GetString(30774)
                 parts(5) = CStr(firstCol + 1)
-                parts(6) = Resources2.StringTable.gpu(30780)
+                parts(6) = Resources2.StringTable.GetString(30780)
                 parts(7) = CStr(lastRow + 1)
-                parts(8) = Resources2.StringTable.gpu(30788)
+                parts(8) = Resources2.StringTable.GetString(30788)
                 parts(9) = CStr(lastCol + 1)
                 parts(10) = ""
                 formula = String.Concat(parts)
                 book.Names.Add(name, formula, ReferenceStyle.A1)
                 result = True
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(30794), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(30794), "")
                 result = False
             End Try
             Return result
@@ -160,17 +160,17 @@ Namespace SheetUtils
             flag = formatCode = ""
             If flag Then Return 2
             code = formatCode.ToLower()
-            Dim firstList As String = Resources2.StringTable.gpu(30834)
-            Dim secondList As String = Resources2.StringTable.gpu(30860)
+            Dim firstList As String = Resources2.StringTable.GetString(30834)
+            Dim secondList As String = Resources2.StringTable.GetString(30860)
             ' Wrapping the code in delimiters matches whole list entries, not fragments of longer
             ' codes. Exact list matches are checked before the prefix tests below.
-            flag = firstList.ToLower().Contains(Resources2.StringTable.gpu(30866) & code & Resources2.StringTable.gpu(30872))
+            flag = firstList.ToLower().Contains(Resources2.StringTable.GetString(30866) & code & Resources2.StringTable.GetString(30872))
             If flag Then Return 0
-            flag = secondList.ToLower().Contains(Resources2.StringTable.gpu(30878) & code & Resources2.StringTable.gpu(30884))
+            flag = secondList.ToLower().Contains(Resources2.StringTable.GetString(30878) & code & Resources2.StringTable.GetString(30884))
             If flag Then Return 1
-            flag = code.StartsWith(Resources2.StringTable.gpu(30890))
+            flag = code.StartsWith(Resources2.StringTable.GetString(30890))
             If flag Then Return 0
-            flag = code.StartsWith(Resources2.StringTable.gpu(30900))
+            flag = code.StartsWith(Resources2.StringTable.GetString(30900))
             If flag Then Return 1
             Return 2
         End Function
@@ -185,7 +185,7 @@ Namespace SheetUtils
             Try
                 Dim flag As Boolean = cell Is Nothing
                 If flag Then Return 2
-                flag = az.ValueConverter.der(cell.Value, "") = ""
+                flag = az.ValueConverter.ToText(cell.Value, "") = ""
                 If flag Then Return 2
                 flag = cell.Font Is Nothing
                 If flag Then Return 2
@@ -193,9 +193,9 @@ Namespace SheetUtils
                 flag = fontName = ""
                 If flag Then Return 2
                 fontName = fontName.ToLower()
-                flag = fontName.StartsWith(Resources2.StringTable.gpu(30910))
+                flag = fontName.StartsWith(Resources2.StringTable.GetString(30910))
                 If flag Then Return 0
-                flag = fontName.StartsWith(Resources2.StringTable.gpu(30920))
+                flag = fontName.StartsWith(Resources2.StringTable.GetString(30920))
                 If flag Then Return 1
                 result = 2
             Catch ex As Exception
@@ -211,16 +211,16 @@ Namespace SheetUtils
             If flag Then Return ""
             ' This special display text is checked before the value, so it wins even when the cell
             ' holds a value.
-            flag = cell.Text = Resources2.StringTable.gpu(30930)
-            If flag Then Return Resources2.StringTable.gpu(30946)
+            flag = cell.Text = Resources2.StringTable.GetString(30930)
+            If flag Then Return Resources2.StringTable.GetString(30946)
             flag = cell.Value Is Nothing
             If flag Then Return ""
-            text = az.ValueConverter.der(cell.Value, "")
+            text = az.ValueConverter.ToText(cell.Value, "")
             flag = Trim(text) = ""
             ' Whitespace-only values come back as "", not as the raw spaces.
             If flag Then Return ""
             Dim kind As Integer = GetFormatKind(cell)
-            result = az.ValueConverter.dfa(text, CByte(kind))
+            result = az.ValueConverter.ConvertText(text, CByte(kind))
             Return result
         End Function
 
@@ -230,11 +230,11 @@ Namespace SheetUtils
             If flag Then Return defaultValue
             ' This special text yields 0, not defaultValue. Only a missing value or a Nothing cell
             ' returns defaultValue.
-            flag = cell.Text = Resources2.StringTable.gpu(30962)
+            flag = cell.Text = Resources2.StringTable.GetString(30962)
             If flag Then Return 0
             flag = cell.Value Is Nothing
             If flag Then Return defaultValue
-            Return az.ValueConverter.des(cell.Value, 0)
+            Return az.ValueConverter.ToDouble(cell.Value, 0)
         End Function
 
         ''' <summary>
@@ -257,18 +257,18 @@ Namespace SheetUtils
                 ' the tallies.
                 For i = 1 To 10
                     diagonalCell = worksheet.Cells(i, i)
-                    testA = Not (az.ValueConverter.der(diagonalCell.Value, "") = "")
+                    testA = Not (az.ValueConverter.ToText(diagonalCell.Value, "") = "")
                     If testA Then
                         fontName = diagonalCell.Font.Name
                         testA = Not (fontName = "")
                         If testA Then
                             fontName = fontName.ToLower()
                             found = True
-                            testA = fontName.StartsWith(Resources2.StringTable.gpu(30978))
+                            testA = fontName.StartsWith(Resources2.StringTable.GetString(30978))
                             If testA Then
                                 countA += 1
                             Else
-                                testA = fontName.StartsWith(Resources2.StringTable.gpu(30988))
+                                testA = fontName.StartsWith(Resources2.StringTable.GetString(30988))
                                 If testA Then
                                     countB += 1
                                 Else
@@ -283,18 +283,18 @@ Namespace SheetUtils
                 If testA Then
                     For j = 1 To 10
                         Dim upperCell As IRange = worksheet.Cells(j, 2 * j)
-                        testB = Not (az.ValueConverter.der(upperCell.Value, "") = "")
+                        testB = Not (az.ValueConverter.ToText(upperCell.Value, "") = "")
                         If testB Then
                             fontName = upperCell.Font.Name
                             testB = Not (fontName = "")
                             If testB Then
                                 fontName = fontName.ToLower()
                                 found = True
-                                testB = fontName.StartsWith(Resources2.StringTable.gpu(30998))
+                                testB = fontName.StartsWith(Resources2.StringTable.GetString(30998))
                                 If testB Then
                                     countA += 1
                                 Else
-                                    testB = fontName.StartsWith(Resources2.StringTable.gpu(31008))
+                                    testB = fontName.StartsWith(Resources2.StringTable.GetString(31008))
                                     If testB Then
                                         countB += 1
                                     Else
@@ -310,18 +310,18 @@ Namespace SheetUtils
                 If testB Then
                     For k = 1 To 10
                         lowerCell = worksheet.Cells(2 * k, k)
-                        testA = Not (az.ValueConverter.der(lowerCell.Value, "") = "")
+                        testA = Not (az.ValueConverter.ToText(lowerCell.Value, "") = "")
                         If testA Then
                             fontName = lowerCell.Font.Name
                             testB = Not (fontName = "")
                             If testB Then
                                 fontName = fontName.ToLower()
                                 found = True
-                                testB = fontName.StartsWith(Resources2.StringTable.gpu(31018))
+                                testB = fontName.StartsWith(Resources2.StringTable.GetString(31018))
                                 If testB Then
                                     countA += 1
                                 Else
-                                    testB = fontName.StartsWith(Resources2.StringTable.gpu(31028))
+                                    testB = fontName.StartsWith(Resources2.StringTable.GetString(31028))
                                     If testB Then
                                         countB += 1
                                     Else

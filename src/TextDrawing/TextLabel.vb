@@ -81,7 +81,7 @@ Namespace TextDrawing
             Catch ex As Exception
                 ' Any failure, including a CDbl that cannot convert, is logged and reported as
                 ' False rather than thrown.
-                Logging.ErrorLogger.WriteLog(ex, Resources2.StringTable.GetString(1222), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(1222), "")
                 Return False
             End Try
         End Function

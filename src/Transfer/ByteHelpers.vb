@@ -15,7 +15,7 @@ Namespace Transfer
                 End With
 
             Catch ex As System.Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(31832), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(31832), "")
 
                 ' Every failure returns Nothing, so callers must check before use.
                 Return Nothing

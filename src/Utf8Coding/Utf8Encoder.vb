@@ -7,7 +7,7 @@ Namespace Utf8Coding
             Dim value As String = ""
             ' The file path is not read. The result is an empty UTF-8 string encoded with its own
             ' key.
-            result = Security.BlobCodec.dcd(Encoding.UTF8.GetBytes(value), Resources2.StringTable.gpu(31322))
+            result = Security.BlobCodec.Encode(Encoding.UTF8.GetBytes(value), Resources2.StringTable.GetString(31322))
             Return result
         End Function
     End Module

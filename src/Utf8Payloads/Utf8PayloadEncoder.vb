@@ -7,7 +7,7 @@ Namespace Utf8Payloads
             Dim value As String = ""
             ' The file path is not read. The result is an empty UTF-8 string encoded with its own
             ' key.
-            result = Security.BlobCodec.dcd(Encoding.UTF8.GetBytes(value), Resources2.StringTable.gpu(31362))
+            result = Security.BlobCodec.Encode(Encoding.UTF8.GetBytes(value), Resources2.StringTable.GetString(31362))
             Return result
         End Function
     End Module

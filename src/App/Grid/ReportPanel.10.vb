@@ -3,7 +3,6 @@ Imports Grid
 Imports Logging
 Imports Reporting
 Imports Resources2
-Imports Utilities
 
 Namespace App.Grid
 Partial Friend Class ReportPanel
@@ -33,21 +32,21 @@ Partial Friend Class ReportPanel
             Dim tam As Double = 0.0
 
             For i = 0 To rows.Length - 1
-                cellText = ValueConverter.ToStr(rows(i)(CurrentColumn), "")
+                cellText = ValueConverter.ToText(rows(i)(CurrentColumn), "")
                 ' The raw column text goes through a TableCell and its Value is read back. What
                 ' gets summed is whatever that cell yields from the text. Text that does not
                 ' convert to a number counts as 0.
                 cell.SetText(1, 1, cellText)
 
-                cellText = ValueConverter.ToStr(cell.Value, "")
+                cellText = ValueConverter.ToText(cell.Value, "")
 
-                tam += ValueConverter.ToDbl(cellText, 0)
+                tam += ValueConverter.ToDouble(cellText, 0)
             Next
 
             Return tam
 
         Catch ex As Exception
-            ErrorLogger.Log(ex, StringTable.GetString(88090), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(88090), "")
             Return 0
         End Try
     End Function
@@ -96,9 +95,9 @@ Partial Friend Class ReportPanel
 
             For i As Integer = 0 To rs.Length - 1
                 r = rs(i)
-                cellText = ValueConverter.ToStr(r(StringTable.GetString(88320)), "")
+                cellText = ValueConverter.ToText(r(StringTable.GetString(88320)), "")
                 rk.SetText(1, 1, cellText)
-                itemStr = ValueConverter.ToStr(rk.Value, "").Trim.ToUpper
+                itemStr = ValueConverter.ToText(rk.Value, "").Trim.ToUpper
 
                 ' FillRowValues runs on the row in both branches before any mark is written. The
                 ' branches differ only in what goes into the flag column.
@@ -124,70 +123,70 @@ Partial Friend Class ReportPanel
                             r(StringTable.GetString(88430)) = StringTable.GetString(88444)
                         Else
                             xitemStr = parts(3)
-                            refValue1 = ValueConverter.ToDbl(parts(4), 0)
-                            refValue2 = ValueConverter.ToDbl(parts(5), 0)
-                            refValue3 = ValueConverter.ToDbl(parts(6), 0)
-                            refValue4 = ValueConverter.ToDbl(parts(7), 0)
+                            refValue1 = ValueConverter.ToDouble(parts(4), 0)
+                            refValue2 = ValueConverter.ToDouble(parts(5), 0)
+                            refValue3 = ValueConverter.ToDouble(parts(6), 0)
+                            refValue4 = ValueConverter.ToDouble(parts(7), 0)
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88464)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88464)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88476))
-                            factor1 = ValueConverter.ToDbl(parts(0), 1)
+                            factor1 = ValueConverter.ToDouble(parts(0), 1)
                             ' An empty or unparsable factor already defaults to 1 here, and zero
                             ' is also forced to 1. So a factor is never 0 below, and dividing by
                             ' it cannot fail.
                             If factor1 = 0 Then factor1 = 1
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88484)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88484)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88496))
-                            factor2 = ValueConverter.ToDbl(parts(0), 1)
+                            factor2 = ValueConverter.ToDouble(parts(0), 1)
                             If factor2 = 0 Then factor2 = 1
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88504)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88504)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88514))
-                            factor3 = ValueConverter.ToDbl(parts(0), 1)
+                            factor3 = ValueConverter.ToDouble(parts(0), 1)
                             If factor3 = 0 Then factor3 = 1
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88522)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88522)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88538))
                             curItemStr = parts(0)
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88546)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88546)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88558))
                             ' Current values are divided by their factor so they can be compared
                             ' with the catalogue values, which are taken as per-factor amounts.
                             ' For example, a current 10 with factor1 = 2 gives 5, which matches a
                             ' reference of 5 and is written back as 10.
-                            curValue1 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDbl(parts(0), 0) / factor1))
+                            curValue1 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor1))
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88566)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88566)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88580))
                             ' This value is scaled by factor1, the same factor as the previous
                             ' one, not by factor2.
-                            curValue2 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDbl(parts(0), 0) / factor1))
+                            curValue2 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor1))
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88588)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88588)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88600))
-                            curValue3 = CDbl(IIf(factor2 = 0, 0, ValueConverter.ToDbl(parts(0), 0) / factor2))
+                            curValue3 = CDbl(IIf(factor2 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor2))
 
-                            cellText = ValueConverter.ToStr(r(StringTable.GetString(88608)), "")
+                            cellText = ValueConverter.ToText(r(StringTable.GetString(88608)), "")
                             rk.SetText(1, 1, cellText)
-                            cellText = ValueConverter.ToStr(rk.Value, "")
+                            cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88618))
-                            curValue4 = CDbl(IIf(factor3 = 0, 0, ValueConverter.ToDbl(parts(0), 0) / factor3))
+                            curValue4 = CDbl(IIf(factor3 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor3))
 
                             r(StringTable.GetString(88626)) = StringTable.GetString(88640)
 
@@ -242,7 +241,7 @@ Partial Friend Class ReportPanel
             My.Forms.MainForm.ProgressBar1.Visible = False
 
         Catch ex As Exception
-            ErrorLogger.Log(ex, StringTable.GetString(88956), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(88956), "")
         End Try
     End Sub
 
@@ -253,7 +252,7 @@ Partial Friend Class ReportPanel
         Dim totRevNum As Double
 
         Dim itemStr As String
-        itemStr = ValueConverter.ToStr(row(StringTable.GetString(88988)), "").Trim
+        itemStr = ValueConverter.ToText(row(StringTable.GetString(88988)), "").Trim
 
         If itemStr = StringTable.GetString(89000) Then Return
         If itemStr = StringTable.GetString(89008) Then Return
@@ -274,7 +273,7 @@ Partial Friend Class ReportPanel
         Dim rvStr As String
 
         For i = 0 To tourRows.Length - 1
-            rvStr = Trim(ValueConverter.ToStr(tourRows(i)(StringTable.GetString(89140)), ""))
+            rvStr = Trim(ValueConverter.ToText(tourRows(i)(StringTable.GetString(89140)), ""))
             If rvStr <> "" Then
                 ' The first row with a non-empty value sets the item index, minus 1. If no row has
                 ' one, the fallback below uses the last row's value without subtracting 1.
@@ -290,9 +289,9 @@ Partial Friend Class ReportPanel
         totRevNum = SumRowValues(groupIdx, tourIdx)
 
         Dim rvRg As New TableCell(-1, -1, 0, 0)
-        rvStr = ValueConverter.ToStr(row(RangeStart), "")
+        rvStr = ValueConverter.ToText(row(RangeStart), "")
         rvRg.SetText(1, 1, rvStr)
-        rvNum = ValueConverter.ToDbl(rvRg.Value, 0)
+        rvNum = ValueConverter.ToDouble(rvRg.Value, 0)
         ' A group total of 0 skips the check. SumRowValues also returns 0 on an error or when no
         ' rows are found, so those cases never mark a difference. Otherwise any gap of 0.0001 or
         ' more is flagged.
@@ -326,7 +325,7 @@ Partial Friend Class ReportPanel
             Next
 
         Catch ex As Exception
-            ErrorLogger.Log(ex, StringTable.GetString(89350), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(89350), "")
         End Try
 
     End Sub
@@ -359,13 +358,13 @@ Partial Friend Class ReportPanel
 
             For i = 0 To rs.Length - 1
                 curRow = rs(i)
-                botRev = ValueConverter.ToStr(curRow(StringTable.GetString(89558)), "")
+                botRev = ValueConverter.ToText(curRow(StringTable.GetString(89558)), "")
 
                 botRevRg.SetText(1, 1, botRev)
-                mCenBut = Trim(ValueConverter.ToStr(botRevRg.Value, "")).ToUpper
+                mCenBut = Trim(ValueConverter.ToText(botRevRg.Value, "")).ToUpper
 
                 If mCenBut <> "" Then
-                    botCmt = ValueConverter.ToStr(curRow(StringTable.GetString(89570)), "")
+                    botCmt = ValueConverter.ToText(curRow(StringTable.GetString(89570)), "")
                 Else
                     curRow(StringTable.GetString(89584)) = botCmt
                 End If
@@ -376,7 +375,7 @@ Partial Friend Class ReportPanel
 
             My.Forms.MainForm.ProgressBar1.Visible = False
         Catch ex As Exception
-            ErrorLogger.Log(ex, StringTable.GetString(89598), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(89598), "")
         End Try
 
     End Sub

@@ -197,7 +197,7 @@ Namespace App.Grid
                     fwa(False)
                 End If
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(90796), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(90796), "")
             End Try
         End Sub
 
@@ -208,43 +208,43 @@ Namespace App.Grid
             ' Text columns ignore the match mode and use the whole search text. Other columns
             ' split it into words.
             If isText Then
-                query = Resources2.StringTable.gpu(90832) & columnName & Resources2.StringTable.gpu(90838) & searchText & Resources2.StringTable.gpu(90848)
+                query = Resources2.StringTable.GetString(90832) & columnName & Resources2.StringTable.GetString(90838) & searchText & Resources2.StringTable.GetString(90848)
             Else
-                words = Split(searchText, Resources2.StringTable.gpu(90854))
+                words = Split(searchText, Resources2.StringTable.GetString(90854))
                 Select Case matchMode
                     Case mEnums.FindMatchEnum.Begin
-                        query = Resources2.StringTable.gpu(90860) & columnName & Resources2.StringTable.gpu(90866) & searchText & Resources2.StringTable.gpu(90878)
+                        query = Resources2.StringTable.GetString(90860) & columnName & Resources2.StringTable.GetString(90866) & searchText & Resources2.StringTable.GetString(90878)
                     Case mEnums.FindMatchEnum.AnyMatch
                         ' The first word is always used, even when it is empty. Later empty words,
                         ' from repeated separators, are skipped.
-                        query = Resources2.StringTable.gpu(90886) & columnName & Resources2.StringTable.gpu(90892) & words(0) & Resources2.StringTable.gpu(90910)
+                        query = Resources2.StringTable.GetString(90886) & columnName & Resources2.StringTable.GetString(90892) & words(0) & Resources2.StringTable.GetString(90910)
                         If words.Length > 1 Then
                             For i As Integer = 1 To words.Length - 1
                                 If words(i) <> "" Then
-                                    query = query & Resources2.StringTable.gpu(90920) & columnName & Resources2.StringTable.gpu(90932) & words(i) & Resources2.StringTable.gpu(90952)
+                                    query = query & Resources2.StringTable.GetString(90920) & columnName & Resources2.StringTable.GetString(90932) & words(i) & Resources2.StringTable.GetString(90952)
                                 End If
                             Next
                         End If
                     Case mEnums.FindMatchEnum.AllMatch
-                        query = Resources2.StringTable.gpu(90962) & columnName & Resources2.StringTable.gpu(90968) & words(0) & Resources2.StringTable.gpu(90988)
+                        query = Resources2.StringTable.GetString(90962) & columnName & Resources2.StringTable.GetString(90968) & words(0) & Resources2.StringTable.GetString(90988)
                         If words.Length > 1 Then
                             For i As Integer = 1 To words.Length - 1
                                 If words(i) <> "" Then
-                                    query = query & Resources2.StringTable.gpu(90998) & columnName & Resources2.StringTable.gpu(91010) & words(i) & Resources2.StringTable.gpu(91030)
+                                    query = query & Resources2.StringTable.GetString(90998) & columnName & Resources2.StringTable.GetString(91010) & words(i) & Resources2.StringTable.GetString(91030)
                                 End If
                             Next
                         End If
                     Case mEnums.FindMatchEnum.BeginFirstWord
-                        query = Resources2.StringTable.gpu(91040) & columnName & Resources2.StringTable.gpu(91046) & words(0) & Resources2.StringTable.gpu(91066)
+                        query = Resources2.StringTable.GetString(91040) & columnName & Resources2.StringTable.GetString(91046) & words(0) & Resources2.StringTable.GetString(91066)
                         If words.Length > 1 Then
                             For i As Integer = 1 To words.Length - 1
                                 If words(i) <> "" Then
-                                    query = query & Resources2.StringTable.gpu(91074) & columnName & Resources2.StringTable.gpu(91086) & words(i) & Resources2.StringTable.gpu(91106)
+                                    query = query & Resources2.StringTable.GetString(91074) & columnName & Resources2.StringTable.GetString(91086) & words(i) & Resources2.StringTable.GetString(91106)
                                 End If
                             Next
                         End If
                     Case Else
-                        query = Resources2.StringTable.gpu(91116) & columnName & Resources2.StringTable.gpu(91122) & searchText & Resources2.StringTable.gpu(91134)
+                        query = Resources2.StringTable.GetString(91116) & columnName & Resources2.StringTable.GetString(91122) & searchText & Resources2.StringTable.GetString(91134)
                 End Select
             End If
             Return query
@@ -281,24 +281,24 @@ Retry:
                 isText = False
                 Select Case column
                     Case Reporting.Separators.cwf
-                        columnName = Resources2.StringTable.gpu(91142)
+                        columnName = Resources2.StringTable.GetString(91142)
                     Case Reporting.Separators.cwg
-                        columnName = Resources2.StringTable.gpu(91156)
+                        columnName = Resources2.StringTable.GetString(91156)
                         isText = True
                     Case Reporting.Separators.cwh
-                        columnName = Resources2.StringTable.gpu(91166)
+                        columnName = Resources2.StringTable.GetString(91166)
                     Case Reporting.Separators.cwi
-                        columnName = Resources2.StringTable.gpu(91178)
+                        columnName = Resources2.StringTable.GetString(91178)
                     Case Reporting.Separators.cwj
-                        columnName = Resources2.StringTable.gpu(91192)
+                        columnName = Resources2.StringTable.GetString(91192)
                     Case Reporting.Separators.cws
-                        columnName = Resources2.StringTable.gpu(91208)
+                        columnName = Resources2.StringTable.GetString(91208)
                     Case Reporting.Separators.cwt
-                        columnName = Resources2.StringTable.gpu(91220)
+                        columnName = Resources2.StringTable.GetString(91220)
                     Case Reporting.Separators.cwu
-                        columnName = Resources2.StringTable.gpu(91234)
+                        columnName = Resources2.StringTable.GetString(91234)
                     Case Reporting.Separators.cwv
-                        columnName = Resources2.StringTable.gpu(91246)
+                        columnName = Resources2.StringTable.GetString(91246)
                 End Select
                 If columnName = "" Then Return -1
 
@@ -308,15 +308,15 @@ Retry:
                 ' A negative start row adds no bound, so the whole table is searched.
                 If startRow >= 0 Then
                     If direction = mEnums.VDirectionEnum.Up Then
-                        query = query & Resources2.StringTable.gpu(91256) & CStr(startRow) & Resources2.StringTable.gpu(91286)
+                        query = query & Resources2.StringTable.GetString(91256) & CStr(startRow) & Resources2.StringTable.GetString(91286)
                     Else
-                        query = query & Resources2.StringTable.gpu(91292) & CStr(startRow) & Resources2.StringTable.gpu(91322)
+                        query = query & Resources2.StringTable.GetString(91292) & CStr(startRow) & Resources2.StringTable.GetString(91322)
                     End If
                 End If
 
                 ' The second argument to DataTable.Select is the sort order. The choice between
                 ' the first and last row below relies on it.
-                rows = _dataTable.Select(query, Resources2.StringTable.gpu(91328))
+                rows = _dataTable.Select(query, Resources2.StringTable.GetString(91328))
 
                 ' Only when searching in both directions from a start row above 0 does an empty
                 ' result wrap around. The search reruns from row 0 going down. The retry has
@@ -344,11 +344,11 @@ Retry:
                 ' Going up, the last match in the sorted result is the one nearest above the start
                 ' row. Every other direction takes the first match.
                 If direction = mEnums.VDirectionEnum.Up Then
-                    Return az.ValueConverter.dew(rows(rows.Length - 1)(Resources2.StringTable.gpu(91348)), 0)
+                    Return az.ValueConverter.ToInteger(rows(rows.Length - 1)(Resources2.StringTable.GetString(91348)), 0)
                 End If
-                Return az.ValueConverter.dew(rows(0)(Resources2.StringTable.gpu(91368)), 0)
+                Return az.ValueConverter.ToInteger(rows(0)(Resources2.StringTable.GetString(91368)), 0)
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(91388), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(91388), "")
                 Return -1
             End Try
         End Function

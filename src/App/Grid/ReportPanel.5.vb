@@ -1,4 +1,4 @@
-Imports Converters
+Imports az
 Imports Dialogs
 Imports Grid
 Imports Logging
@@ -101,7 +101,7 @@ Partial Friend Class ReportPanel
 
     Public Function AddRecord() As Integer
         Dim newId As Integer = GetLastId() + 1
-        Dim values() As Object = Separators.BuildRow("", "", "", "", "", "", "", "", "", "",
+        Dim values() As Object = Separators.CreateRow("", "", "", "", "", "", "", "", "", "",
                                                      "", "", "", "", "", "", "", "", "", "",
                                                      "", 1, 1, 1, newId, 0,
                                                      "", "", "", "", "", "", "", "", "", "", "")
@@ -135,7 +135,7 @@ Partial Friend Class ReportPanel
         End If
 
         For i As Integer = 1 To count
-            Dim values() As Object = Separators.BuildRow("", "", "", "", "", "", "", "", "", "",
+            Dim values() As Object = Separators.CreateRow("", "", "", "", "", "", "", "", "", "",
                                                          "", "", "", "", "", "", "", "", "", "",
                                                          "", 1, 1, 1, rowIndex, 0,
                                                          "", "", "", "", "", "", "", "", "", "", "")
@@ -194,7 +194,7 @@ Partial Friend Class ReportPanel
             RebuildKeyMap(-1)
             RedrawGrid()
         Catch ex As Exception
-            ErrorLogger.Log(ex, StringTable.GetString(84568), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(84568), "")
         End Try
     End Sub
 
@@ -222,7 +222,7 @@ Partial Friend Class ReportPanel
 
             RedrawGrid()
         Catch ex As Exception
-            ErrorLogger.Log(ex, StringTable.GetString(84732), "")
+            ErrorLogger.LogError(ex, StringTable.GetString(84732), "")
         End Try
     End Sub
 

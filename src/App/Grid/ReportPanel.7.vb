@@ -34,20 +34,20 @@ Namespace App.Grid
                 mau1 = Color.FromArgb(255, 255, 255)
                 c = o
                 ' A negative stored height marks a row that is not drawn at all.
-                h = CInt(c(StringTable.gpu(85090)))
-                add = CInt(c(StringTable.gpu(85106)))
+                h = CInt(c(StringTable.GetString(85090)))
+                add = CInt(c(StringTable.GetString(85106)))
                 If h < 0 Then
                     Exit Sub
                 End If
 
                 ' The type is compared trimmed and upper-cased. One value is folded into another
                 ' so that both take the same branches below.
-                ds1 = ValueConverter.der(c(StringTable.gpu(85126)), "")
+                ds1 = ValueConverter.ToText(c(StringTable.GetString(85126)), "")
                 rec.bbz(1, 1, ds1)
                 ds1 = CStr(rec.Value)
                 loai = UCase(Trim(ds1))
-                If loai = StringTable.gpu(85138) Then
-                    loai = StringTable.gpu(85144)
+                If loai = StringTable.GetString(85138) Then
+                    loai = StringTable.GetString(85144)
                 End If
 
                 ' x becomes the right edge of the data area and w the joint width of the spanned
@@ -63,11 +63,11 @@ Namespace App.Grid
                 Next
 
                 maxh = 0
-                ds1 = ValueConverter.der(c(StringTable.gpu(85150)), "")
+                ds1 = ValueConverter.ToText(c(StringTable.GetString(85150)), "")
                 rec.bbz(1, 1, ds1)
-                ds1 = ValueConverter.der(rec.Value, "")
+                ds1 = ValueConverter.ToText(rec.Value, "")
                 If ds1 <> "" Then
-                    If loai = StringTable.gpu(85164) Or loai = StringTable.gpu(85172) Or loai = StringTable.gpu(85182) Or loai = StringTable.gpu(85188) Then
+                    If loai = StringTable.GetString(85164) Or loai = StringTable.GetString(85172) Or loai = StringTable.GetString(85182) Or loai = StringTable.GetString(85188) Then
                         ' The layout box is 100 high, so a measured block counts for at most 100
                         ' pixels in the row height. For the spanning types the text wraps at w
                         ' rather than at its own column width.
@@ -84,9 +84,9 @@ Namespace App.Grid
 
                 ' RowLimit serves both as the row's column index and as the index into the width
                 ' table.
-                ds1 = ValueConverter.der(c(RowLimit), "")
+                ds1 = ValueConverter.ToText(c(RowLimit), "")
                 rec.bbz(1, 1, ds1)
-                ds1 = ValueConverter.der(rec.Value, "")
+                ds1 = ValueConverter.ToText(rec.Value, "")
                 If ds1 <> "" Then
                     h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(RowLimit), 100)).Height)
                     If h > maxh Then
@@ -104,9 +104,9 @@ Namespace App.Grid
                 ' the new value is drawn at y + MaxHeight with height MaxHeight - 1, so it stays
                 ' inside the row only when h is at least twice MaxHeight.
                 For i As Integer = RangeStart To GroupFourthColumn
-                    ds1 = ValueConverter.der(c(i), "")
+                    ds1 = ValueConverter.ToText(c(i), "")
                     rec.bbz(1, 1, ds1)
-                    ds1 = ValueConverter.der(rec.Value, "")
+                    ds1 = ValueConverter.ToText(rec.Value, "")
                     If ds1 <> "" Then
                         h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(i), 100)).Height)
                         If h > maxh Then
@@ -123,11 +123,11 @@ Namespace App.Grid
                 ' the lines at y and y + h stay visible. Only the two listed groups of types get a
                 ' fill and top and bottom lines. Both fill colours are white here.
                 rec1 = New Rectangle(TotalWidth + 1, y + 1, x - TotalWidth - 1, h - 1)
-                If loai = StringTable.gpu(85196) Or loai = StringTable.gpu(85204) Then
+                If loai = StringTable.GetString(85196) Or loai = StringTable.GetString(85204) Then
                     e.FillRectangle(New SolidBrush(mau), rec1)
                     e.DrawLine(_gridPen, TotalWidth + 1, y, x, y)
                     e.DrawLine(_gridPen, TotalWidth + 1, y + h, x, y + h)
-                ElseIf loai = StringTable.gpu(85214) Or loai = StringTable.gpu(85220) Then
+                ElseIf loai = StringTable.GetString(85214) Or loai = StringTable.GetString(85220) Then
                     e.FillRectangle(New SolidBrush(mau1), rec1)
                     e.DrawLine(_gridPen, TotalWidth + 1, y, x, y)
                     e.DrawLine(_gridPen, TotalWidth + 1, y + h, x, y + h)
@@ -136,7 +136,7 @@ Namespace App.Grid
                 ' The stored index is zero-based, so index 0 prints as 1. The number box reaches 2
                 ' pixels past each side of the number column so the text is not clipped at its
                 ' edges.
-                add = CInt(c(StringTable.gpu(85226)))
+                add = CInt(c(StringTable.GetString(85226)))
                 rec1 = New Rectangle(-2, y, TotalWidth + 4, h)
                 e.DrawString(CStr(add + 1), _headerFont, Brushes.Black, rec1, Separators.czb)
                 ApplyLayoutRect(_painter, add, New Rectangle(0, y, TotalWidth, h))
@@ -154,19 +154,19 @@ Namespace App.Grid
                         rec1 = New Rectangle(x, y + 1, _columnWidths2(TargetIndex), h - 1)
                         ' These four types, an empty type and an unrecognised status all leave the
                         ' icon cell blank, but its grid line is still drawn.
-                        If loai = StringTable.gpu(85246) Or loai = StringTable.gpu(85254) Or loai = StringTable.gpu(85264) Or loai = StringTable.gpu(85270) Then
+                        If loai = StringTable.GetString(85246) Or loai = StringTable.GetString(85254) Or loai = StringTable.GetString(85264) Or loai = StringTable.GetString(85270) Then
                         ElseIf loai <> "" Then
-                            ds1 = ValueConverter.der(c(StringTable.gpu(85278)), "")
+                            ds1 = ValueConverter.ToText(c(StringTable.GetString(85278)), "")
                             rec.bbz(1, 1, ds1)
                             ds1 = CStr(rec.Value)
                             img = Nothing
                             Select Case ds1
-                                Case StringTable.gpu(85292)
-                                    img = ImageList1.Images(StringTable.gpu(85306))
-                                Case StringTable.gpu(85320)
-                                    img = ImageList1.Images(StringTable.gpu(85340))
-                                Case StringTable.gpu(85360)
-                                    img = ImageList1.Images(StringTable.gpu(85368))
+                                Case StringTable.GetString(85292)
+                                    img = ImageList1.Images(StringTable.GetString(85306))
+                                Case StringTable.GetString(85320)
+                                    img = ImageList1.Images(StringTable.GetString(85340))
+                                Case StringTable.GetString(85360)
+                                    img = ImageList1.Images(StringTable.GetString(85368))
                             End Select
                             If img IsNot Nothing Then
                                 ' The icon is drawn at its own size, shifted by half the spare
@@ -181,13 +181,13 @@ Namespace App.Grid
 
                 If _columnWidths2(_minWidth) > 0 Then
                     If _minWidth >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85376)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85376)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x, y + 1, _columnWidths2(_minWidth), h - 1)
                         ' A value equal to this marker is left blank rather than printed.
-                        If ds1 <> StringTable.gpu(85386) Then
+                        If ds1 <> StringTable.GetString(85386) Then
                             e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyv)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(_minWidth), h)
@@ -206,7 +206,7 @@ Namespace App.Grid
                         If ds1 <> "" Then
                             ' These types show their label in blue in the Separators.czs font; any
                             ' other non-empty type uses the cell font in black.
-                            If loai = StringTable.gpu(85392) Or loai = StringTable.gpu(85400) Or loai = StringTable.gpu(85410) Or loai = StringTable.gpu(85416) Then
+                            If loai = StringTable.GetString(85392) Or loai = StringTable.GetString(85400) Or loai = StringTable.GetString(85410) Or loai = StringTable.GetString(85416) Then
                                 e.DrawString(ds1, Separators.czs, Brushes.Blue, rec1, rec.Format)
                             Else
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, rec.Format)
@@ -219,7 +219,7 @@ Namespace App.Grid
 
                 If _columnWidths2(_bottomMargin) > 0 Then
                     If _bottomMargin >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85424)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85424)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
@@ -228,12 +228,12 @@ Namespace App.Grid
                             ' For a row with no type, the colour comes from how the value ends:
                             ' brown when it ends with this suffix, blue otherwise.
                             If Trim(loai) = "" Then
-                                If ds1.EndsWith(StringTable.gpu(85438)) Then
+                                If ds1.EndsWith(StringTable.GetString(85438)) Then
                                     e.DrawString(ds1, rec.Font, Brushes.Brown, rec1, rec.Format)
                                 Else
                                     e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, rec.Format)
                                 End If
-                            ElseIf loai = StringTable.gpu(85444) Or loai = StringTable.gpu(85452) Or loai = StringTable.gpu(85462) Or loai = StringTable.gpu(85468) Then
+                            ElseIf loai = StringTable.GetString(85444) Or loai = StringTable.GetString(85452) Or loai = StringTable.GetString(85462) Or loai = StringTable.GetString(85468) Then
                                 rec1 = New Rectangle(x + 3, y + 1, w - 3, h - 1)
                                 e.DrawString(ds1, Separators.czs, Brushes.Blue, rec1, rec.Format)
                                 rec1 = New Rectangle(x, y, w, h)
@@ -250,14 +250,14 @@ Namespace App.Grid
 
                 If _columnWidths2(RowLimit) > 0 Then
                     If RowLimit >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85476)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85476)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' Splitting an empty string gives a single empty element, so a blank value
                         ' takes the one-part path and draws nothing. With two or more parts, only
                         ' the first two are shown: the old value struck through in red on the
                         ' first line, and the new one in blue one MaxHeight lower.
-                        s = Split(ds1, StringTable.gpu(85492))
+                        s = Split(ds1, StringTable.GetString(85492))
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RowLimit) - 3, h - 1)
                         If s.Length = 1 Then
@@ -286,7 +286,7 @@ Namespace App.Grid
 
                 If _columnWidths2(LeadColumn) > 0 Then
                     If LeadColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85500)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85500)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
@@ -301,7 +301,7 @@ Namespace App.Grid
 
                 If _columnWidths2(SecondColumn) > 0 Then
                     If SecondColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85514)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85514)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
@@ -318,7 +318,7 @@ Namespace App.Grid
 
                 If _columnWidths2(ThirdColumn) > 0 Then
                     If ThirdColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85526)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85526)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
@@ -333,7 +333,7 @@ Namespace App.Grid
 
                 If _columnWidths2(FourthColumn) > 0 Then
                     If FourthColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85536)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85536)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
@@ -348,7 +348,7 @@ Namespace App.Grid
 
                 If _columnWidths2(FifthColumn) > 0 Then
                     If FifthColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85548)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85548)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
@@ -363,7 +363,7 @@ Namespace App.Grid
 
                 If _columnWidths2(SixthColumn) > 0 Then
                     If SixthColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85558)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85558)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
@@ -380,10 +380,10 @@ Namespace App.Grid
                 ' formatted with Separators.cwa.
                 If _columnWidths2(CurrentColumn) > 0 Then
                     If SixthColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85572)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85572)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwa, False, True)
+                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(CurrentColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -398,12 +398,12 @@ Namespace App.Grid
                 ' values in black.
                 If _columnWidths2(RangeStart) > 0 Then
                     If RangeStart >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85586)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85586)), "")
                         rec.bbz(1, 1, ds1)
-                        ds1 = ValueConverter.der(rec.Value, "")
-                        s = Split(ds1, StringTable.gpu(85594))
+                        ds1 = ValueConverter.ToText(rec.Value, "")
+                        s = Split(ds1, StringTable.GetString(85594))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwa, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, h - 1)
                             If ds1 <> "" Then
@@ -412,7 +412,7 @@ Namespace App.Grid
                         Else
                             ' The old value is formatted with the third argument True and the new
                             ' one with False; the Group columns pass True for both.
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(0), 0.0), Separators.cwa, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwa, True, True)
                             x += rec1.Width
                             ' The first line is limited to MaxHeight - 1 so that the
                             ' struck-through value does not run into the line of the new value.
@@ -421,7 +421,7 @@ Namespace App.Grid
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(1), 0.0), Separators.cwa, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwa, False, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Regular)
                             If ds1 <> "" Then
@@ -436,26 +436,26 @@ Namespace App.Grid
                 ' The Group columns repeat the old and new pattern, formatted with Separators.cwb.
                 If _columnWidths2(GroupStartColumn) > 0 Then
                     If GroupStartColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85602)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85602)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        s = Split(ds1, StringTable.gpu(85614))
+                        s = Split(ds1, StringTable.GetString(85614))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Strikeout)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Regular)
                             If ds1 <> "" Then
@@ -469,26 +469,26 @@ Namespace App.Grid
 
                 If _columnWidths2(GroupSecondColumn) > 0 Then
                     If GroupSecondColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85622)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85622)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        s = Split(ds1, StringTable.gpu(85636))
+                        s = Split(ds1, StringTable.GetString(85636))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Strikeout)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Regular)
                             If ds1 <> "" Then
@@ -502,26 +502,26 @@ Namespace App.Grid
 
                 If _columnWidths2(GroupThirdColumn) > 0 Then
                     If GroupThirdColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85644)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85644)), "")
                         rec.bbz(1, 1, ds1)
-                        ds1 = ValueConverter.der(rec.Value, "")
-                        s = Split(ds1, StringTable.gpu(85656))
+                        ds1 = ValueConverter.ToText(rec.Value, "")
+                        s = Split(ds1, StringTable.GetString(85656))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Strikeout)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Regular)
                             If ds1 <> "" Then
@@ -535,26 +535,26 @@ Namespace App.Grid
 
                 If _columnWidths2(GroupFourthColumn) > 0 Then
                     If GroupFourthColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85664)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85664)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        s = Split(ds1, StringTable.gpu(85674))
+                        s = Split(ds1, StringTable.GetString(85674))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Strikeout)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.dey(ValueConverter.des(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
                             rec.Font = New Font(rec.Font, FontStyle.Regular)
                             If ds1 <> "" Then
@@ -571,11 +571,11 @@ Namespace App.Grid
 CotTongHop:
                 If _columnWidths2(SummaryStartColumn) > 0 Then
                     If SummaryStartColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85682)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85682)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' Summary amounts are never split and are formatted with Separators.cwc.
-                        ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryStartColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -588,10 +588,10 @@ CotTongHop:
 
                 If _columnWidths2(SummarySecondColumn) > 0 Then
                     If SummarySecondColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85694)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85694)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummarySecondColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -604,10 +604,10 @@ CotTongHop:
 
                 If _columnWidths2(SummaryThirdColumn) > 0 Then
                     If SummaryThirdColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85708)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85708)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryThirdColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -620,10 +620,10 @@ CotTongHop:
 
                 If _columnWidths2(SummaryFourthColumn) > 0 Then
                     If SummaryFourthColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85720)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85720)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryFourthColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -636,15 +636,15 @@ CotTongHop:
 
                 If _columnWidths2(TailStartColumn) > 0 Then
                     If TailStartColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85730)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85730)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' A value of exactly 1 is left blank; any other value is formatted with
                         ' Separators.cwd, so 1 and 1.0 show nothing while 2 is printed.
-                        If ValueConverter.des(ds1, 0.0) = 1 Then
+                        If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailStartColumn) - 3, h - 1)
@@ -658,13 +658,13 @@ CotTongHop:
 
                 If _columnWidths2(TailSecondColumn) > 0 Then
                     If TailSecondColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85742)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85742)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        If ValueConverter.des(ds1, 0.0) = 1 Then
+                        If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailSecondColumn) - 3, h - 1)
@@ -678,13 +678,13 @@ CotTongHop:
 
                 If _columnWidths2(TailThirdColumn) > 0 Then
                     If TailThirdColumn >= ColumnCount Then
-                        ds1 = ValueConverter.der(c(StringTable.gpu(85754)), "")
+                        ds1 = ValueConverter.ToText(c(StringTable.GetString(85754)), "")
                         rec.bbz(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        If ValueConverter.des(ds1, 0.0) = 1 Then
+                        If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.dey(ValueConverter.des(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailThirdColumn) - 3, h - 1)
@@ -707,7 +707,7 @@ CotTongHop:
                 e.DrawLine(_borderPen2, 1, y, TotalWidth - 1, y)
                 e.DrawLine(_borderPen, TotalWidth + 2, y, x, y)
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(85764), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(85764), "")
             End Try
         End Sub
 #End Region

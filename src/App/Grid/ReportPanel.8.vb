@@ -138,7 +138,7 @@ Namespace App.Grid
                 cell.Bounds = _painter.GetRangeBounds(cell)
                 Return cell
             Catch ex As Exception
-                ErrorLogger.Log(ex, "", "")
+                ErrorLogger.LogError(ex, "", "")
                 Return New TableCell(-1, -1, 1, 1)
             End Try
         End Function
@@ -193,7 +193,7 @@ Namespace App.Grid
                     RefreshView()
                 End If
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(86200), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(86200), "")
             End Try
         End Sub
 
@@ -304,7 +304,7 @@ Namespace App.Grid
                 End If
                 RefreshView()
             Catch ex As Exception
-                ErrorLogger.Log(ex, StringTable.GetString(86460), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(86460), "")
             End Try
         End Sub
     End Class

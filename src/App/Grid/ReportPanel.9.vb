@@ -175,7 +175,7 @@ Partial Friend Class ReportPanel
                                 If Cursor.Row() > 4 Then
                                     Dim editHandler As CellChangedHandler = _editState
                                     If editHandler IsNot Nothing Then
-                                        editHandler.Invoke(ColumnNames2.GetColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
+                                        editHandler.Invoke(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
                                     End If
                                 End If
                             End If
@@ -242,7 +242,7 @@ Partial Friend Class ReportPanel
                             If Cursor.Row() >= 0 Then
                                 Dim editHandler As CellChangedHandler = _editState
                                 If editHandler IsNot Nothing Then
-                                    editHandler.Invoke(ColumnNames2.GetColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
+                                    editHandler.Invoke(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
                                 End If
                             End If
                         End If

@@ -25,88 +25,88 @@ Friend Class ModelNode
 #Region "Properties"
 
     Public Function GetText1() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1324), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1324), "", True)
     End Function
 
     Public Sub SetText1(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1338), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1338), "", True, value)
     End Sub
 
     Public Function GetText2() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1352), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1352), "", True)
     End Function
 
     Public Sub SetText2(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1364), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1364), "", True, value)
     End Sub
 
     Public Function GetText3() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1376), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1376), "", True)
     End Function
 
     Public Sub SetText3(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1388), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1388), "", True, value)
     End Sub
 
     Public Function GetText4() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1400), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1400), "", True)
     End Function
 
     Public Sub SetText4(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1414), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1414), "", True, value)
     End Sub
 
     Public Function GetText5() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1428), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1428), "", True)
     End Function
 
     Public Sub SetText5(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1444), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1444), "", True, value)
     End Sub
 
     Public Function GetNumber1() As Double
-        Return az.ValueConverter.des(Me.m_Store.bhf(StringTable.gpu(1460), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1460), "", True), 0)
     End Function
 
     Public Sub SetNumber1(ByVal value As Double)
         ' CStr formats with the current culture, so the stored text depends on the culture at the
         ' time of writing.
-        Me.m_Store.bhg(StringTable.gpu(1468), "", True, CStr(value))
+        Me.m_Store.bhg(StringTable.GetString(1468), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber2() As Double
-        Return az.ValueConverter.des(Me.m_Store.bhf(StringTable.gpu(1476), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1476), "", True), 0)
     End Function
 
     Public Sub SetNumber2(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.gpu(1492), "", True, CStr(value))
+        Me.m_Store.bhg(StringTable.GetString(1492), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber3() As Double
-        Return az.ValueConverter.des(Me.m_Store.bhf(StringTable.gpu(1508), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1508), "", True), 0)
     End Function
 
     Public Sub SetNumber3(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.gpu(1522), "", True, CStr(value))
+        Me.m_Store.bhg(StringTable.GetString(1522), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber4() As Double
         ' Unlike the other numbers, this one is read with 1 as both the store default and the
         ' conversion fallback. It is used as a multiplier, and a missing value leaves the product
         ' unchanged.
-        Return az.ValueConverter.des(Me.m_Store.bhf(StringTable.gpu(1536), CStr(1), True), 1)
+        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1536), CStr(1), True), 1)
     End Function
 
     Public Sub SetNumber4(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.gpu(1554), "", True, CStr(value))
+        Me.m_Store.bhg(StringTable.GetString(1554), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber5() As Double
-        Return az.ValueConverter.des(Me.m_Store.bhf(StringTable.gpu(1572), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1572), "", True), 0)
     End Function
 
     Public Sub SetNumber5(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.gpu(1586), "", True, CStr(value))
+        Me.m_Store.bhg(StringTable.GetString(1586), "", True, CStr(value))
     End Sub
 
     Public Function GetValueByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum) As Double
@@ -138,35 +138,35 @@ Friend Class ModelNode
     End Sub
 
     Public Function GetText6() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1600), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1600), "", True)
     End Function
 
     Public Sub SetText6(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1616), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1616), "", True, value)
     End Sub
 
     Public Function GetText7() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1632), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1632), "", True)
     End Function
 
     Public Sub SetText7(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1642), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1642), "", True, value)
     End Sub
 
     Public Function GetText8() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1652), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1652), "", True)
     End Function
 
     Public Sub SetText8(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1672), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1672), "", True, value)
     End Sub
 
     Public Function GetText9() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1692), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1692), "", True)
     End Function
 
     Public Sub SetText9(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1712), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1712), "", True, value)
     End Sub
 
     Public Function SumNumber1TimesNumber2() As Double
@@ -186,7 +186,7 @@ Friend Class ModelNode
             Next
             Return sum_1
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, StringTable.gpu(1732), "")
+            Logging.ErrorLogger.LogError(ex, StringTable.GetString(1732), "")
             Return 0
         End Try
     End Function
@@ -202,7 +202,7 @@ Friend Class ModelNode
             Next
             Return sum_1
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, StringTable.gpu(1760), "")
+            Logging.ErrorLogger.LogError(ex, StringTable.GetString(1760), "")
             Return 0
         End Try
     End Function
@@ -217,11 +217,11 @@ Friend Class ModelNode
                 ' Each child adds Number1 * Number3 * a per-child factor read from its own store.
                 ' The factor's default is passed as 1, so a child without it adds Number1 *
                 ' Number3. Example: 2 * 10 * 1 = 20.
-                sum_1 += Me.m_Children(i).GetNumber1() * Me.m_Children(i).GetNumber3() * az.ValueConverter.des(Me.m_Children(i).GetStore().bhf(StringTable.gpu(1786), CStr(1), True), 1)
+                sum_1 += Me.m_Children(i).GetNumber1() * Me.m_Children(i).GetNumber3() * az.ValueConverter.ToDouble(Me.m_Children(i).GetStore().bhf(StringTable.GetString(1786), CStr(1), True), 1)
             Next
             Return sum_1
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, StringTable.gpu(1804), "")
+            Logging.ErrorLogger.LogError(ex, StringTable.GetString(1804), "")
             Return 0
         End Try
     End Function
@@ -237,7 +237,7 @@ Friend Class ModelNode
             Next
             Return sum_1
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, StringTable.gpu(1830), "")
+            Logging.ErrorLogger.LogError(ex, StringTable.GetString(1830), "")
             Return 0
         End Try
     End Function
@@ -337,27 +337,27 @@ Friend Class ModelNode
     End Function
 
     Public Function GetText10() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1856), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1856), "", True)
     End Function
 
     Public Sub SetText10(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1886), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1886), "", True, value)
     End Sub
 
     Public Function GetText11() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1916), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1916), "", True)
     End Function
 
     Public Sub SetText11(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(1944), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(1944), "", True, value)
     End Sub
 
     Public Function GetText12() As String
-        Return Me.m_Store.bhf(StringTable.gpu(1972), "", True)
+        Return Me.m_Store.bhf(StringTable.GetString(1972), "", True)
     End Function
 
     Public Sub SetText12(ByVal value As String)
-        Me.m_Store.bhg(StringTable.gpu(2000), "", True, value)
+        Me.m_Store.bhg(StringTable.GetString(2000), "", True, value)
     End Sub
 
     Public Function GetTextByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum) As String
@@ -366,11 +366,11 @@ Friend Class ModelNode
         ' SetTextByKind handles it explicitly.
         Select Case GiaType
             Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
-                Text1 = Me.m_Store.bhf(StringTable.gpu(2028), "", True)
+                Text1 = Me.m_Store.bhf(StringTable.GetString(2028), "", True)
             Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
-                Text1 = Me.m_Store.bhf(StringTable.gpu(2058), "", True)
+                Text1 = Me.m_Store.bhf(StringTable.GetString(2058), "", True)
             Case Else
-                Text1 = Me.m_Store.bhf(StringTable.gpu(2086), "", True)
+                Text1 = Me.m_Store.bhf(StringTable.GetString(2086), "", True)
         End Select
         Return Text1
     End Function
@@ -378,11 +378,11 @@ Friend Class ModelNode
     Public Sub SetTextByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum, ByVal Value As String)
         Select Case GiaType
             Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
-                Me.m_Store.bhg(StringTable.gpu(2114), "", True, Value)
+                Me.m_Store.bhg(StringTable.GetString(2114), "", True, Value)
             Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
-                Me.m_Store.bhg(StringTable.gpu(2144), "", True, Value)
+                Me.m_Store.bhg(StringTable.GetString(2144), "", True, Value)
             Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Trung_thau
-                Me.m_Store.bhg(StringTable.gpu(2172), "", True, Value)
+                Me.m_Store.bhg(StringTable.GetString(2172), "", True, Value)
         End Select
     End Sub
 
@@ -428,11 +428,11 @@ Friend Class ModelNode
     Public Function GetFlag(Optional ByVal defaultValue As Boolean = True) As Boolean
         ' CBool parses the stored text. CStr(Boolean) produces "True"/"False", which parse back.
         ' Text that is neither a Boolean nor numeric makes CBool throw InvalidCastException.
-        Return CBool(Me.m_Store.bhf(StringTable.gpu(2200), CStr(defaultValue), True))
+        Return CBool(Me.m_Store.bhf(StringTable.GetString(2200), CStr(defaultValue), True))
     End Function
 
     Public Sub SetFlag(ByVal defaultValue As Boolean, ByVal value As Boolean)
-        Me.m_Store.bhg(StringTable.gpu(2250), "", True, CStr(value))
+        Me.m_Store.bhg(StringTable.GetString(2250), "", True, CStr(value))
     End Sub
 
 #End Region
@@ -459,7 +459,7 @@ Friend Class ModelNode
         Dim text As String = Me.m_Store.bhj()
         If Me.m_Children IsNot Nothing Then
             For i As Integer = 0 To Me.m_Children.Length - 1
-                text = text & StringTable.gpu(2316) & Me.m_Children(i).BuildTreeText()
+                text = text & StringTable.GetString(2316) & Me.m_Children(i).BuildTreeText()
             Next
         End If
         Return text

@@ -151,14 +151,14 @@ Namespace App.Settings
                 If Not File.Exists(path) Then Return False
                 ' Any one of the four markers enables the sibling search. Without any of them,
                 ' only the fallback below runs.
-                If path.Contains(StringTable.gpu(7966)) Or path.Contains(StringTable.gpu(7980)) Or path.Contains(StringTable.gpu(7994)) Or path.Contains(StringTable.gpu(8008)) Then
-                    files = Split(path, StringTable.gpu(8022), -1, CompareMethod.Binary)
+                If path.Contains(StringTable.GetString(7966)) Or path.Contains(StringTable.GetString(7980)) Or path.Contains(StringTable.GetString(7994)) Or path.Contains(StringTable.GetString(8008)) Then
+                    files = Split(path, StringTable.GetString(8022), -1, CompareMethod.Binary)
                     ' Keeps the text after the last first-separator, then splits it by the second
                     ' separator. The sibling search needs exactly three parts.
-                    files = Split(files(files.Length - 1), StringTable.gpu(8028), -1, CompareMethod.Binary)
+                    files = Split(files(files.Length - 1), StringTable.GetString(8028), -1, CompareMethod.Binary)
                     head = files(0)
                     If files.Length = 3 Then
-                        prefix = files(0) & StringTable.gpu(8034) & files(1)
+                        prefix = files(0) & StringTable.GetString(8034) & files(1)
                         ' Drops the last two characters of the joined prefix, so a 9-character
                         ' join becomes 7 before it goes into the search patterns.
                         prefix = prefix.Substring(0, prefix.Length - 2)
@@ -174,16 +174,16 @@ Namespace App.Settings
                         End If
                         ' This head value clears the version, so the pattern matches files without
                         ' one.
-                        If head.ToLower() = StringTable.gpu(8040) Then version = ""
+                        If head.ToLower() = StringTable.GetString(8040) Then version = ""
                         folder = bf.AppEnvironment.dpl(path)
 
-                        files = Directory.GetFiles(folder, prefix & StringTable.gpu(8064) & version & StringTable.gpu(8078))
+                        files = Directory.GetFiles(folder, prefix & StringTable.GetString(8064) & version & StringTable.GetString(8078))
                         ' When the specific pattern finds no file, the search is retried with a
                         ' fixed, wider pattern.
                         If files Is Nothing Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8092))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8092))
                         ElseIf files.Length = 0 Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8118))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8118))
                         End If
                         If files IsNot Nothing Then
                             If files.Length > 0 Then
@@ -213,11 +213,11 @@ Namespace App.Settings
                         End If
 
                         ' Same selection as the first group, using the second pair of patterns.
-                        files = Directory.GetFiles(folder, prefix & StringTable.gpu(8144) & version & StringTable.gpu(8158))
+                        files = Directory.GetFiles(folder, prefix & StringTable.GetString(8144) & version & StringTable.GetString(8158))
                         If files Is Nothing Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8172))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8172))
                         ElseIf files.Length = 0 Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8198))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8198))
                         End If
                         If files IsNot Nothing Then
                             If files.Length > 0 Then
@@ -239,11 +239,11 @@ Namespace App.Settings
                         End If
 
                         ' Same selection, using the third pair of patterns.
-                        files = Directory.GetFiles(folder, prefix & StringTable.gpu(8224) & version & StringTable.gpu(8238))
+                        files = Directory.GetFiles(folder, prefix & StringTable.GetString(8224) & version & StringTable.GetString(8238))
                         If files Is Nothing Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8252))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8252))
                         ElseIf files.Length = 0 Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8278))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8278))
                         End If
                         If files IsNot Nothing Then
                             If files.Length > 0 Then
@@ -265,11 +265,11 @@ Namespace App.Settings
                         End If
 
                         ' Same selection, using the fourth pair of patterns.
-                        files = Directory.GetFiles(folder, prefix & StringTable.gpu(8304) & version & StringTable.gpu(8318))
+                        files = Directory.GetFiles(folder, prefix & StringTable.GetString(8304) & version & StringTable.GetString(8318))
                         If files Is Nothing Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8332))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8332))
                         ElseIf files.Length = 0 Then
-                            files = Directory.GetFiles(folder, StringTable.gpu(8358))
+                            files = Directory.GetFiles(folder, StringTable.GetString(8358))
                         End If
                         If files IsNot Nothing Then
                             If files.Length > 0 Then
@@ -309,7 +309,7 @@ Namespace App.Settings
             Catch ex As Exception
                 ' Any exception returns False, but entries added before the failure stay in the
                 ' table.
-                ErrorLogger.dit(ex, StringTable.gpu(8384), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8384), "")
                 Return False
             End Try
         End Function
@@ -332,7 +332,7 @@ Namespace App.Settings
                 Next
                 Return True
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8432), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8432), "")
                 Return False
             End Try
         End Function
@@ -459,7 +459,7 @@ Namespace App.Settings
                 If pattern = "" Then Return Names()
                 If Names() Is Nothing Then RefreshNames()
                 If Names() Is Nothing Then Return Nothing
-                parts = Split(pattern, StringTable.gpu(8480), -1, CompareMethod.Binary)
+                parts = Split(pattern, StringTable.GetString(8480), -1, CompareMethod.Binary)
                 If parts.Length > 1 Then
                     matches = Names()
                     For i As Integer = 0 To parts.Length - 1
@@ -477,10 +477,10 @@ Namespace App.Settings
                         pattern = pattern.ToUpper()
                         ' The pattern is upper-cased before the comparison, so case does not
                         ' matter.
-                        If pattern.ToUpper() = StringTable.gpu(8486) Or pattern = StringTable.gpu(8492) Then
+                        If pattern.ToUpper() = StringTable.GetString(8486) Or pattern = StringTable.GetString(8492) Then
                             pattern = matches(matches.Length - 1)
                             parts = Split(pattern, Separators.Separator, -1, CompareMethod.Binary)
-                            If parts(1) = StringTable.gpu(8500) Then
+                            If parts(1) = StringTable.GetString(8500) Then
                                 Dim moved(matches.Length - 1) As String
                                 moved(0) = pattern
                                 Array.Copy(matches, 0, moved, 1, matches.Length - 1)
@@ -492,7 +492,7 @@ Namespace App.Settings
                 End If
                 Return matches
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8508), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8508), "")
                 Return Nothing
             End Try
         End Function
@@ -506,20 +506,20 @@ Namespace App.Settings
             Dim lines() As String
             Dim tokens() As String
             lines = ChildNames()
-            If mode = StringTable.gpu(8544) Then
-                lines = Filter(lines, Separators.Separator & StringTable.gpu(8552) & Separators.Separator, True, CompareMethod.Text)
-            ElseIf mode = StringTable.gpu(8560) Then
-                lines = Filter(lines, Separators.Separator & StringTable.gpu(8568) & Separators.Separator, True, CompareMethod.Text)
-            ElseIf mode = StringTable.gpu(8576) Then
-                lines = Filter(lines, Separators.Separator & StringTable.gpu(8584) & Separators.Separator, True, CompareMethod.Text)
-            ElseIf mode = StringTable.gpu(8592) Then
-                lines = Filter(lines, Separators.Separator & StringTable.gpu(8598) & Separators.Separator, False, CompareMethod.Text)
-                lines = Filter(lines, Separators.Separator & StringTable.gpu(8606) & Separators.Separator, False, CompareMethod.Text)
-                lines = Filter(lines, Separators.Separator & StringTable.gpu(8614) & Separators.Separator, False, CompareMethod.Text)
+            If mode = StringTable.GetString(8544) Then
+                lines = Filter(lines, Separators.Separator & StringTable.GetString(8552) & Separators.Separator, True, CompareMethod.Text)
+            ElseIf mode = StringTable.GetString(8560) Then
+                lines = Filter(lines, Separators.Separator & StringTable.GetString(8568) & Separators.Separator, True, CompareMethod.Text)
+            ElseIf mode = StringTable.GetString(8576) Then
+                lines = Filter(lines, Separators.Separator & StringTable.GetString(8584) & Separators.Separator, True, CompareMethod.Text)
+            ElseIf mode = StringTable.GetString(8592) Then
+                lines = Filter(lines, Separators.Separator & StringTable.GetString(8598) & Separators.Separator, False, CompareMethod.Text)
+                lines = Filter(lines, Separators.Separator & StringTable.GetString(8606) & Separators.Separator, False, CompareMethod.Text)
+                lines = Filter(lines, Separators.Separator & StringTable.GetString(8614) & Separators.Separator, False, CompareMethod.Text)
             End If
             ' After the mode filter, each non-blank token narrows the list further.
             If text = "" Then Return lines
-            tokens = Split(text, StringTable.gpu(8622), -1, CompareMethod.Binary)
+            tokens = Split(text, StringTable.GetString(8622), -1, CompareMethod.Binary)
             For i As Integer = 0 To tokens.Length - 1
                 If Trim(tokens(i)) <> "" Then lines = Filter(lines, Trim(tokens(i)), True, CompareMethod.Text)
             Next
@@ -562,7 +562,7 @@ Namespace App.Settings
                 keys = Nothing
                 Return True
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8628), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8628), "")
                 Return False
             End Try
         End Function
@@ -603,7 +603,7 @@ Namespace App.Settings
                 keys = Nothing
                 Return True
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8662), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8662), "")
                 Return False
             End Try
         End Function
@@ -617,7 +617,7 @@ Namespace App.Settings
             If CurrentProperties() Is Nothing Then Return defaultValue
             If Not CurrentProperties().ContainsKey(key) Then Return defaultValue
             Dim item As New j.TextValue(CStr(CurrentProperties().Item(key)))
-            Return az.ValueConverter.des(item.vp(), 0)
+            Return az.ValueConverter.ToDouble(item.vp(), 0)
         End Function
 
         Public Function SetNumber(ByVal key As String, ByVal value As Double) As Boolean
@@ -644,7 +644,7 @@ Namespace App.Settings
                 End With
                 Return True
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8708), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8708), "")
                 Return False
             End Try
         End Function
@@ -670,7 +670,7 @@ Namespace App.Settings
                 Next
                 Return ""
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8764), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8764), "")
                 Return ""
             End Try
         End Function
@@ -704,7 +704,7 @@ Namespace App.Settings
                 Next
                 Return matches
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8828), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8828), "")
                 Return Nothing
             End Try
         End Function
@@ -719,9 +719,9 @@ Namespace App.Settings
             Try
                 If key = "" Then Return Nothing
                 If section = "" Then
-                    text = az.ValueConverter.der(FindEntry("").Cache(key), "")
+                    text = az.ValueConverter.ToText(FindEntry("").Cache(key), "")
                 Else
-                    text = az.ValueConverter.der(FindEntry(section).Cache(key), "")
+                    text = az.ValueConverter.ToText(FindEntry(section).Cache(key), "")
                 End If
                 ' When the template has no text for the key, it falls back to the DefaultValues
                 ' table.
@@ -731,7 +731,7 @@ Namespace App.Settings
                 If item.vf() <> "" Then Return item.wd(amount)
                 Return Nothing
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8892), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8892), "")
                 Return Nothing
             End Try
         End Function
@@ -751,13 +751,13 @@ Namespace App.Settings
             Try
                 source = ""
                 If section = "" Then section = FindInheritedValue(key)
-                If section <> "" Then source = az.ValueConverter.der(FindEntry(section).Values(key), "")
-                If source = "" Then source = az.ValueConverter.der(Separators.Defaults.DefaultFiles(key), "")
+                If section <> "" Then source = az.ValueConverter.ToText(FindEntry(section).Values(key), "")
+                If source = "" Then source = az.ValueConverter.ToText(Separators.Defaults.DefaultFiles(key), "")
                 If source = "" Then Return Nothing
                 hasEmpty = False
                 parts = Split(source, Separators.Separator, -1, CompareMethod.Binary)
                 For i As Integer = 0 To parts.Length - 1
-                    fields = Split(parts(i), StringTable.gpu(8930), -1, CompareMethod.Binary)
+                    fields = Split(parts(i), StringTable.GetString(8930), -1, CompareMethod.Binary)
                     If fields(1) = "" Then
                         hasEmpty = True
                         Exit For
@@ -772,8 +772,8 @@ Namespace App.Settings
                 ' the returned array, and fields(1) and fields(2) must exist or the whole call
                 ' returns Nothing.
                 For i As Integer = 0 To parts.Length - 1
-                    fields = Split(parts(i), StringTable.gpu(8936), -1, CompareMethod.Binary)
-                    items(i) = CreateItem(fields(1), az.ValueConverter.des(fields(2), 0), section)
+                    fields = Split(parts(i), StringTable.GetString(8936), -1, CompareMethod.Binary)
+                    items(i) = CreateItem(fields(1), az.ValueConverter.ToDouble(fields(2), 0), section)
                     If items(i) Is Nothing Then
                         hasMissing = True
                     Else
@@ -781,13 +781,13 @@ Namespace App.Settings
                             ' Rounds to six decimals, so 0.1234567 is stored back as 0.123457.
                             .SetNumber1(Math.Round(.GetNumber1(), 6))
                             .SetNumber2(Math.Round(.GetNumber2(), 6))
-                            text = text & Separators.Separator & .GetText1() & StringTable.gpu(8942) & .GetText2() & StringTable.gpu(8948) & CStr(.GetNumber1()) & StringTable.gpu(8954) & .GetText7() & StringTable.gpu(8960) & .GetText6() & StringTable.gpu(8966) & .GetText8() & StringTable.gpu(8972) & .GetText9()
+                            text = text & Separators.Separator & .GetText1() & StringTable.GetString(8942) & .GetText2() & StringTable.GetString(8948) & CStr(.GetNumber1()) & StringTable.GetString(8954) & .GetText7() & StringTable.GetString(8960) & .GetText6() & StringTable.GetString(8966) & .GetText8() & StringTable.GetString(8972) & .GetText9()
                         End With
                     End If
                 Next
                 Return items
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(8978), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(8978), "")
                 Return Nothing
             End Try
         End Function
@@ -875,7 +875,7 @@ Namespace App.Settings
                 For i As Integer = 0 To records.Length - 1
                     text = records(i)
                     If text <> "" Then
-                        fields = Split(text, StringTable.gpu(9028), -1, CompareMethod.Binary)
+                        fields = Split(text, StringTable.GetString(9028), -1, CompareMethod.Binary)
                         ' Only records with exactly four fields become items. A non-numeric field
                         ' 1 makes CDbl throw, and the whole call returns Nothing.
                         If fields.Length = 4 Then
@@ -897,7 +897,7 @@ Namespace App.Settings
                 Next
                 Return items
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(9034), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(9034), "")
                 Return Nothing
             End Try
         End Function
@@ -926,14 +926,14 @@ Namespace App.Settings
                             ' the code has those records rewritten in place. Any other value gets
                             ' the new record appended.
                             If text = "" Then
-                                text = category & StringTable.gpu(9068) & code & StringTable.gpu(9074) & CStr(amount) & StringTable.gpu(9080) & unit & StringTable.gpu(9086) & kind & StringTable.gpu(9092) & note & StringTable.gpu(9098) & extra
+                                text = category & StringTable.GetString(9068) & code & StringTable.GetString(9074) & CStr(amount) & StringTable.GetString(9080) & unit & StringTable.GetString(9086) & kind & StringTable.GetString(9092) & note & StringTable.GetString(9098) & extra
                                 .Values(key) = text
-                            ElseIf text.Contains(code & StringTable.gpu(9104)) Then
+                            ElseIf text.Contains(code & StringTable.GetString(9104)) Then
                                 parts = Split(text, Separators.Separator, -1, CompareMethod.Binary)
                                 text = ""
                                 For j As Integer = 0 To parts.Length - 1
-                                    If parts(j).StartsWith(code & StringTable.gpu(9110)) Then
-                                        parts(j) = category & StringTable.gpu(9116) & code & StringTable.gpu(9122) & CStr(amount) & StringTable.gpu(9128) & unit & StringTable.gpu(9134) & kind & StringTable.gpu(9140) & note & StringTable.gpu(9146) & extra
+                                    If parts(j).StartsWith(code & StringTable.GetString(9110)) Then
+                                        parts(j) = category & StringTable.GetString(9116) & code & StringTable.GetString(9122) & CStr(amount) & StringTable.GetString(9128) & unit & StringTable.GetString(9134) & kind & StringTable.GetString(9140) & note & StringTable.GetString(9146) & extra
                                     End If
                                     text = text & Separators.Separator & parts(j)
                                 Next
@@ -942,20 +942,20 @@ Namespace App.Settings
                                 If text <> "" Then text = text.Substring(Separators.Separator.Length)
                                 .Values(key) = text
                             Else
-                                text = text & Separators.Separator & category & StringTable.gpu(9152) & code & StringTable.gpu(9158) & CStr(amount) & StringTable.gpu(9164) & unit & StringTable.gpu(9170) & kind & StringTable.gpu(9176) & note & StringTable.gpu(9182) & extra
+                                text = text & Separators.Separator & category & StringTable.GetString(9152) & code & StringTable.GetString(9158) & CStr(amount) & StringTable.GetString(9164) & unit & StringTable.GetString(9170) & kind & StringTable.GetString(9176) & note & StringTable.GetString(9182) & extra
                                 .Values(key) = text
                             End If
                         Else
                             ' When the key is missing from this entry's Values, it is added
                             ' holding just this record.
-                            text = category & StringTable.gpu(9188) & code & StringTable.gpu(9194) & CStr(amount) & StringTable.gpu(9200) & unit & StringTable.gpu(9206) & kind & StringTable.gpu(9212) & note & StringTable.gpu(9218) & extra
+                            text = category & StringTable.GetString(9188) & code & StringTable.GetString(9194) & CStr(amount) & StringTable.GetString(9200) & unit & StringTable.GetString(9206) & kind & StringTable.GetString(9212) & note & StringTable.GetString(9218) & extra
                             .Values.Add(key, text)
                         End If
                     End With
                 Next
                 Return True
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(9224), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(9224), "")
                 Return False
             End Try
         End Function
@@ -971,7 +971,7 @@ Namespace App.Settings
                 If code = "" Then Return False
                 ' kind must appear, wrapped in the two markers, inside a fixed list. Otherwise
                 ' nothing changes.
-                If Not StringTable.gpu(9266).Contains(StringTable.gpu(9348) & kind & StringTable.gpu(9354)) Then Return False
+                If Not StringTable.GetString(9266).Contains(StringTable.GetString(9348) & kind & StringTable.GetString(9354)) Then Return False
                 keys = FindMatchingNames(key)
                 If keys Is Nothing Then Return False
                 If keys.Length = 0 Then Return False
@@ -980,34 +980,34 @@ Namespace App.Settings
                         If .Values.ContainsKey(key) Then
                             text = CStr(.Values(key))
                             If text <> "" Then
-                                If text.Contains(code & StringTable.gpu(9360)) Then
+                                If text.Contains(code & StringTable.GetString(9360)) Then
                                     records = Split(text, Separators.Separator, -1, CompareMethod.Binary)
                                     text = ""
                                     For j As Integer = 0 To records.Length - 1
                                         If records(j) <> "" Then
-                                            fields = Split(records(j), StringTable.gpu(9366), -1, CompareMethod.Binary)
+                                            fields = Split(records(j), StringTable.GetString(9366), -1, CompareMethod.Binary)
                                             ' Records with fewer than seven fields, or with
                                             ' another code in field 1, are kept unchanged. Field
                                             ' 1, the code, is never replaced.
                                             If fields.Length >= 7 Then
                                                 If fields(1) = code Then
                                                     Select Case kind
-                                                        Case StringTable.gpu(9372)
+                                                        Case StringTable.GetString(9372)
                                                             fields(0) = value
-                                                        Case StringTable.gpu(9386)
+                                                        Case StringTable.GetString(9386)
                                                             fields(2) = value
-                                                        Case StringTable.gpu(9394)
+                                                        Case StringTable.GetString(9394)
                                                             fields(3) = value
-                                                        Case StringTable.gpu(9404)
+                                                        Case StringTable.GetString(9404)
                                                             fields(4) = value
-                                                        Case StringTable.gpu(9420)
+                                                        Case StringTable.GetString(9420)
                                                             fields(5) = value
-                                                        Case StringTable.gpu(9440)
+                                                        Case StringTable.GetString(9440)
                                                             fields(6) = value
                                                     End Select
                                                     ' The record is rebuilt from its first seven fields,
                                                     ' so any fields after the seventh are dropped.
-                                                    records(j) = fields(0) & StringTable.gpu(9460) & fields(1) & StringTable.gpu(9466) & fields(2) & StringTable.gpu(9472) & fields(3) & StringTable.gpu(9478) & fields(4) & StringTable.gpu(9484) & fields(5) & StringTable.gpu(9490) & fields(6)
+                                                    records(j) = fields(0) & StringTable.GetString(9460) & fields(1) & StringTable.GetString(9466) & fields(2) & StringTable.GetString(9472) & fields(3) & StringTable.GetString(9478) & fields(4) & StringTable.GetString(9484) & fields(5) & StringTable.GetString(9490) & fields(6)
                                                 End If
                                             End If
                                         End If
@@ -1022,7 +1022,7 @@ Namespace App.Settings
                 Next
                 Return True
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(9496), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(9496), "")
                 Return False
             End Try
         End Function
@@ -1051,7 +1051,7 @@ Namespace App.Settings
                             text = ""
                             For j As Integer = 0 To records.Length - 1
                                 If records(j) <> "" Then
-                                    If Not records(j).StartsWith(StringTable.gpu(9538) & code & StringTable.gpu(9544)) Then
+                                    If Not records(j).StartsWith(StringTable.GetString(9538) & code & StringTable.GetString(9544)) Then
                                         text = text & Separators.Separator & records(j)
                                     End If
                                 End If
@@ -1063,13 +1063,13 @@ Namespace App.Settings
                 Next
                 Return True
             Catch ex As Exception
-                ErrorLogger.dit(ex, StringTable.gpu(9550), "")
+                ErrorLogger.LogError(ex, StringTable.GetString(9550), "")
                 Return False
             End Try
         End Function
 
         Friend Shared Sub ReleaseResources()
-            Bootstrap.AppBootstrap.gqz()
+            Bootstrap.AppBootstrap.SpreadsheetRefresh()
         End Sub
 
     End Class

@@ -27,8 +27,8 @@ Namespace Spreadsheet.Rendering
         Private _columnKeyIndex As Hashtable
 
         Public Sub New()
-            Bootstrap.AppBootstrap.gqz()
-            tl(Me)
+            Bootstrap.AppBootstrap.SpreadsheetRefresh()
+            Bootstrap.AppBootstrap.RegisterInstance(Me)
             _rowBounds = New Hashtable
             _rowCount = 0
             _lastRowIndex = -1
@@ -36,7 +36,7 @@ Namespace Spreadsheet.Rendering
             _lastColumnIndex = -1
             _hiddenColumns = 0
             _columnLabels = Nothing
-            _headerFont = New Font(Resources2.StringTable.gpu(3024), 10, FontStyle.Regular, GraphicsUnit.Point)
+            _headerFont = New Font(Resources2.StringTable.GetString(3024), 10, FontStyle.Regular, GraphicsUnit.Point)
             _textColor = Color.Black
             _backColor = Color.FromArgb(239, 235, 222)
             _lineColor = Color.FromArgb(126, 125, 104)
@@ -94,7 +94,7 @@ Namespace Spreadsheet.Rendering
                 If row >= _rowCount Then
                     ' CallByName reads a property of the boxed Rectangle by name at run time, so
                     ' the string from the table must name a Rectangle property.
-                    Return New Rectangle(0, ToInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.gpu(3038), CallType.Get)), 0, 0)
+                    Return New Rectangle(0, ToInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.GetString(3038), CallType.Get)), 0, 0)
                 End If
                 Return New Rectangle()
             End If
@@ -107,34 +107,34 @@ Namespace Spreadsheet.Rendering
                 ' change _rowCount, so it has to stay in step with the table.
                 If row >= _rowCount Then
                     If _rowCount > 0 Then
-                        Return CInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.gpu(3054), CallType.Get))
+                        Return CInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.GetString(3054), CallType.Get))
                     End If
                     Return defaultValue
                 End If
                 ' A missing row below _rowCount is treated as unknown, not clamped.
                 Return defaultValue
             End If
-            Return CInt(CallByName(_rowBounds(row), Resources2.StringTable.gpu(3070), CallType.Get))
+            Return CInt(CallByName(_rowBounds(row), Resources2.StringTable.GetString(3070), CallType.Get))
         End Function
 
         Public Function GetRowEnd(ByVal row As Integer, Optional ByVal defaultValue As Integer = -1) As Integer
             If Not HasKey(_rowBounds, row) Then
                 If row >= _rowCount Then
                     If _rowCount > 0 Then
-                        Return CInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.gpu(3080), CallType.Get))
+                        Return CInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.GetString(3080), CallType.Get))
                     End If
                     Return defaultValue
                 End If
                 Return defaultValue
             End If
-            Return ToInt(CallByName(_rowBounds(row), Resources2.StringTable.gpu(3096), CallType.Get))
+            Return ToInt(CallByName(_rowBounds(row), Resources2.StringTable.GetString(3096), CallType.Get))
         End Function
 
         Public Function GetRowHeight(ByVal row As Integer, Optional ByVal defaultValue As Integer = -1) As Integer
             If Not HasKey(_rowBounds, row) Then
                 Return defaultValue
             End If
-            Return ToInt(CallByName(GetItem(_rowBounds, row), Resources2.StringTable.gpu(3112), CallType.Get))
+            Return ToInt(CallByName(GetItem(_rowBounds, row), Resources2.StringTable.GetString(3112), CallType.Get))
         End Function
 
         Public Function FindRowAt(ByVal y As Integer, Optional ByVal defaultValue As Integer = -1) As Integer
@@ -213,21 +213,21 @@ Namespace Spreadsheet.Rendering
             If Not _columnBounds.ContainsKey(column) Then
                 Return defaultValue
             End If
-            Return CInt(CallByName(GetItem(_columnBounds, column), Resources2.StringTable.gpu(3128), CallType.Get))
+            Return CInt(CallByName(GetItem(_columnBounds, column), Resources2.StringTable.GetString(3128), CallType.Get))
         End Function
 
         Public Function GetColumnRight(ByVal column As Integer, Optional ByVal defaultValue As Integer = -1) As Integer
             If Not _columnBounds.ContainsKey(column) Then
                 Return defaultValue
             End If
-            Return CInt(CallByName(_columnBounds(column), Resources2.StringTable.gpu(3140), CallType.Get))
+            Return CInt(CallByName(_columnBounds(column), Resources2.StringTable.GetString(3140), CallType.Get))
         End Function
 
         Public Function GetColumnWidth(ByVal column As Integer, Optional ByVal defaultValue As Integer = -1) As Integer
             If Not HasKey(_columnBounds, column) Then
                 Return defaultValue
             End If
-            Return CInt(CallByName(_columnBounds(column), Resources2.StringTable.gpu(3154), CallType.Get))
+            Return CInt(CallByName(_columnBounds(column), Resources2.StringTable.GetString(3154), CallType.Get))
         End Function
 
         Public Function GetColumnSpan(ByVal firstColumn As Integer, ByVal lastColumn As Integer, Optional ByVal defaultValue As Integer = 0) As Integer
@@ -242,7 +242,7 @@ Namespace Spreadsheet.Rendering
             End If
             ' Late-bound difference of two Rectangle properties of the last and first columns. It
             ' gives defaultValue when the range is reversed or either end is missing.
-            Return CInt(SubtractValues(CallByName(_columnBounds(lastColumn), Resources2.StringTable.gpu(3168), CallType.Get), CallByName(GetItem(_columnBounds, firstColumn), Resources2.StringTable.gpu(3182), CallType.Get)))
+            Return CInt(SubtractValues(CallByName(_columnBounds(lastColumn), Resources2.StringTable.GetString(3168), CallType.Get), CallByName(GetItem(_columnBounds, firstColumn), Resources2.StringTable.GetString(3182), CallType.Get)))
         End Function
 
         Public Function FindColumnAt(ByVal x As Integer, Optional ByVal defaultValue As Integer = -1) As Integer
@@ -498,7 +498,7 @@ Namespace Spreadsheet.Rendering
             Catch ex As Exception
                 ' Any exception is logged and swallowed, so a failed header draw leaves the margin
                 ' partly painted.
-                Logging.ErrorLogger.dit(ex, "", "")
+                Logging.ErrorLogger.LogError(ex, "", "")
             End Try
         End Sub
 
@@ -625,11 +625,11 @@ Namespace Spreadsheet.Rendering
                 End If
                 _rowKeys = New Integer(rows.Length - 1) {}
                 For i = 0 To rows.Length - 1
-                    _rowKeys(i) = ToInt(rows(i)(Resources2.StringTable.gpu(3194)))
+                    _rowKeys(i) = ToInt(rows(i)(Resources2.StringTable.GetString(3194)))
                     _rowKeyIndex.Add(_rowKeys(i), i)
                 Next
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(3214), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(3214), "")
             End Try
         End Sub
 
@@ -683,7 +683,7 @@ Namespace Spreadsheet.Rendering
                     End If
                 Next
             Catch ex As Exception
-                Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(3268), "")
+                Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(3268), "")
             End Try
         End Sub
 
@@ -788,7 +788,7 @@ Namespace Spreadsheet.Rendering
         End Sub
 
         Friend Shared Function FormatLabel(ByVal column As Integer) As Object
-            Return be.ColumnNames2.dom(column)
+            Return be.ColumnNames2.ToColumnName(column)
         End Function
 
         ''' <summary>

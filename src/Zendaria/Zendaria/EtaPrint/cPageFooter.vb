@@ -7,7 +7,7 @@ Partial Public Class cPageFooter
     Public Height As Integer = 30
     Public Sub New()
         Refresh()
-        InitializeFooter(Me)
+        Bootstrap.AppBootstrap.RegisterInstance(Me)
     End Sub
     Public Property Location() As Point
         Get
@@ -57,7 +57,7 @@ Partial Public Class cPageFooter
         Set(ByVal value As String)
             Dim strArr() As String
             If Me.Sections = "" Then
-                Me.Sections = value & Resources2.StringTable.gpu(74900)
+                Me.Sections = value & Resources2.StringTable.GetString(74900)
                 Return
             End If
             strArr = Split(Me.Sections, "^")
@@ -87,7 +87,7 @@ Partial Public Class cPageFooter
         Set(ByVal value As String)
             Dim strArr() As String
             If Me.Sections = "" Then
-                Me.Sections = value & Resources2.StringTable.gpu(74952)
+                Me.Sections = value & Resources2.StringTable.GetString(74952)
                 Return
             End If
             strArr = Split(Me.Sections, "^")
@@ -143,7 +143,7 @@ Partial Public Class cPageFooter
         fm = fm.Replace("#Row#", CStr(bo.AppState.CurrentPrintOptions.dvz + ArgRow))
         fm = fm.Replace("#Page#", CStr(bo.AppState.CurrentPrintOptions.dvw))
         fm = fm.Replace("#Date#", bc.DateFormatter.djw(Now))
-        fm = fm.Replace(Resources2.StringTable.gpu(75068), bc.DateFormatter.djy(Now))
+        fm = fm.Replace(Resources2.StringTable.GetString(75068), bc.DateFormatter.djy(Now))
         middleLine = Reporting.Separators.cwe
         ' Two empty slots let the two Replace calls below index safely when no separator text or
         ' no marker exists. A null replacement removes the placeholder.
@@ -160,8 +160,8 @@ Partial Public Class cPageFooter
                 strArr(1) = strArr(strArr.Length - 1)
             End If
         End If
-        fm = fm.Replace(Resources2.StringTable.gpu(75090), strArr(0))
-        fm = fm.Replace(Resources2.StringTable.gpu(75106), strArr(1))
+        fm = fm.Replace(Resources2.StringTable.GetString(75090), strArr(0))
+        fm = fm.Replace(Resources2.StringTable.GetString(75106), strArr(1))
         Return fm
     End Function
     Friend Sub DrawFooter(ByVal g As Graphics, ByVal ArgRow As Integer)
@@ -192,7 +192,7 @@ Partial Public Class cPageFooter
         End If
     End Sub
     Friend Shared Sub Refresh()
-        Bootstrap.AppBootstrap.gqz()
+        Bootstrap.AppBootstrap.SpreadsheetRefresh()
     End Sub
 End Class
 End Namespace

@@ -72,7 +72,7 @@ Public Class cReportFooter
             Next i
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, "Error", "")
+            Logging.ErrorLogger.LogError(ex, "Error", "")
             Return False
         End Try
     End Function
@@ -90,7 +90,7 @@ Public Class cReportFooter
             SourceData.Rows.Add(Values)
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, "Error", "")
+            Logging.ErrorLogger.LogError(ex, "Error", "")
             Return False
         End Try
     End Function
@@ -103,7 +103,7 @@ Public Class cReportFooter
         Try
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, "Error", "")
+            Logging.ErrorLogger.LogError(ex, "Error", "")
             Return False
         End Try
     End Function
@@ -175,7 +175,7 @@ Public Class cReportFooter
                 End If
             Next row
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, "Error", "")
+            Logging.ErrorLogger.LogError(ex, "Error", "")
         End Try
     End Sub
 

@@ -14,7 +14,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         Public Sub New()
             ' The assignments below run after InitializeHeader, so any value it gives these fields
             ' is replaced.
-            InitializeHeader(Me)
+            Bootstrap.AppBootstrap.RegisterInstance(Me)
             Me._useDefaultOrigin = True
             Me.Left = 0 : Me.Top = 0
             Me.Width = 1 : Me.Height = 20

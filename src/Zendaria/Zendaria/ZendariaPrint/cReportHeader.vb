@@ -58,15 +58,15 @@ Public Class cReportHeader
             If ColumnNames Is Nothing Then Return False
             ' Three fixed columns come first. Caller columns start at index 3, which PaintCells
             ' reads as the row text.
-            CType(GetColumns(cellTable), DataColumnCollection).Add(Resources2.StringTable.gpu(75880), Type.GetType(Resources2.StringTable.gpu(75900)))
-            AddColumn(GetColumns(cellTable), Resources2.StringTable.gpu(75928), Type.GetType(Resources2.StringTable.gpu(75944)))
-            AddColumn(cellTable.Columns, Resources2.StringTable.gpu(75972), Type.GetType(Resources2.StringTable.gpu(75992)))
+            CType(GetColumns(cellTable), DataColumnCollection).Add(Resources2.StringTable.GetString(75880), Type.GetType(Resources2.StringTable.GetString(75900)))
+            AddColumn(GetColumns(cellTable), Resources2.StringTable.GetString(75928), Type.GetType(Resources2.StringTable.GetString(75944)))
+            AddColumn(cellTable.Columns, Resources2.StringTable.GetString(75972), Type.GetType(Resources2.StringTable.GetString(75992)))
             For ix As Integer = 0 To ColumnNames.Length - 1
-                cellTable.Columns.Add(ColumnNames(ix), ParseType(Resources2.StringTable.gpu(76022)))
+                cellTable.Columns.Add(ColumnNames(ix), ParseType(Resources2.StringTable.GetString(76022)))
             Next
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(76052), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(76052), "")
             Return False
         End Try
 
@@ -75,19 +75,19 @@ Public Class cReportHeader
     Public Function RowAdd(ByVal Values() As Object) As Boolean
         Try
             If Values Is Nothing Then
-                MsgBox(Resources2.StringTable.gpu(76104))
+                MsgBox(Resources2.StringTable.GetString(76104))
                 Return False
             End If
             ' The count includes the three fixed columns, so Values needs ColumnNames.Length + 3
             ' items.
             If Values.Length <> CType(GetColumns(cellTable), InternalDataCollectionBase).Count Then
-                ShowMessage(Resources2.StringTable.gpu(76144), MsgBoxStyle.OkOnly, Nothing)
+                ShowMessage(Resources2.StringTable.GetString(76144), MsgBoxStyle.OkOnly, Nothing)
                 Return False
             End If
             cellTable.Rows.Add(Values)
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(76202), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(76202), "")
             Return False
         End Try
 
@@ -97,7 +97,7 @@ Public Class cReportHeader
         Try
             Return True
         Catch ex As Exception
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(76246), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(76246), "")
             Return False
         End Try
     End Function
@@ -110,12 +110,12 @@ Public Class cReportHeader
                 If cellTable Is Nothing Then Exit Sub
                 If cellTable.Rows.Count = 0 Then Exit Sub
                 ' An empty filter keeps every row, and the sort string sets the drawing order.
-                Dim cols As DataRow() = cellTable.Select("", Resources2.StringTable.gpu(76314))
+                Dim cols As DataRow() = cellTable.Select("", Resources2.StringTable.GetString(76314))
                 If cols Is Nothing Then Exit Sub
                 If cols.Length = 0 Then Exit Sub
                 Dim y As Integer = Top
                 For ix As Integer = 0 To cols.Length - 1
-                    Dim h As Integer = cols(ix)(Resources2.StringTable.gpu(76334))
+                    Dim h As Integer = cols(ix)(Resources2.StringTable.GetString(76334))
                     ' Rows with a negative height are skipped and take no vertical space.
                     If h < 0 Then Continue For
                     Dim val As String = ""
@@ -141,7 +141,7 @@ ly:
             End With
         Catch ex As Exception
             ' Errors are logged and swallowed, so Height keeps its old value if drawing fails.
-            Logging.ErrorLogger.dit(ex, Resources2.StringTable.gpu(76350), "")
+            Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(76350), "")
         End Try
     End Sub
     '底层函数，减少代码
