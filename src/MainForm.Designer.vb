@@ -19,6 +19,7 @@ Partial Class MainForm
     Private Sub InitializeComponent()
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
+        Me.BudgetSourceMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -29,6 +30,12 @@ Partial Class MainForm
         Me.MenuStrip1.Renderer = New ToolStripRendering.FlatToolStripRenderer()
         Me.MenuStrip1.Size = New System.Drawing.Size(984, 24)
         Me.MenuStrip1.TabIndex = 0
+        Me.MenuStrip1.Items.Add(Me.BudgetSourceMenuItem)
+        '
+        'BudgetSourceMenuItem
+        '
+        Me.BudgetSourceMenuItem.Name = "BudgetSourceMenuItem"
+        Me.BudgetSourceMenuItem.Text = "Đăng ký nguồn ngân sách"
         '
         'ProgressBar1
         '
@@ -58,5 +65,6 @@ Partial Class MainForm
 
     Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+    Friend WithEvents BudgetSourceMenuItem As System.Windows.Forms.ToolStripMenuItem
 
 End Class

@@ -3,4 +3,10 @@
 ''' </summary>
 Friend Class MainForm
 
+    Private Sub BudgetSourceMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BudgetSourceMenuItem.Click
+        Using form As New App.TrackedForms.TrackingForm
+            form.ShowDialog(Me)
+        End Using
+    End Sub
+
 End Class

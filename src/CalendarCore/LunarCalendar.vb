@@ -13,6 +13,7 @@ Partial Friend Class LunarCalendar
         Public Day As Double
         Public Month As Double
         Public Year As Double
+        Public Leap As Double
 
         Public Sub New(ByVal value As Date)
             Day = value.Day
@@ -208,6 +209,7 @@ Partial Friend Class LunarCalendar
         result.Day = lunarDay
         result.Month = lunarMonth
         result.Year = lunarYear
+        result.Leap = lunarLeap
         Return result
     End Function
 
@@ -236,7 +238,8 @@ Partial Friend Class LunarCalendar
                 result.Day = 0
                 result.Month = 0
                 result.Year = 0
-            ElseIf lunarLeap <> 0 Or lunarMonth <> leapMonth Then
+                Return result
+            ElseIf lunarLeap <> 0 Or off >= leapOff Then
                 off += 1
             End If
         End If
@@ -276,9 +279,9 @@ Partial Friend Class LunarCalendar
         End If
         ' leapFlag is 1 only when a real leap month number, 1 to 12, was found.
         leapFlag = CDbl(IIf(leapMonth > 12, 0, 1))
-        startDay = ComputeMidTerm(1, lunarMonth, lunarYear, leapFlag, timeZone).Day
-        startMonth = ComputeMidTerm(1, lunarMonth, lunarYear, leapFlag, timeZone).Month
-        startYear = ComputeMidTerm(1, lunarMonth, lunarYear, leapFlag, timeZone).Year
+        startDay = ComputeMidTerm(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Day
+        startMonth = ComputeMidTerm(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Month
+        startYear = ComputeMidTerm(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Year
         jd = JdFromDate(startDay, startMonth, startYear)
         ' Looks for the first day from 25 to 31 days after the month start that is lunar day 1
         ' again, which gives the month length. If none is found, the For counter finishes at 32.

@@ -75,7 +75,7 @@ Friend Class PriceListForm
     Private Sub KiemTraKetNoiInternet()
         ' WebClient throws if a second async call starts while one is still running.
         If Me.WC_CheckInternet.IsBusy = True Then Exit Sub
-        Me.WC_CheckInternet.DownloadStringAsync(New Uri("http://spreadsheets.google.com/spreadsheet/pub?hl=en_GB&hl=en_GB&key=YOUR_SPREADSHEET_KEY&output=html"))
+        Me.WC_CheckInternet.DownloadStringAsync(New Uri(My.Settings.PriceListCheckUrl))
     End Sub
     Private Sub WC_CheckInternet_DownloadStringCompleted(ByVal sender As Object, ByVal e As System.Net.DownloadStringCompletedEventArgs) Handles WC_CheckInternet.DownloadStringCompleted
         Try
@@ -121,11 +121,11 @@ Friend Class PriceListForm
                 Dim oThanhPho As FileDownloader.DownloadItem = New FileDownloader.DownloadItem
                 Dim strProvinceName As String = CStr(Reporting.Separators.BangDonGia_ProvinceName.Item(arrKey(i)))
                 Dim strKey As String = arrKey(i)
-                oThanhPho.SetSourceUrl("" & strKey & "")
+                oThanhPho.SetSourceUrl(My.Settings.PriceListDownloadUrl & strKey & ".rar")
                 oThanhPho.SetTargetFolder(bf.AppEnvironment.GetDataFolder() & "")
                 oThanhPho.SetTitleText(strProvinceName)
                 ' A missing folder named after the key marks that table as not yet on disk.
-                If Not System.IO.Directory.Exists(oThanhPho.GetTargetFolder() & "" & strKey) Then oThanhPho.DoneLabel.Text = ""
+                If Not System.IO.Directory.Exists(oThanhPho.GetTargetFolder() & IO.Path.DirectorySeparatorChar & strKey) Then oThanhPho.lb_DaCo.Text = ""
 
                 oThanhPho.Dock = DockStyle.Top
                 oThanhPho.Parent = Me.pn_DSDonGia
