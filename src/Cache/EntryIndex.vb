@@ -5,6 +5,13 @@ Namespace Cache
         Private mRootName As String
         Private mEntries As Hashtable
 
+        ''' <summary>
+        ''' Rebuilt from a BuildPath text through LoadFrom; "" gives an empty index.
+        ''' </summary>
+        Public Sub New(ByVal text As String)
+            Me.LoadFrom(text)
+        End Sub
+
         Public Function GetRootName() As String
             Return Me.mRootName
         End Function

@@ -94,7 +94,7 @@ Module TableImport
             RowID = RowID + 1
 
             cell = New TableCell(-1, -1, 0, 0)
-            SetCaption(cell, StringTable.GetString(9774) & cauHinh.bhf(StringTable.GetString(9800), "", True))
+            SetCaption(cell, StringTable.GetString(9774) & cauHinh.GetValue(StringTable.GetString(9800), "", True))
             cell.Font(Separators.SubtitleFont)
             SetHorizontalAlignment(cell, StringAlignment.Center)
             cell.LineAlignment(StringAlignment.Center)

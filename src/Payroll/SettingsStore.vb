@@ -990,7 +990,7 @@ Namespace Payroll
                     ' its Text2, so later reads find it.
                     If nodes(i) Is Nothing Then
                         nodes(i) = Separators.Defaults.CreateItem(parts(1), ValueConverter.ToDouble(parts(2), 0) <> 0, 0, Nothing, "")
-                        If nodes IsNot Nothing Then
+                        If nodes(i) IsNot Nothing Then
                             With nodes(i)
                                 CacheItem(nodes(i).GetText2()) = New TextValue(.GetText1(), .GetText2(), .GetText3(), .GetText4(), .GetText5(), .GetText6(), CStr(.GetNumber2()), "", "", .GetText8(), .GetText9())
                             End With

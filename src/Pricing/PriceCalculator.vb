@@ -345,7 +345,7 @@ Friend Class PriceCalculator
             If sMaCha = "" Then Return False
             ' The item lines are the value of the upper-cased code inside the parent's entry. An
             ' empty value returns False.
-            Dim sNoiDung As String = az.ValueConverter.ToText(oCauHinh.FindEntry(sMaCha).wl(sMa), "")
+            Dim sNoiDung As String = az.ValueConverter.ToText(oCauHinh.FindEntry(sMaCha).Values(sMa), "")
             If sNoiDung = "" Then Return False
             Dim vDong() As String = Split(sNoiDung, Separators.Separator)
             Dim nSX, nSC, nAn, nKS As Integer

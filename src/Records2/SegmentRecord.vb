@@ -35,6 +35,28 @@ Friend Class SegmentRecord
         _expressionCMd = expressionCMd
     End Sub
 
+    ''' <summary>
+    ''' The inverse of ComposeText: the text split on the separator, missing fields "".
+    ''' </summary>
+    Public Sub New(ByVal text As String)
+        Me.New("", "", "", "", "", "", "", "", "", "")
+        Dim parts As String() = Split(text, Separators.Separator)
+        ReDim Preserve parts(9)
+        For i As Integer = 0 To 9
+            If parts(i) Is Nothing Then parts(i) = ""
+        Next
+        _maso = parts(0)
+        _ten = parts(1)
+        _cell = parts(2)
+        _trangTinh = parts(3)
+        _sheetName = parts(4)
+        _dongTinh = parts(5)
+        _cotGiaTri = parts(6)
+        _dongGiaTri = parts(7)
+        _giaTriCell = parts(8)
+        _expressionCMd = parts(9)
+    End Sub
+
     Private Sub Clear()
         SetSegment1("")
         SetSegment2("")

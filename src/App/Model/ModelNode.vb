@@ -2,8 +2,8 @@ Imports Resources2
 
 Namespace App.Model
 ''' <summary>
-''' One appraisal item in a tree. Every property accessor reads or writes m_Store, so SetStore must
-''' run before any of them. Name, tag, parent and children are held in fields, not in the store.
+''' One appraisal item in a tree. Every property accessor reads or writes m_Store, which the
+''' constructors create. Name, tag, parent and children are held in fields, not in the store.
 ''' </summary>
 Friend Class ModelNode
 
@@ -13,6 +13,27 @@ Friend Class ModelNode
     Private m_Parent As ModelNode
     Private m_Children() As ModelNode
 
+    ''' <summary>
+    ''' A node whose store is rebuilt from text, a ConfigStore line ("" gives an empty node).
+    ''' </summary>
+    Public Sub New(ByVal text As String)
+        DelAllSubItems()
+        Me.m_Store = New v.ConfigStore(text)
+    End Sub
+
+    ''' <summary>
+    ''' An independent copy: its own copy of the store, the same name and tag, parent and children
+    ''' array. Nothing gives an empty node.
+    ''' </summary>
+    Public Sub New(ByVal source As ModelNode)
+        DelAllSubItems()
+        If source Is Nothing Then Return
+        Me.m_Store = New v.ConfigStore(source.GetStore().bhj())
+        Me.m_Name = source.m_Name
+        Me.m_Tag = source.m_Tag
+        Me.m_Parent = source.m_Parent
+        Me.m_Children = source.m_Children
+    End Sub
 
     Public Function GetStore() As v.ConfigStore
         Return Me.m_Store
@@ -25,98 +46,98 @@ Friend Class ModelNode
 #Region "Properties"
 
     Public Function GetText1() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1324), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1324), "", True)
     End Function
 
     Public Sub SetText1(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1338), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1338), "", True, value)
     End Sub
 
     Public Function GetText2() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1352), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1352), "", True)
     End Function
 
     Public Sub SetText2(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1364), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1364), "", True, value)
     End Sub
 
     Public Function GetText3() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1376), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1376), "", True)
     End Function
 
     Public Sub SetText3(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1388), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1388), "", True, value)
     End Sub
 
     Public Function GetText4() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1400), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1400), "", True)
     End Function
 
     Public Sub SetText4(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1414), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1414), "", True, value)
     End Sub
 
     Public Function GetText5() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1428), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1428), "", True)
     End Function
 
     Public Sub SetText5(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1444), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1444), "", True, value)
     End Sub
 
     Public Function GetNumber1() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1460), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1460), "", True), 0)
     End Function
 
     Public Sub SetNumber1(ByVal value As Double)
         ' CStr formats with the current culture, so the stored text depends on the culture at the
         ' time of writing.
-        Me.m_Store.bhg(StringTable.GetString(1468), "", True, CStr(value))
+        Me.m_Store.SetValue(StringTable.GetString(1468), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber2() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1476), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1476), "", True), 0)
     End Function
 
     Public Sub SetNumber2(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.GetString(1492), "", True, CStr(value))
+        Me.m_Store.SetValue(StringTable.GetString(1492), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber3() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1508), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1508), "", True), 0)
     End Function
 
     Public Sub SetNumber3(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.GetString(1522), "", True, CStr(value))
+        Me.m_Store.SetValue(StringTable.GetString(1522), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber4() As Double
         ' Unlike the other numbers, this one is read with 1 as both the store default and the
         ' conversion fallback. It is used as a multiplier, and a missing value leaves the product
         ' unchanged.
-        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1536), CStr(1), True), 1)
+        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1536), CStr(1), True), 1)
     End Function
 
     Public Sub SetNumber4(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.GetString(1554), "", True, CStr(value))
+        Me.m_Store.SetValue(StringTable.GetString(1554), "", True, CStr(value))
     End Sub
 
     Public Function GetNumber5() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.bhf(StringTable.GetString(1572), "", True), 0)
+        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1572), "", True), 0)
     End Function
 
     Public Sub SetNumber5(ByVal value As Double)
-        Me.m_Store.bhg(StringTable.GetString(1586), "", True, CStr(value))
+        Me.m_Store.SetValue(StringTable.GetString(1586), "", True, CStr(value))
     End Sub
 
     Public Function GetValueByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum) As Double
         Dim TT1 As Double
         Select Case GiaType
-            Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaGoc
                 TT1 = GetNumber2()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
                 TT1 = GetNumber3()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Trung_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
                 TT1 = GetNumber5()
             Case Else
                 TT1 = GetNumber2()
@@ -128,45 +149,45 @@ Friend Class ModelNode
         ' Kinds not listed write nothing, while GetValueByKind reads Number2 for them. A set
         ' followed by a get is therefore not a round trip for those kinds.
         Select Case GiaType
-            Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaGoc
                 SetNumber2(Value)
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
                 SetNumber3(Value)
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Trung_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
                 SetNumber5(Value)
         End Select
     End Sub
 
     Public Function GetText6() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1600), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1600), "", True)
     End Function
 
     Public Sub SetText6(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1616), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1616), "", True, value)
     End Sub
 
     Public Function GetText7() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1632), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1632), "", True)
     End Function
 
     Public Sub SetText7(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1642), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1642), "", True, value)
     End Sub
 
     Public Function GetText8() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1652), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1652), "", True)
     End Function
 
     Public Sub SetText8(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1672), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1672), "", True, value)
     End Sub
 
     Public Function GetText9() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1692), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1692), "", True)
     End Function
 
     Public Sub SetText9(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1712), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1712), "", True, value)
     End Sub
 
     Public Function SumNumber1TimesNumber2() As Double
@@ -217,7 +238,7 @@ Friend Class ModelNode
                 ' Each child adds Number1 * Number3 * a per-child factor read from its own store.
                 ' The factor's default is passed as 1, so a child without it adds Number1 *
                 ' Number3. Example: 2 * 10 * 1 = 20.
-                sum_1 += Me.m_Children(i).GetNumber1() * Me.m_Children(i).GetNumber3() * az.ValueConverter.ToDouble(Me.m_Children(i).GetStore().bhf(StringTable.GetString(1786), CStr(1), True), 1)
+                sum_1 += Me.m_Children(i).GetNumber1() * Me.m_Children(i).GetNumber3() * az.ValueConverter.ToDouble(Me.m_Children(i).GetStore().GetValue(StringTable.GetString(1786), CStr(1), True), 1)
             Next
             Return sum_1
         Catch ex As Exception
@@ -245,11 +266,11 @@ Friend Class ModelNode
     Public Function GetSumByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum) As Double
         Dim Sum_1 As Double
         Select Case GiaType
-            Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaGoc
                 Sum_1 = Me.SumNumber1TimesNumber2()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
                 Sum_1 = Me.SumNumber1TimesNumber3()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Trung_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
                 Sum_1 = Me.SumChildProducts()
             Case Else
                 Sum_1 = Me.SumNumber1TimesNumber2()
@@ -260,11 +281,11 @@ Friend Class ModelNode
     Public Function GetProductByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum) As Double
         Dim TT1 As Double
         Select Case GiaType
-            Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaGoc
                 TT1 = GetNumber1() * GetNumber2()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
                 TT1 = GetNumber1() * GetNumber3()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Trung_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
                 TT1 = GetNumber1() * GetNumber5()
             Case Else
                 TT1 = GetNumber1() * GetNumber2()
@@ -275,13 +296,13 @@ Friend Class ModelNode
     Public Function GetTermByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum) As Double
         Dim TT1 As Double
         Select Case GiaType
-            Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaGoc
                 ' The node's own Number1 times the sum over its children. Example: Number1 3 with
                 ' children summing to 50 gives 150.
                 TT1 = GetNumber1() * Me.SumNumber1TimesNumber2()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
                 TT1 = GetNumber1() * Me.SumNumber1TimesNumber3()
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Trung_thau
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
                 TT1 = GetNumber1() * Me.SumChildProducts()
             Case Else
                 TT1 = GetNumber1() * Me.SumNumber1TimesNumber2()
@@ -337,52 +358,52 @@ Friend Class ModelNode
     End Function
 
     Public Function GetText10() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1856), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1856), "", True)
     End Function
 
     Public Sub SetText10(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1886), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1886), "", True, value)
     End Sub
 
     Public Function GetText11() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1916), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1916), "", True)
     End Function
 
     Public Sub SetText11(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(1944), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(1944), "", True, value)
     End Sub
 
     Public Function GetText12() As String
-        Return Me.m_Store.bhf(StringTable.GetString(1972), "", True)
+        Return Me.m_Store.GetValue(StringTable.GetString(1972), "", True)
     End Function
 
     Public Sub SetText12(ByVal value As String)
-        Me.m_Store.bhg(StringTable.GetString(2000), "", True, value)
+        Me.m_Store.SetValue(StringTable.GetString(2000), "", True, value)
     End Sub
 
     Public Function GetTextByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum) As String
         Dim Text1 As String
-        ' BC_Thuc_thanh_Trung_thau has no case here and is read through Case Else, while
+        ' GiaHT has no case here and is read through Case Else, while
         ' SetTextByKind handles it explicitly.
         Select Case GiaType
-            Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
-                Text1 = Me.m_Store.bhf(StringTable.GetString(2028), "", True)
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
-                Text1 = Me.m_Store.bhf(StringTable.GetString(2058), "", True)
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaGoc
+                Text1 = Me.m_Store.GetValue(StringTable.GetString(2028), "", True)
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
+                Text1 = Me.m_Store.GetValue(StringTable.GetString(2058), "", True)
             Case Else
-                Text1 = Me.m_Store.bhf(StringTable.GetString(2086), "", True)
+                Text1 = Me.m_Store.GetValue(StringTable.GetString(2086), "", True)
         End Select
         Return Text1
     End Function
 
     Public Sub SetTextByKind(ByVal GiaType As Zendaria.Enums.mEnums.GiaEnum, ByVal Value As String)
         Select Case GiaType
-            Case Zendaria.Enums.mEnums.GiaEnum.Du_toan
-                Me.m_Store.bhg(StringTable.GetString(2114), "", True, Value)
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Tong_muc_dau_thau
-                Me.m_Store.bhg(StringTable.GetString(2144), "", True, Value)
-            Case Zendaria.Enums.mEnums.GiaEnum.BC_Thuc_thanh_Trung_thau
-                Me.m_Store.bhg(StringTable.GetString(2172), "", True, Value)
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaGoc
+                Me.m_Store.SetValue(StringTable.GetString(2114), "", True, Value)
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
+                Me.m_Store.SetValue(StringTable.GetString(2144), "", True, Value)
+            Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
+                Me.m_Store.SetValue(StringTable.GetString(2172), "", True, Value)
         End Select
     End Sub
 
@@ -428,11 +449,11 @@ Friend Class ModelNode
     Public Function GetFlag(Optional ByVal defaultValue As Boolean = True) As Boolean
         ' CBool parses the stored text. CStr(Boolean) produces "True"/"False", which parse back.
         ' Text that is neither a Boolean nor numeric makes CBool throw InvalidCastException.
-        Return CBool(Me.m_Store.bhf(StringTable.GetString(2200), CStr(defaultValue), True))
+        Return CBool(Me.m_Store.GetValue(StringTable.GetString(2200), CStr(defaultValue), True))
     End Function
 
     Public Sub SetFlag(ByVal defaultValue As Boolean, ByVal value As Boolean)
-        Me.m_Store.bhg(StringTable.GetString(2250), "", True, CStr(value))
+        Me.m_Store.SetValue(StringTable.GetString(2250), "", True, CStr(value))
     End Sub
 
 #End Region

@@ -201,13 +201,12 @@ Namespace App.Settings
                                 If entry.AliasCount() = 0 Then entry.LoadFile(files(files.Length - 1))
                                 ' An entry counts as loaded only if it has at least one alias.
                                 ' Each loaded group overwrites _activeName, so the last group
-                                ' wins. _activeKey is set only when the requested path is the last
-                                ' file in that group's list.
+                                ' wins. _activeKey is set when the loaded file is the requested path.
                                 If entry.AliasCount() > 0 Then
                                     PutEntry(entry)
                                     loaded = True
                                     _activeName = entry.ModuleName
-                                    If files(files.Length - 1).ToLower() = path.ToLower() Then _activeKey = entry.Status
+                                    If entry.LastPath.ToLower() = path.ToLower() Then _activeKey = entry.Status
                                 End If
                             End If
                         End If
@@ -233,7 +232,7 @@ Namespace App.Settings
                                     PutEntry(entry)
                                     loaded = True
                                     _activeName = entry.ModuleName
-                                    If files(files.Length - 1).ToLower() = path.ToLower() Then _activeKey = entry.Status
+                                    If entry.LastPath.ToLower() = path.ToLower() Then _activeKey = entry.Status
                                 End If
                             End If
                         End If
@@ -259,7 +258,7 @@ Namespace App.Settings
                                     PutEntry(entry)
                                     loaded = True
                                     _activeName = entry.ModuleName
-                                    If files(files.Length - 1).ToLower() = path.ToLower() Then _activeKey = entry.Status
+                                    If entry.LastPath.ToLower() = path.ToLower() Then _activeKey = entry.Status
                                 End If
                             End If
                         End If
@@ -285,7 +284,7 @@ Namespace App.Settings
                                     PutEntry(entry)
                                     loaded = True
                                     _activeName = entry.ModuleName
-                                    If files(files.Length - 1).ToLower() = path.ToLower() Then _activeKey = entry.Status
+                                    If entry.LastPath.ToLower() = path.ToLower() Then _activeKey = entry.Status
                                 End If
                             End If
                         End If
@@ -546,7 +545,7 @@ Namespace App.Settings
                                         _names = lines
                                     Else
                                         offset = _names.Length
-                                        ReDim Preserve _names(offset + lines.Length)
+                                        ReDim Preserve _names(offset + lines.Length - 1)
                                         lines.CopyTo(_names, offset)
                                     End If
                                 End If
@@ -589,7 +588,7 @@ Namespace App.Settings
                                         _childNames = lines
                                     Else
                                         offset = _childNames.Length
-                                        ReDim Preserve _childNames(offset + lines.Length)
+                                        ReDim Preserve _childNames(offset + lines.Length - 1)
                                         lines.CopyTo(_childNames, offset)
                                     End If
                                 End If
@@ -617,7 +616,7 @@ Namespace App.Settings
             If CurrentProperties() Is Nothing Then Return defaultValue
             If Not CurrentProperties().ContainsKey(key) Then Return defaultValue
             Dim item As New j.TextValue(CStr(CurrentProperties().Item(key)))
-            Return az.ValueConverter.ToDouble(item.vp(), 0)
+            Return az.ValueConverter.ToDouble(item.GetValueText(), 0)
         End Function
 
         Public Function SetNumber(ByVal key As String, ByVal value As Double) As Boolean
@@ -628,18 +627,18 @@ Namespace App.Settings
                 text = ResolveValue(key, section)
                 If text = "" Then Return False
                 item = New j.TextValue(text)
-                If item.vf() = "" Then Return False
+                If item.GetKey() = "" Then Return False
                 ' Only an existing number of zero or below is replaced. A positive number makes
                 ' the call return False, and a non-numeric one throws and also returns False.
-                If CDbl(item.vp()) > 0 Then Return False
-                item.vq(CStr(value))
+                If CDbl(item.GetValueText()) > 0 Then Return False
+                item.SetValueText(CStr(value))
                 ' Writes to the entry that ResolveValue found the key in, which need not be the
                 ' active one.
                 With FindEntry(section)
                     If .Cache.ContainsKey(key) Then
-                        .Cache(key) = item.wc()
+                        .Cache(key) = item.Serialize()
                     Else
-                        .Cache.Add(key, item.wc())
+                        .Cache.Add(key, item.Serialize())
                     End If
                 End With
                 Return True
@@ -728,7 +727,7 @@ Namespace App.Settings
                 If text = "" Then text = CStr(Separators.Defaults.DefaultValues(key))
                 If text = "" Then Return Nothing
                 item = New j.TextValue(text)
-                If item.vf() <> "" Then Return item.wd(amount)
+                If item.GetKey() <> "" Then Return item.ToNode(amount)
                 Return Nothing
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(8892), "")
@@ -768,7 +767,7 @@ Namespace App.Settings
                 ReDim items(parts.Length - 1)
                 hasMissing = False
                 text = ""
-                ' Each record gets a slot. Records that CreateItem cannot build stay Nothing in
+                ' Each record gets a slot. Records that CreateItem cannot build are left out of
                 ' the returned array, and fields(1) and fields(2) must exist or the whole call
                 ' returns Nothing.
                 For i As Integer = 0 To parts.Length - 1
@@ -785,7 +784,7 @@ Namespace App.Settings
                         End With
                     End If
                 Next
-                Return items
+                Return Array.FindAll(items, Function(node) node IsNot Nothing)
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(8978), "")
                 Return Nothing
@@ -803,7 +802,7 @@ Namespace App.Settings
             If keys Is Nothing Then Return New v.ConfigStore("")
             If keys.Length = 0 Then Return New v.ConfigStore("")
             For i As Integer = 0 To keys.Length - 1
-                section = FindEntry(keys(i)).GetCacheEntry(key)
+                section = FindEntry(keys(i)).CacheEntry(key)
                 If section IsNot Nothing Then
                     ' Returns the first section, in FindMatchingNames order, whose bha() is
                     ' positive.
@@ -820,12 +819,12 @@ Namespace App.Settings
             If keys Is Nothing Then Return
             If keys.Length = 0 Then Return
             For i As Integer = 0 To keys.Length - 1
-                FindEntry(CurrentValue()).SetCacheEntry(key, section)
+                FindEntry(keys(i)).CacheEntry(key) = section
             Next
         End Sub
 
         Public Function GetSectionValue(ByVal key As String, ByVal name As String) As String
-            Return LookupSection(key).bhf(name, "", True)
+            Return LookupSection(key).GetValue(name, "", True)
         End Function
 
         Public Sub SetSectionValue(ByVal key As String, ByVal name As String, ByVal value As String)
@@ -834,10 +833,10 @@ Namespace App.Settings
             section = LookupSection(key)
             If section Is Nothing Then Return
             With section
-                If .bhb(name) Then
-                    .bhg(name, "", True, value)
+                If .HasKey(name) Then
+                    .SetValue(name, "", True, value)
                 Else
-                    .bhd(name, value)
+                    .AddValue(name, value)
                 End If
             End With
             AddSection(key, section)
