@@ -13,7 +13,7 @@ Friend Class FormulaPanel
                 Return
             End If
             formulaText = az.ValueConverter.ToText(row.Item(sourceCell.Column()), "")
-            cell.bbz(1, 1, formulaText)
+            cell.Load(1, 1, formulaText)
             formulaText = CStr(cell.Value())
             UFormulaBar1.SetFormulaText(formulaText)
         Catch ex As Exception

@@ -683,7 +683,7 @@ Namespace Grid
 			If rowPart <> CInt(rowPart) Then Return location
 
 			rowPart -= 1
-			location = New Point(CInt(columnPart), CInt(rowPart - 1))
+			location = New Point(Me.ColumnIndex(CStr(columnPart)), CInt(rowPart))
 			columnPart = Nothing
 			rowPart = Nothing
 

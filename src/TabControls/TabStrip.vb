@@ -16,7 +16,7 @@ Partial Friend Class TabStrip
             ' A name under four characters throws, and the empty Catch leaves the image unchanged.
             tabName = tabName.Substring(4) & "_Over"
 
-            sender.getImage = ImageList1.Images(tabName)
+            sender.Image = ImageList1.Images(tabName)
         Catch ex As Exception
 
         End Try
@@ -28,7 +28,7 @@ Partial Friend Class TabStrip
 
             tabName = tabName.Substring(4)
 
-            sender.getImage = ImageList1.Images(tabName)
+            sender.Image = ImageList1.Images(tabName)
         Catch ex As Exception
 
         End Try
@@ -72,7 +72,7 @@ Partial Friend Class TabStrip
         pn_Tab.Width = lb_TabText.Width + 18
     End Sub
 
-    Private Sub Panel2_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Panel2_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Panel2.SizeChanged
         Me.Width = pn_Tab.Right
     End Sub
 

@@ -39,6 +39,16 @@ Namespace TextDrawing
             End Get
         End Property
 
+        ''' <summary>
+        ''' Takes the formula text as Source and evaluates it at once, so BuildDescription, IsLoaded
+        ''' and Amount can be read straight after.
+        ''' </summary>
+        Public Sub New(ByVal text As String)
+            Initialize()
+            _formula = text
+            TryLoad()
+        End Sub
+
         Private Sub Initialize()
             _value = ""
             _formula = ""

@@ -1,4 +1,5 @@
 Imports SpreadsheetGear
+Imports az
 Imports Grid
 Imports Logging
 Imports Reporting
@@ -36,7 +37,7 @@ Partial Friend Class ReportPanel
                 ' The raw column text goes through a TableCell and its Value is read back. What
                 ' gets summed is whatever that cell yields from the text. Text that does not
                 ' convert to a number counts as 0.
-                cell.SetText(1, 1, cellText)
+                cell.Load(1, 1, cellText)
 
                 cellText = ValueConverter.ToText(cell.Value, "")
 
@@ -96,7 +97,7 @@ Partial Friend Class ReportPanel
             For i As Integer = 0 To rs.Length - 1
                 r = rs(i)
                 cellText = ValueConverter.ToText(r(StringTable.GetString(88320)), "")
-                rk.SetText(1, 1, cellText)
+                rk.Load(1, 1, cellText)
                 itemStr = ValueConverter.ToText(rk.Value, "").Trim.ToUpper
 
                 ' FillRowValues runs on the row in both branches before any mark is written. The
@@ -129,7 +130,7 @@ Partial Friend Class ReportPanel
                             refValue4 = ValueConverter.ToDouble(parts(7), 0)
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88464)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88476))
                             factor1 = ValueConverter.ToDouble(parts(0), 1)
@@ -139,27 +140,27 @@ Partial Friend Class ReportPanel
                             If factor1 = 0 Then factor1 = 1
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88484)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88496))
                             factor2 = ValueConverter.ToDouble(parts(0), 1)
                             If factor2 = 0 Then factor2 = 1
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88504)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88514))
                             factor3 = ValueConverter.ToDouble(parts(0), 1)
                             If factor3 = 0 Then factor3 = 1
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88522)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88538))
                             curItemStr = parts(0)
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88546)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88558))
                             ' Current values are divided by their factor so they can be compared
@@ -169,7 +170,7 @@ Partial Friend Class ReportPanel
                             curValue1 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor1))
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88566)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88580))
                             ' This value is scaled by factor1, the same factor as the previous
@@ -177,13 +178,13 @@ Partial Friend Class ReportPanel
                             curValue2 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor1))
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88588)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88600))
                             curValue3 = CDbl(IIf(factor2 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor2))
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88608)), "")
-                            rk.SetText(1, 1, cellText)
+                            rk.Load(1, 1, cellText)
                             cellText = ValueConverter.ToText(rk.Value, "")
                             parts = Split(cellText, StringTable.GetString(88618))
                             curValue4 = CDbl(IIf(factor3 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor3))
@@ -290,7 +291,7 @@ Partial Friend Class ReportPanel
 
         Dim rvRg As New TableCell(-1, -1, 0, 0)
         rvStr = ValueConverter.ToText(row(RangeStart), "")
-        rvRg.SetText(1, 1, rvStr)
+        rvRg.Load(1, 1, rvStr)
         rvNum = ValueConverter.ToDouble(rvRg.Value, 0)
         ' A group total of 0 skips the check. SumRowValues also returns 0 on an error or when no
         ' rows are found, so those cases never mark a difference. Otherwise any gap of 0.0001 or
@@ -360,7 +361,7 @@ Partial Friend Class ReportPanel
                 curRow = rs(i)
                 botRev = ValueConverter.ToText(curRow(StringTable.GetString(89558)), "")
 
-                botRevRg.SetText(1, 1, botRev)
+                botRevRg.Load(1, 1, botRev)
                 mCenBut = Trim(ValueConverter.ToText(botRevRg.Value, "")).ToUpper
 
                 If mCenBut <> "" Then

@@ -79,7 +79,7 @@ Partial Friend Class ReportPanel
                 row(StringTable.GetString(89846)) = 0
 
                 value = ValueConverter.ToText(row(StringTable.GetString(89862)), "")
-                cell.SetValue(1, 1, value)
+                cell.Load(1, 1, value)
                 text = ValueConverter.ToText(cell.Value, "").Trim.ToUpper
                 If text <> "" Then
                     ' This is an inclusive index range. Only values containing the separator
@@ -87,7 +87,7 @@ Partial Friend Class ReportPanel
                     ' "12". Values without the separator are left unchanged.
                     For j As Integer = RangeStart To GroupFourthColumn
                         value = ValueConverter.ToText(row(j), "")
-                        cell.SetValue(1, 1, value)
+                        cell.Load(1, 1, value)
                         value = ValueConverter.ToText(cell.Value, "")
                         parts = Split(value, StringTable.GetString(89874))
                         If parts.Length >= 2 Then
@@ -125,7 +125,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub ApplyWrongFilter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ApplyWrongFilter(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkHienCV_Sai.CheckedChanged
         Dim temprows() As DataRow
         Try
             If _dataTable Is Nothing Then Exit Sub
@@ -145,7 +145,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub ApplyUnansweredFilter(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ApplyUnansweredFilter(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkHienCV_ChuaTD.CheckedChanged
         Dim temprows() As DataRow
         Try
             If _dataTable Is Nothing Then Exit Sub
@@ -176,6 +176,7 @@ Partial Friend Class ReportPanel
             IsVerticalUpdate = True
             VScrollBar1.Value = 0
             IsVerticalUpdate = False
+            IsHorizontalUpdate = True
             HScrollBar1.Value = 0
             IsHorizontalUpdate = False
             RepaintGrid()
@@ -289,8 +290,8 @@ Partial Friend Class ReportPanel
     Private Sub AppendPage()
         Try
             If Cursor Is Nothing Then Exit Sub
-            ' GetFutValue(Me) is the bottom stop for stepping down.
-            If Cursor.Row = GetFutValue(Me) Then Exit Sub
+            ' GetLastId() is the bottom stop for stepping down.
+            If Cursor.Row = GetLastId() Then Exit Sub
             Cursor.Row += 1
             Cursor.Bounds = GetCellBounds(Cursor)
             RepaintGrid()
@@ -321,7 +322,7 @@ Partial Friend Class ReportPanel
             ColumnCount = _painter._columnKeys(_painter.ColumnKeyCount - 3)
             Cursor.Column = _painter._columnKeys(_painter.ColumnKeyCount - 1)
             IsHorizontalUpdate = True
-            HScrollBar1.Value = _painter.ColumnKeyCount - 1
+            HScrollBar1.Value = _painter.ColumnKeyCount - 3
             IsHorizontalUpdate = False
             RepaintGrid()
         Catch ex As Exception

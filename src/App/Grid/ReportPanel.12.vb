@@ -4,7 +4,7 @@ Namespace App.Grid
     Partial Friend Class ReportPanel
         Inherits UserControl
 
-        Private Sub OnGridKeyDown(sender As Object, e As KeyEventArgs)
+        Private Sub OnGridKeyDown(sender As Object, e As KeyEventArgs) Handles txt_Focus.KeyDown
             Dim nextRow As Integer
             Dim previousRow As Integer
             Try
@@ -13,7 +13,7 @@ Namespace App.Grid
                         e.SuppressKeyPress = True
                         ' The edit is committed first, so the page append sees the edited value.
                         If _isEditing Then
-                            fwd()
+                            CommitEdit()
                         End If
                         AppendPage()
                         Exit Sub
@@ -31,7 +31,7 @@ Namespace App.Grid
                             ' Assigning the scroll bar the Value it already has raises no
                             ' ValueChanged event, so the other call is made directly instead.
                             If VScrollBar1.Value = previousRow Then
-                                fvi()
+                                RepaintGrid()
                             Else
                                 VScrollBar1.Value = previousRow
                             End If
@@ -44,7 +44,7 @@ Namespace App.Grid
                             nextRow = Math.Min(_painter.GetRowOrdinal(Cursor.Row) + _pendingHeight, _painter.RowKeyCount() - 1)
                             Cursor.Row = _painter._rowKeys(nextRow)
                             If VScrollBar1.Value = nextRow Then
-                                IsFviSet(Me)
+                                RepaintGrid()
                             Else
                                 VScrollBar1.Value = nextRow
                             End If
@@ -73,7 +73,7 @@ Namespace App.Grid
                         ' dirty.
                         If Not (_isEditing And _isDirty2) Then
                             e.SuppressKeyPress = True
-                            IsFwdAvailable(Me)
+                            CommitEdit()
                             If My.Computer.Keyboard.CtrlKeyDown Then
                                 SyncHorizontalStart()
                             Else
@@ -86,40 +86,40 @@ Namespace App.Grid
                         ' cell.
                         e.SuppressKeyPress = True
                         If _isEditing Then
-                            fwd()
+                            CommitEdit()
                         End If
                         If My.Computer.Keyboard.CtrlKeyDown Then
                             ResetToFirstRow()
                         Else
-                            ExecuteStepZ(Me)
+                            TrimPages()
                         End If
                         Exit Sub
                     Case Keys.Right
                         If Not (_isEditing And _isDirty2) Then
                             e.SuppressKeyPress = True
-                            IsFwdAvailable(Me)
+                            CommitEdit()
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                ExecuteStepC(Me)
+                                SyncHorizontalEnd()
                             Else
-                                ExecuteStepD(Me)
+                                RebuildPages()
                             End If
                         End If
                         Exit Sub
                     Case Keys.Down
                         e.SuppressKeyPress = True
                         If _isEditing Then
-                            fwd()
+                            CommitEdit()
                         End If
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            ExecuteStepX(Me)
+                            SyncVerticalToEnd()
                         Else
-                            ExecuteStepY(Me)
+                            AppendPage()
                         End If
                         Exit Sub
                     ' Delete runs the same pair of calls as Ctrl+X.
                     Case Keys.Delete
                         fwi(True)
-                        fvi()
+                        RepaintGrid()
                         Exit Sub
                     ' Without Ctrl, the letter keys C, F, V, X, Y and Z fall through to the typing
                     ' handling after the Select. While editing, C, V, X, Y and Z exit here, so
@@ -127,7 +127,7 @@ Namespace App.Grid
                     Case Keys.C
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            RunFwgAction(Me)
+                            ApplyPendingUpdates()
                             Exit Sub
                         End If
                     Case Keys.F
@@ -145,30 +145,30 @@ Namespace App.Grid
                     Case Keys.V
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            ExecuteStepG(Me)
-                            IsFviSet(Me)
+                            LoadData()
+                            RepaintGrid()
                             Exit Sub
                         End If
                     Case Keys.X
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
                             fwi(True)
-                            fvi()
+                            RepaintGrid()
                             Exit Sub
                         End If
                     Case Keys.Y
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
                             If fwk() Then
-                                IsFviSet(Me)
+                                RepaintGrid()
                             End If
                             Exit Sub
                         End If
                     Case Keys.Z
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            If IsStepJReady(Me) Then
-                                IsFviSet(Me)
+                            If IsStepJReady() Then
+                                RepaintGrid()
                             End If
                             Exit Sub
                         End If
@@ -193,7 +193,7 @@ Namespace App.Grid
                     ' derived from the cursor's span.
                     Cursor.RowSpan = 1
                     Cursor.ColumnSpan = 1
-                    Cursor.Bounds = GetRectangleFromSz(_painter, Cursor)
+                    Cursor.Bounds = _painter.GetRangeBounds(Cursor)
                     fwa(False)
                 End If
             Catch ex As Exception
@@ -212,7 +212,7 @@ Namespace App.Grid
             Else
                 words = Split(searchText, Resources2.StringTable.GetString(90854))
                 Select Case matchMode
-                    Case mEnums.FindMatchEnum.Begin
+                    Case mEnums.FindMatchEnum.BeginWith
                         query = Resources2.StringTable.GetString(90860) & columnName & Resources2.StringTable.GetString(90866) & searchText & Resources2.StringTable.GetString(90878)
                     Case mEnums.FindMatchEnum.AnyMatch
                         ' The first word is always used, even when it is empty. Later empty words,
@@ -269,9 +269,9 @@ Retry:
 
                 lastId = GetLastId()
                 If direction = mEnums.VDirectionEnum.Down Then
-                    ' Going down from the last id returns the start row itself, since no later row
-                    ' can match. Going up from row 0 likewise returns 0.
-                    If startRow = lastId Then Return startRow
+                    ' Going down from the last id no later row can match, so nothing is found.
+                    ' Going up from row 0 returns 0.
+                    If startRow = lastId Then Return -1
                 End If
                 If direction = mEnums.VDirectionEnum.Up Then
                     If startRow = 0 Then Return 0
@@ -358,7 +358,7 @@ Retry:
         End Sub
 
         Friend Sub FindUp(searchText As String)
-            SetSearchDirection(Me, searchText, mEnums.VDirectionEnum.Up)
+            FindNextMatch(searchText, mEnums.VDirectionEnum.Up)
         End Sub
 
     End Class

@@ -22,7 +22,7 @@ Partial Friend Class ReportPanel
         ' At most two passes: one from the cursor, then one wrap to row 5 going down or to the
         ' last id going up. A second miss shows the message and leaves the cursor unchanged.
         Do
-            Dim index As Integer = FindMatchIndex(Me, text, Cursor.Column(), startRow, mEnums.FindMatchEnum.Containts, direction)
+            Dim index As Integer = FindRowIndex(text, Cursor.Column(), startRow, mEnums.FindMatchEnum.Containts, direction)
             If index >= 0 Then
                 foundRow = index
                 Exit Do
@@ -41,20 +41,20 @@ Partial Friend Class ReportPanel
 
         ' The column is read from the old cursor before it is replaced, so the match keeps the
         ' current column.
-        savedColumn = GetBcaValue(Cursor)
+        savedColumn = Cursor.Column
         Cursor = New TableCell(-1, -1, 0, 0)
-        SetBcdValue(Cursor, foundRow)
-        SetBcbValue(Cursor, savedColumn)
-        SetBchValue(Cursor, 1)
-        SetBcfValue(Cursor, 1)
-        Cursor.Bounds(GetBoundsFor(Me, Cursor))
+        Cursor.Row = foundRow
+        Cursor.Column = savedColumn
+        Cursor.RowSpan = 1
+        Cursor.ColumnSpan = 1
+        Cursor.Bounds = GetCellBounds(Cursor)
         IsVerticalUpdate = False
         SavedIndex = foundRow
-        IsFviSet(Me)
+        RepaintGrid()
         passCount = 0
     End Sub
 
-    Private Sub ConfirmClose(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub ConfirmClose(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CMS_Grid.Opening
         ' Cancels only the first close after the flag is set, then resets it so the next close
         ' goes through.
         If _contextMenuShown Then
@@ -63,7 +63,7 @@ Partial Friend Class ReportPanel
         End If
     End Sub
 
-    Private Sub RefreshGridData(ByVal sender As Object, ByVal e As EventArgs) Handles mnuS_OK.Click, mnuS_Error.Click, mnus_Clear.Click
+    Private Sub RefreshGridData(ByVal sender As Object, ByVal e As EventArgs) Handles OkMenuItem.Click, mnuS_Warnning.Click, mnuS_Error.Click, mnus_Clear.Click
         Try
             If Cursor Is Nothing Then Exit Sub
             ' Rows 0 to 4 cannot be marked.
@@ -71,21 +71,21 @@ Partial Friend Class ReportPanel
 
             Dim state As String = StringTable.GetString(91496)
             Dim itemName As Object = CallByName(sender, StringTable.GetString(91516), CallType.Get)
-            If CompareObjectsEqual(itemName, GetItemName(GetOkMenuItem(Me)), False) Then
+            If itemName = OkMenuItem.Name Then
                 state = StringTable.GetString(91528)
-            ElseIf CompareObjectsEqual(itemName, CType(GetWarningMenu(Me), ToolStripItem).Name, False) Then
+            ElseIf itemName = mnuS_Warnning.Name Then
                 state = StringTable.GetString(91536)
-            ElseIf CompareObjectsEqual(itemName, CType(GetErrorMenu(Me), ToolStripItem).Name, False) Then
+            ElseIf itemName = mnuS_Error.Name Then
                 state = StringTable.GetString(91556)
-            ElseIf CompareObjectsEqual(itemName, mnus_Clear.Name, False) Then
+            ElseIf itemName = mnus_Clear.Name Then
                 state = ""
             End If
 
             If state = StringTable.GetString(91570) Then Exit Sub
             If _dataTable Is Nothing Then Exit Sub
-            If CType(GetTableRows(_dataTable), DataRowCollection).Count = 0 Then Exit Sub
+            If _dataTable.Rows.Count = 0 Then Exit Sub
 
-            Dim firstRow As Integer = GetFuuValue(Me, Cursor.Row())
+            Dim firstRow As Integer = FindRowIndex(Cursor.Row())
             ' When the selection ends before its start, the range shrinks to the single row
             ' firstRow.
             Dim lastRow As Integer = FindIndexBefore(Cursor.Row())
@@ -95,11 +95,11 @@ Partial Friend Class ReportPanel
                     lastRow = firstRow
                 End If
                 Dim parts As String() = New String() {StringTable.GetString(91590), CStr(firstRow), StringTable.GetString(91616), CStr(lastRow), StringTable.GetString(91650)}
-                Dim rows As DataRow() = CType(SelectRowsWithSort(_dataTable, JoinStrings(parts), StringTable.GetString(91656)), DataRow())
+                Dim rows As DataRow() = _dataTable.Select(String.Concat(parts), StringTable.GetString(91656))
                 If rows Is Nothing Then Exit Sub
                 If rows.Length = 0 Then Exit Sub
                 For i As Integer = 0 To rows.Length - 1
-                    SetColumnValueByName(rows(i), StringTable.GetString(91676), state)
+                    rows(i)(StringTable.GetString(91676)) = state
                     ' The flag is 0 when the matching show box is checked, otherwise -1. Clearing
                     ' the mark always sets it to 0.
                     Select Case state
@@ -108,47 +108,47 @@ Partial Friend Class ReportPanel
                         Case StringTable.GetString(91714)
                             rows(i)(StringTable.GetString(91728)) = IIf(chkHienCV_Sai.Checked, 0, -1)
                         Case StringTable.GetString(91744)
-                            rows(i)(StringTable.GetString(91764)) = IIf(IsCheckedBox(chkHienCV_ChuaTD), 0, -1)
+                            rows(i)(StringTable.GetString(91764)) = IIf(chkHienCV_ChuaTD.Checked, 0, -1)
                         Case ""
                             rows(i)(StringTable.GetString(91780)) = 0
                     End Select
                 Next
             End If
-            RedrawGrid()
+            RepaintGrid()
         Catch ex As Exception
-            RecordProjectError(ex)
+            CompilerServices.ProjectData.SetProjectError(ex)
         End Try
     End Sub
 
     Private Sub ReloadView(ByVal sender As Object, ByVal e As EventArgs) Handles CutMenuItem.Click
         Try
-            ExecuteStepF(Me)
-            IsFviSet(Me)
+            ExecuteStepF()
+            RepaintGrid()
         Catch ex As Exception
-            RecordProjectError(ex)
+            CompilerServices.ProjectData.SetProjectError(ex)
         End Try
     End Sub
 
-    Private Sub ProcessPendingUpdates(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ProcessPendingUpdates(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Copy.Click
         Try
             ApplyPendingUpdates()
         Catch ex As Exception
-            RecordProjectError(ex)
+            CompilerServices.ProjectData.SetProjectError(ex)
         End Try
     End Sub
 
-    Private Sub InitializeData(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub InitializeData(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Paste.Click
         Try
             LoadData()
-            RedrawGrid()
+            RepaintGrid()
         Catch ex As Exception
             ' Unlike the other handlers, a failed load clears the error state instead of recording
             ' the error.
-            ClearProjectErrorState()
+            CompilerServices.ProjectData.ClearProjectError()
         End Try
     End Sub
 
-    Private Sub ResetState(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ResetState(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_RowInsert.Click
         EditRecord(False)
     End Sub
 
@@ -158,19 +158,19 @@ Partial Friend Class ReportPanel
 
     Private Sub ApplyColumnWidths(ByVal sender As Object, ByVal e As EventArgs) Handles chk_HienCotHS.CheckedChanged
         Try
-            If IsCheckedBox(chk_HienCotHS) Then
+            If chk_HienCotHS.Checked Then
                 ' Both arrays hold 24 widths and differ only in the last three, which are 50 when
                 ' checked and 0 otherwise.
                 Me._columnWidths2 = New Integer() {40, 35, 85, 540, 65, 0, 0, 0, 0, 0, 0, 0, 85, 80, 0, 80, 80, 0, 0, 0, 0, 50, 50, 50}
             Else
                 Me._columnWidths2 = New Integer() {40, 35, 85, 540, 65, 0, 0, 0, 0, 0, 0, 0, 85, 80, 0, 80, 80, 0, 0, 0, 0, 0, 0, 0}
             End If
-            _painter.SetColumnWidths(_columnWidths2, TotalWidth, ColumnCount)
+            _painter.BuildColumns(_columnWidths2, TotalWidth, ColumnCount)
             ' The key map is rebuilt after the new widths are set and before redrawing.
             RebuildKeyMap(-1)
-            RedrawGrid()
+            RepaintGrid()
         Catch ex As Exception
-            RecordProjectError(ex)
+            CompilerServices.ProjectData.SetProjectError(ex)
         End Try
     End Sub
 

@@ -29,6 +29,7 @@ Partial Friend Class ReportPanel
         Me.chkHienCV_Sai = New System.Windows.Forms.CheckBox
         Me.HScrollBar2 = New System.Windows.Forms.HScrollBar
         Me.HScrollBar1 = New System.Windows.Forms.HScrollBar
+        Me.Excel2003TabPanel1 = New TabControls.TabStrip
         Me.pn_Right = New System.Windows.Forms.Panel
         Me.VScrollBar1 = New System.Windows.Forms.VScrollBar
         Me.ImageList1 = New System.Windows.Forms.ImageList(Me._components)
@@ -173,6 +174,8 @@ Partial Friend Class ReportPanel
         Me.pn_Bottom.Controls.Add(Me.chkHienCV_ChuaTD)
         Me.pn_Bottom.Controls.Add(Me.chkHienCV_Sai)
         Me.pn_Bottom.Controls.Add(Me.HScrollBar2)
+        Me.pn_Bottom.Controls.Add(Me.HScrollBar1)
+        Me.pn_Bottom.Controls.Add(Me.Excel2003TabPanel1)
         Me.pn_Bottom.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.pn_Bottom.Location = New System.Drawing.Point(0, 469)
         Me.pn_Bottom.Name = "pn_Bottom"
@@ -240,10 +243,16 @@ Partial Friend Class ReportPanel
         '
         Me.HScrollBar1.Dock = System.Windows.Forms.DockStyle.Right
         Me.HScrollBar1.Location = New System.Drawing.Point(752, 0)
+        Me.HScrollBar1.LargeChange = 1
         Me.HScrollBar1.Maximum = 30
         Me.HScrollBar1.Name = "HScrollBar1"
         Me.HScrollBar1.Size = New System.Drawing.Size(255, 17)
         Me.HScrollBar1.TabIndex = 0
+        '
+        'Excel2003TabPanel1
+        '
+        Me.Excel2003TabPanel1.Dock = System.Windows.Forms.DockStyle.Right
+        Me.Excel2003TabPanel1.Name = "Excel2003TabPanel1"
         '
         'pn_Right
         '

@@ -59,7 +59,7 @@ Partial Friend Class ReportPanel
         Dim cell As New TableCell(-1, -1, 0, 0)
         For i As Integer = rows.Length - 1 To 0 Step -1
             cellText = ValueConverter.ToText(rows(i)(StringTable.GetString(84214)), "")
-            cell.SetText(1, 1, cellText)
+            cell.Load(1, 1, cellText)
             ' The check uses the text after it passes through the cell, trimmed and upper-cased,
             ' not the raw column value.
             Dim upperText As String = ValueConverter.ToText(cell.Value, "").Trim.ToUpper
@@ -89,7 +89,7 @@ Partial Friend Class ReportPanel
         Dim cell As New TableCell(-1, -1, 0, 0)
         For i As Integer = 0 To rows.Length - 1
             cellText = ValueConverter.ToText(rows(i)(StringTable.GetString(84320)), "")
-            cell.SetText(1, 1, cellText)
+            cell.Load(1, 1, cellText)
             upperText = ValueConverter.ToText(cell.Value, "").Trim.ToUpper
             If upperText <> "" Then
                 Return CInt(rows(i)(StringTable.GetString(84332)) - 1)
@@ -192,7 +192,7 @@ Partial Friend Class ReportPanel
             End If
 
             RebuildKeyMap(-1)
-            RedrawGrid()
+            RepaintGrid()
         Catch ex As Exception
             ErrorLogger.LogError(ex, StringTable.GetString(84568), "")
         End Try
@@ -220,7 +220,7 @@ Partial Friend Class ReportPanel
 
             RebuildKeyMap(-1)
 
-            RedrawGrid()
+            RepaintGrid()
         Catch ex As Exception
             ErrorLogger.LogError(ex, StringTable.GetString(84732), "")
         End Try
@@ -250,7 +250,7 @@ Partial Friend Class ReportPanel
         Dim g As Graphics
         ' This draws on the PictureBox image itself; the second icon is a copy with a vertical
         ' line through the same centre point (4, 4).
-        _expandIcon = CType(CType(Me.PicExpandBG, PictureBox).Image, Bitmap)
+        _expandIcon = CType(CType(Me.Pic_ExpandBG, PictureBox).Image, Bitmap)
         g = Graphics.FromImage(_expandIcon)
         g.DrawLine(Pens.Black, 2, 4, 6, 4)
         g.Dispose()

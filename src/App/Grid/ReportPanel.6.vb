@@ -36,7 +36,7 @@ Namespace App.Grid
             For col = 0 To TailThirdColumn
                 With rows(0)
                     cellText = az.ValueConverter.ToText(.Item(col), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
                         spanWidth = 0
@@ -63,7 +63,7 @@ Namespace App.Grid
                 End With
                 With rows(1)
                     cellText = az.ValueConverter.ToText(.Item(col), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
                         cellHeight = CInt(e.MeasureString(cellText, GridFont, New SizeF(_columnWidths2(col), 100), Separators.cyy).Height)
@@ -80,7 +80,7 @@ Namespace App.Grid
                 tallest = 0
                 For cellCol = 0 To TailThirdColumn
                     cellText = az.ValueConverter.ToText(.Item(cellCol), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
                         textSize = e.MeasureString(cellText, GridFont, New SizeF(_columnWidths2(cellCol), 100), Separators.cyy)
@@ -100,7 +100,7 @@ Namespace App.Grid
                     If dataCol >= ColumnCount Then
                         If _columnWidths2(dataCol) > 0 Then
                             cellText = az.ValueConverter.ToText(.Item(dataCol), "")
-                            cell.bbz(1, 1, cellText)
+                            cell.Load(1, 1, cellText)
                             cellText = CStr(cell.Value())
                             ' The text box starts one pixel lower and is one pixel shorter so the
                             ' text stays clear of the top border. The full rectangle below only
@@ -124,7 +124,7 @@ Namespace App.Grid
                     If _columnWidths2(leadCol) > 0 Then
                         spanWidth += _columnWidths2(leadCol)
                         cellText = az.ValueConverter.ToText(rows(1)(leadCol), "")
-                        cell.bbz(1, 1, cellText)
+                        cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(leadCol), cellHeight - 1)
                         e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -147,7 +147,7 @@ Namespace App.Grid
                     cellHeight = topHeight
                     x -= spanWidth
                     cellText = az.ValueConverter.ToText(rows(0)(LeadColumn), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
                     e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -163,7 +163,7 @@ Namespace App.Grid
                 If CurrentColumn >= ColumnCount Then
                     cellHeight = topHeight + bottomHeight
                     cellText = az.ValueConverter.ToText(rows(0)(CurrentColumn), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(CurrentColumn), cellHeight - 1)
                     e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -177,7 +177,7 @@ Namespace App.Grid
                 If RangeStart >= ColumnCount Then
                     cellHeight = topHeight + bottomHeight
                     cellText = az.ValueConverter.ToText(rows(0)(RangeStart), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(RangeStart), cellHeight - 1)
                     e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -194,7 +194,7 @@ Namespace App.Grid
                     If _columnWidths2(groupCol) > 0 Then
                         spanWidth += _columnWidths2(groupCol)
                         cellText = az.ValueConverter.ToText(rows(1)(groupCol), "")
-                        cell.bbz(1, 1, cellText)
+                        cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(groupCol), cellHeight - 1)
                         e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -213,7 +213,7 @@ Namespace App.Grid
                     cellHeight = topHeight
                     x -= spanWidth
                     cellText = az.ValueConverter.ToText(rows(0)(GroupStartColumn), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
                     e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -230,7 +230,7 @@ Namespace App.Grid
                     If _columnWidths2(summaryCol) > 0 Then
                         spanWidth += _columnWidths2(summaryCol)
                         cellText = az.ValueConverter.ToText(rows(1)(summaryCol), "")
-                        cell.bbz(1, 1, cellText)
+                        cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(summaryCol), cellHeight - 1)
                         e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -246,7 +246,7 @@ Namespace App.Grid
                     cellHeight = topHeight
                     x -= spanWidth
                     cellText = az.ValueConverter.ToText(rows(0)(SummaryStartColumn), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
                     e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -263,7 +263,7 @@ Namespace App.Grid
                     If _columnWidths2(tailCol) > 0 Then
                         spanWidth += _columnWidths2(tailCol)
                         cellText = az.ValueConverter.ToText(rows(1)(tailCol), "")
-                        cell.bbz(1, 1, cellText)
+                        cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(tailCol), cellHeight - 1)
                         e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
@@ -279,7 +279,7 @@ Namespace App.Grid
                     cellHeight = topHeight
                     x -= spanWidth
                     cellText = az.ValueConverter.ToText(rows(0)(TailStartColumn), "")
-                    cell.bbz(1, 1, cellText)
+                    cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
                     e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)

@@ -43,7 +43,7 @@ Namespace App.Grid
                 ' The type is compared trimmed and upper-cased. One value is folded into another
                 ' so that both take the same branches below.
                 ds1 = ValueConverter.ToText(c(StringTable.GetString(85126)), "")
-                rec.bbz(1, 1, ds1)
+                rec.Load(1, 1, ds1)
                 ds1 = CStr(rec.Value)
                 loai = UCase(Trim(ds1))
                 If loai = StringTable.GetString(85138) Then
@@ -64,7 +64,7 @@ Namespace App.Grid
 
                 maxh = 0
                 ds1 = ValueConverter.ToText(c(StringTable.GetString(85150)), "")
-                rec.bbz(1, 1, ds1)
+                rec.Load(1, 1, ds1)
                 ds1 = ValueConverter.ToText(rec.Value, "")
                 If ds1 <> "" Then
                     If loai = StringTable.GetString(85164) Or loai = StringTable.GetString(85172) Or loai = StringTable.GetString(85182) Or loai = StringTable.GetString(85188) Then
@@ -85,7 +85,7 @@ Namespace App.Grid
                 ' RowLimit serves both as the row's column index and as the index into the width
                 ' table.
                 ds1 = ValueConverter.ToText(c(RowLimit), "")
-                rec.bbz(1, 1, ds1)
+                rec.Load(1, 1, ds1)
                 ds1 = ValueConverter.ToText(rec.Value, "")
                 If ds1 <> "" Then
                     h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(RowLimit), 100)).Height)
@@ -105,7 +105,7 @@ Namespace App.Grid
                 ' inside the row only when h is at least twice MaxHeight.
                 For i As Integer = RangeStart To GroupFourthColumn
                     ds1 = ValueConverter.ToText(c(i), "")
-                    rec.bbz(1, 1, ds1)
+                    rec.Load(1, 1, ds1)
                     ds1 = ValueConverter.ToText(rec.Value, "")
                     If ds1 <> "" Then
                         h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(i), 100)).Height)
@@ -139,7 +139,7 @@ Namespace App.Grid
                 add = CInt(c(StringTable.GetString(85226)))
                 rec1 = New Rectangle(-2, y, TotalWidth + 4, h)
                 e.DrawString(CStr(add + 1), _headerFont, Brushes.Black, rec1, Separators.czb)
-                ApplyLayoutRect(_painter, add, New Rectangle(0, y, TotalWidth, h))
+                _painter.AddRow(add, New Rectangle(0, y, TotalWidth, h))
                 ' From here on, rec1 always holds the last drawn cell, and each column first does
                 ' x += rec1.Width to step past it. Starting with an empty rectangle makes the
                 ' first visible column begin exactly at TotalWidth. A column with zero width, or
@@ -157,7 +157,7 @@ Namespace App.Grid
                         If loai = StringTable.GetString(85246) Or loai = StringTable.GetString(85254) Or loai = StringTable.GetString(85264) Or loai = StringTable.GetString(85270) Then
                         ElseIf loai <> "" Then
                             ds1 = ValueConverter.ToText(c(StringTable.GetString(85278)), "")
-                            rec.bbz(1, 1, ds1)
+                            rec.Load(1, 1, ds1)
                             ds1 = CStr(rec.Value)
                             img = Nothing
                             Select Case ds1
@@ -182,7 +182,7 @@ Namespace App.Grid
                 If _columnWidths2(_minWidth) > 0 Then
                     If _minWidth >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85376)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x, y + 1, _columnWidths2(_minWidth), h - 1)
@@ -220,7 +220,7 @@ Namespace App.Grid
                 If _columnWidths2(_bottomMargin) > 0 Then
                     If _bottomMargin >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85424)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(_bottomMargin) - 3, h - 1)
@@ -251,7 +251,7 @@ Namespace App.Grid
                 If _columnWidths2(RowLimit) > 0 Then
                     If RowLimit >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85476)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' Splitting an empty string gives a single empty element, so a blank value
                         ' takes the one-part path and draws nothing. With two or more parts, only
@@ -287,7 +287,7 @@ Namespace App.Grid
                 If _columnWidths2(LeadColumn) > 0 Then
                     If LeadColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85500)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(LeadColumn) - 3, h - 1)
@@ -302,7 +302,7 @@ Namespace App.Grid
                 If _columnWidths2(SecondColumn) > 0 Then
                     If SecondColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85514)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         ' These columns use the Separators.cyw layout instead of the cell's own
@@ -319,7 +319,7 @@ Namespace App.Grid
                 If _columnWidths2(ThirdColumn) > 0 Then
                     If ThirdColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85526)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(ThirdColumn) - 3, h - 1)
@@ -334,7 +334,7 @@ Namespace App.Grid
                 If _columnWidths2(FourthColumn) > 0 Then
                     If FourthColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85536)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(FourthColumn) - 3, h - 1)
@@ -349,7 +349,7 @@ Namespace App.Grid
                 If _columnWidths2(FifthColumn) > 0 Then
                     If FifthColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85548)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(FifthColumn) - 3, h - 1)
@@ -364,7 +364,7 @@ Namespace App.Grid
                 If _columnWidths2(SixthColumn) > 0 Then
                     If SixthColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85558)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SixthColumn) - 3, h - 1)
@@ -379,9 +379,9 @@ Namespace App.Grid
                 ' The cell value is converted to a number with 0.0 as the fallback and then
                 ' formatted with Separators.cwa.
                 If _columnWidths2(CurrentColumn) > 0 Then
-                    If SixthColumn >= ColumnCount Then
+                    If CurrentColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85572)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
                         x += rec1.Width
@@ -399,7 +399,7 @@ Namespace App.Grid
                 If _columnWidths2(RangeStart) > 0 Then
                     If RangeStart >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85586)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = ValueConverter.ToText(rec.Value, "")
                         s = Split(ds1, StringTable.GetString(85594))
                         If s.Length = 1 Then
@@ -437,7 +437,7 @@ Namespace App.Grid
                 If _columnWidths2(GroupStartColumn) > 0 Then
                     If GroupStartColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85602)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85614))
                         If s.Length = 1 Then
@@ -470,7 +470,7 @@ Namespace App.Grid
                 If _columnWidths2(GroupSecondColumn) > 0 Then
                     If GroupSecondColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85622)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85636))
                         If s.Length = 1 Then
@@ -503,7 +503,7 @@ Namespace App.Grid
                 If _columnWidths2(GroupThirdColumn) > 0 Then
                     If GroupThirdColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85644)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = ValueConverter.ToText(rec.Value, "")
                         s = Split(ds1, StringTable.GetString(85656))
                         If s.Length = 1 Then
@@ -536,7 +536,7 @@ Namespace App.Grid
                 If _columnWidths2(GroupFourthColumn) > 0 Then
                     If GroupFourthColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85664)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85674))
                         If s.Length = 1 Then
@@ -572,7 +572,7 @@ CotTongHop:
                 If _columnWidths2(SummaryStartColumn) > 0 Then
                     If SummaryStartColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85682)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' Summary amounts are never split and are formatted with Separators.cwc.
                         ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
@@ -589,7 +589,7 @@ CotTongHop:
                 If _columnWidths2(SummarySecondColumn) > 0 Then
                     If SummarySecondColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85694)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
@@ -605,7 +605,7 @@ CotTongHop:
                 If _columnWidths2(SummaryThirdColumn) > 0 Then
                     If SummaryThirdColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85708)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
@@ -621,7 +621,7 @@ CotTongHop:
                 If _columnWidths2(SummaryFourthColumn) > 0 Then
                     If SummaryFourthColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85720)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
@@ -637,7 +637,7 @@ CotTongHop:
                 If _columnWidths2(TailStartColumn) > 0 Then
                     If TailStartColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85730)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' A value of exactly 1 is left blank; any other value is formatted with
                         ' Separators.cwd, so 1 and 1.0 show nothing while 2 is printed.
@@ -659,7 +659,7 @@ CotTongHop:
                 If _columnWidths2(TailSecondColumn) > 0 Then
                     If TailSecondColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85742)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
@@ -679,7 +679,7 @@ CotTongHop:
                 If _columnWidths2(TailThirdColumn) > 0 Then
                     If TailThirdColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85754)), "")
-                        rec.bbz(1, 1, ds1)
+                        rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""

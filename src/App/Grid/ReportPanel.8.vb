@@ -60,7 +60,7 @@ Namespace App.Grid
             Dim text As String
             For i As Integer = 0 To rows.Length - 1
                 text = ValueConverter.ToText(rows(i)(StringTable.GetString(86072)), "")
-                SetCellText(cell, 1, 1, text)
+                cell.Load(1, 1, text)
                 ' The text is read back through a cell, then trimmed and uppercased, so marker
                 ' matching ignores case and padding.
                 text = ValueConverter.ToText(cell.Value, "").Trim().ToUpper()
@@ -127,7 +127,7 @@ Namespace App.Grid
                     If row IsNot Nothing Then
                         Dim text As String = ValueConverter.ToText(row(StringTable.GetString(86150)), "")
                         Dim textCell As New TableCell(-1, -1, 0, 0)
-                        SetCellText(textCell, 1, 1, text)
+                        textCell.Load(1, 1, text)
                         text = ValueConverter.ToText(textCell.Value, "").ToUpper()
                         If text = StringTable.GetString(86162) Or text = StringTable.GetString(86170) Or text = StringTable.GetString(86180) Or text = StringTable.GetString(86186) Or text = StringTable.GetString(86192) Then
                             cell.Column = _bottomMargin
@@ -144,8 +144,8 @@ Namespace App.Grid
         End Function
 
         Private Function MergeCellRanges(ByVal first As TableCell, ByVal second As TableCell) As TableCell
-            ' A range that does not overlap is dropped, and the other is returned as is.
-            If Not first.Overlaps Then
+            ' A missing or non-overlapping range is dropped, and the other is returned as is.
+            If first Is Nothing OrElse Not first.Overlaps Then
                 Return second
             End If
             If Not second.Overlaps Then
@@ -154,7 +154,7 @@ Namespace App.Grid
             Dim topRow As Integer = Math.Min(first.Row, second.Row)
             Dim bottomRow As Integer = Math.Max(first.EndRow, second.EndRow)
             Dim leftColumn As Integer = Math.Min(first.Column, second.Column)
-            Dim rightColumn As Integer = Math.Max(GetBcjValue(first), GetBcjValue(second))
+            Dim rightColumn As Integer = Math.Max(first.EndColumn, second.EndColumn)
             Dim merged As New TableCell(topRow, leftColumn, bottomRow - topRow, rightColumn - leftColumn)
             merged.Bounds = _painter.GetRangeBounds(merged)
             Return merged
@@ -190,7 +190,7 @@ Namespace App.Grid
                 Cursor.Bounds = _painter.GetRangeBounds(Cursor)
                 ' Passing False lets callers select several cells before one repaint.
                 If refresh Then
-                    RefreshView()
+                    RepaintGrid()
                 End If
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(86200), "")
@@ -274,7 +274,7 @@ Namespace App.Grid
             End Try
         End Sub
 
-        Private Sub HandleMouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Private Sub HandleMouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs) Handles txt_Focus.MouseWheel
             Dim value As Integer = VScrollBar1.Value
             ' A standard wheel notch of 120 moves 120 \ 40 = 3 positions, and wheeling up lowers
             ' the value. Deltas under 40 move nothing because of integer division.
@@ -287,7 +287,7 @@ Namespace App.Grid
             VScrollBar1.Value = value
         End Sub
 
-        Private Sub HandleScrollValueChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Private Sub HandleScrollValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles VScrollBar1.ValueChanged
             If IsVerticalUpdate Then
                 Return
             End If
@@ -302,7 +302,7 @@ Namespace App.Grid
                 If _cellCache.ContainsKey(VScrollBar1.Value) Then
                     SavedIndex = CInt(_cellCache(VScrollBar1.Value))
                 End If
-                RefreshView()
+                RepaintGrid()
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(86460), "")
             End Try

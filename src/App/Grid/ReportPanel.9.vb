@@ -20,7 +20,7 @@ Partial Friend Class ReportPanel
             If Cursor IsNot Nothing Then
                 ' A right-click on the cell already selected keeps the selection; it opens the
                 ' menu only in column 0 and otherwise does nothing.
-                If IsSameSearchTerm(Cursor, clickedCell) Then
+                If Cursor = clickedCell Then
                     If Cursor.Column() = 0 Then
                         _contextMenuShown = True
                         CMS_State.Show(Pic_Main, e.Location)
@@ -30,12 +30,7 @@ Partial Friend Class ReportPanel
             End If
         End If
 
-        ' The delegate is copied to a local first, so a field cleared between the check and the
-        ' call cannot cause a null call.
-        Dim dragHandler As ActionHandler = _dragState
-        If dragHandler IsNot Nothing Then
-            dragHandler.Invoke()
-        End If
+        RaiseEvent SelectionChanged()
 
         If _isEditing Then
             CommitEdit()
@@ -56,10 +51,10 @@ Partial Friend Class ReportPanel
             If e.Y < FooterHeight Then
                 If Pic_Main.Cursor = Separators.SplitCursor Then
                     _inputText = StringTable.GetString(86822)
-                    _activeColumn = GetItemIndexAtPoint(Me, e.Location)
+                    _activeColumn = FindColumnBorder(e.Location)
                     ' _columnLimit is the smallest x at which HandleMouseMove will draw the drag
                     ' line.
-                    _columnLimit = ResolveIndex(Me, _activeColumn)
+                    _columnLimit = ComputeColumnOffset(_activeColumn)
                     Exit Sub
                 End If
             End If
@@ -70,7 +65,7 @@ Partial Friend Class ReportPanel
         txt_Focus.Focus()
         Dim rowAtMouse As Integer = _painter.FindRowAt(e.Y, -1)
 
-        If _dataTable.Rows.Count > 0 Then
+        If CountRows() > 0 Then
             If Cursor IsNot Nothing Then
                 If Cursor.Column() = 0 Then
                     Dim row As DataRow = FindRow(Cursor.Row())
@@ -79,7 +74,7 @@ Partial Friend Class ReportPanel
                         ' value the cell yields, not the stored text.
                         Dim cell As New TableCell(-1, -1, 0, 0)
                         Dim text As String = ValueConverter.ToText(row(StringTable.GetString(86852)), "")
-                        cell.SetValue(1, 1, text)
+                        cell.Load(1, 1, text)
                         text = ValueConverter.ToText(cell.Value(), "").ToUpper.Trim
                         ' Tooltips are set only for a non-empty status that is not one of the
                         ' excluded values.
@@ -110,10 +105,7 @@ Partial Friend Class ReportPanel
                         End If
                     End If
                 ElseIf Cursor.Row() > 0 Then
-                    Dim editHandler As CellChangedHandler = _editState
-                    If editHandler IsNot Nothing Then
-                        editHandler.Invoke(CStr(Cursor.RowSpan()) & StringTable.GetString(87464) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87476), FindRow(Cursor.Row()), Cursor)
-                    End If
+                    RaiseEvent RowsLoaded(CStr(Cursor.RowSpan()) & StringTable.GetString(87464) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87476), FindRow(Cursor.Row()), Cursor)
                 End If
             End If
         End If
@@ -129,9 +121,9 @@ Partial Friend Class ReportPanel
         End If
     End Sub
 
-    Private Sub HandleMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+    Private Sub HandleMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseMove
         ' Listeners are notified before the Try, so their errors are not logged here.
-        RaiseMouseMove(Me, e)
+        OnMouseMove(e)
         Try
             If e.Y < FooterHeight Then
                 If e.Button = MouseButtons.Left Then
@@ -170,23 +162,17 @@ Partial Friend Class ReportPanel
                     ' one-based row, e.g. column 2, row 5 gives the name of column 2 followed by
                     ' "6".
                     If hoverCell.ColumnSpan() + hoverCell.RowSpan() = 2 Then
-                        If ComputeMatchCount(Me) > 0 Then
+                        If CountRows() > 0 Then
                             If Cursor IsNot Nothing Then
                                 If Cursor.Row() > 4 Then
-                                    Dim editHandler As CellChangedHandler = _editState
-                                    If editHandler IsNot Nothing Then
-                                        editHandler.Invoke(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
-                                    End If
+                                    RaiseEvent RowsLoaded(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
                                 End If
                             End If
                         End If
                     ElseIf CountRows() > 0 Then
                         If Cursor IsNot Nothing Then
                             If Cursor.Row() > 4 Then
-                                Dim editHandler As CellChangedHandler = _editState
-                                If editHandler IsNot Nothing Then
-                                    editHandler.Invoke(CStr(Cursor.RowSpan()) & StringTable.GetString(87512) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87524), FindRow(Cursor.Row()), Cursor)
-                                End If
+                                RaiseEvent RowsLoaded(CStr(Cursor.RowSpan()) & StringTable.GetString(87512) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87524), FindRow(Cursor.Row()), Cursor)
                             End If
                         End If
                     End If
@@ -214,7 +200,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub HandleMouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+    Private Sub HandleMouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Pic_Main.MouseUp
         Dim newWidth As Integer
         Try
             If e.Button = MouseButtons.Left Then
@@ -228,9 +214,9 @@ Partial Friend Class ReportPanel
                         newWidth = 1
                     End If
                     _columnWidths2(_activeColumn) = newWidth
-                    ApplyIndexRange(_painter, _columnWidths2, TotalWidth, ColumnCount)
+                    _painter.BuildColumns(_columnWidths2, TotalWidth, ColumnCount)
                     LoadRowIndexes()
-                    RedrawGrid()
+                    RepaintGrid()
                     ' Clearing _inputText ends resize mode, so later moves draw no guide line.
                     _inputText = ""
                 End If
@@ -238,12 +224,9 @@ Partial Friend Class ReportPanel
                 ' A Shift release only extends the selection and does not report a cell.
                 If Not My.Computer.Keyboard.ShiftKeyDown Then
                     If Cursor IsNot Nothing Then
-                        If ComputeMatchCount(Me) > 0 Then
+                        If CountRows() > 0 Then
                             If Cursor.Row() >= 0 Then
-                                Dim editHandler As CellChangedHandler = _editState
-                                If editHandler IsNot Nothing Then
-                                    editHandler.Invoke(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
-                                End If
+                                RaiseEvent RowsLoaded(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
                             End If
                         End If
                     End If
@@ -272,7 +255,7 @@ Partial Friend Class ReportPanel
             formula = ""
 
             text = ValueConverter.ToText(row(SecondColumn), "")
-            cell.SetValue(1, 1, text)
+            cell.Load(1, 1, text)
             factor = ValueConverter.ToDouble(cell.Value(), 0.0)
             If factor <> 0 Then
                 total *= factor
@@ -281,7 +264,7 @@ Partial Friend Class ReportPanel
             End If
 
             text = ValueConverter.ToText(row(ThirdColumn), "")
-            cell.SetValue(1, 1, text)
+            cell.Load(1, 1, text)
             factor = ValueConverter.ToDouble(cell.Value(), 0.0)
             If factor <> 0 Then
                 total *= factor
@@ -290,7 +273,7 @@ Partial Friend Class ReportPanel
             End If
 
             text = ValueConverter.ToText(row(FourthColumn), "")
-            cell.SetValue(1, 1, text)
+            cell.Load(1, 1, text)
             factor = ValueConverter.ToDouble(cell.Value(), 0.0)
             If factor <> 0 Then
                 total *= factor
@@ -299,7 +282,7 @@ Partial Friend Class ReportPanel
             End If
 
             text = ValueConverter.ToText(row(FifthColumn), "")
-            cell.SetValue(1, 1, text)
+            cell.Load(1, 1, text)
             factor = ValueConverter.ToDouble(cell.Value(), 0.0)
             If factor <> 0 Then
                 total *= factor
@@ -308,7 +291,7 @@ Partial Friend Class ReportPanel
             End If
 
             text = ValueConverter.ToText(row(SixthColumn), "")
-            cell.SetValue(1, 1, text)
+            cell.Load(1, 1, text)
             factor = ValueConverter.ToDouble(cell.Value(), 0.0)
             If factor <> 0 Then
                 total *= factor
@@ -375,14 +358,14 @@ Partial Friend Class ReportPanel
                 ' row from being calculated.
                 loaded = False
                 text = Trim(ValueConverter.ToText(row(StringTable.GetString(87886)), ""))
-                cell.SetValue(1, 1, text)
+                cell.Load(1, 1, text)
                 text = ValueConverter.ToText(cell.Value(), "")
                 If text <> "" Then
                     label = New TextLabel(text)
                     row(StringTable.GetString(87900)) = label.BuildDescription()
-                    loaded = label.get_IsLoaded()
+                    loaded = label.IsLoaded
                     If loaded Then
-                        row(StringTable.GetString(87914)) = label.get_Amount()
+                        row(StringTable.GetString(87914)) = label.Amount
                     End If
                 End If
                 ' Rows without a loaded amount get the product of their factor columns.

@@ -160,8 +160,6 @@ Partial Friend Class ReportPanel
     Private _hoverBrush As SolidBrush
     Friend PreviousCell As TableCell
     Private _dragStart As Point
-    Private _dragState As ActionHandler
-    Private _editState As CellChangedHandler
     Private _inputText As String
     Friend SavedIndex As Integer
     Friend _pendingHeight As Integer

@@ -280,6 +280,9 @@ Public Module mEnums
         BeginWith
         Containts
         EndWith
+        AnyMatch
+        AllMatch
+        BeginFirstWord
     End Enum
 #End Region
 #End Region
