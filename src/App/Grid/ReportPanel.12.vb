@@ -116,7 +116,7 @@ Namespace App.Grid
                             AppendPage()
                         End If
                         Exit Sub
-                    ' Delete runs the same pair of calls as Ctrl+X.
+                    ' Delete clears like Ctrl+X, without the copy.
                     Case Keys.Delete
                         fwi(True)
                         RepaintGrid()
@@ -152,7 +152,7 @@ Namespace App.Grid
                     Case Keys.X
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            fwi(True)
+                            ExecuteStepF()
                             RepaintGrid()
                             Exit Sub
                         End If

@@ -110,7 +110,7 @@ Namespace App.Grid
                 cell.Column = _painter.FindColumnAt(pt.X, -1)
                 ' Header rows 0 to 2 span from _minWidth through TailThirdColumn. In rows 3 and 4,
                 ' columns up to RangeStart become one two-row block starting at row 3, and other
-                ' row 3 hits become a four-column block at GroupStartColumn.
+                ' row 3 hits become the caption block (Group, Summary or Tail) under the click.
                 If cell.Row <= 2 Then
                     cell.Column = _minWidth
                     cell.ColumnSpan = TailThirdColumn - _minWidth + 1
@@ -119,8 +119,16 @@ Namespace App.Grid
                         cell.Row = 3
                         cell.RowSpan = 2
                     ElseIf cell.Row = 3 Then
-                        cell.Column = GroupStartColumn
-                        cell.ColumnSpan = 4
+                        If cell.Column >= TailStartColumn Then
+                            cell.Column = TailStartColumn
+                            cell.ColumnSpan = 3
+                        ElseIf cell.Column >= SummaryStartColumn Then
+                            cell.Column = SummaryStartColumn
+                            cell.ColumnSpan = 4
+                        Else
+                            cell.Column = GroupStartColumn
+                            cell.ColumnSpan = 4
+                        End If
                     End If
                 ElseIf cell.Column >= _bottomMargin And cell.Column <= TailThirdColumn Then
                     Dim row As DataRow = FindRow(cell.Row)
@@ -251,6 +259,7 @@ Namespace App.Grid
                 If _dataTable IsNot Nothing Then
                     If _dataTable.Rows.Count > 0 Then
                         Dim rows() As DataRow = _dataTable.Select(StringTable.GetString(86398), StringTable.GetString(86420))
+                        _painter.LoadRowKeys(rows)
                         If rows IsNot Nothing Then
                             If rows.Length > 0 Then
                                 For i As Integer = 0 To rows.Length - 1
