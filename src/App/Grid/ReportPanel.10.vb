@@ -3,6 +3,7 @@ Imports Grid
 Imports Logging
 Imports Reporting
 Imports Resources2
+Imports az
 
 Namespace App.Grid
 Partial Friend Class ReportPanel

@@ -1,0 +1,142 @@
+Namespace Reporting
+    ''' <summary>
+    ''' The program's shared constants and settings: separators of the stored texts, the fonts,
+    ''' text formats and cursors of the grid and the printout, column ids, flags and the grid
+    ''' row builder.
+    ''' </summary>
+    Public Module Separators
+
+        ' Separators. Each is a different control character that no user types, so none can occur
+        ' inside a field, and texts joined with one can be nested inside texts joined with another.
+        ''' <summary>Between the fields of a line, record or list.</summary>
+        Public Const Separator As String = ChrW(1)
+        ''' <summary>Between the rows of an imported table.</summary>
+        Public Const RecordSeparator As String = ChrW(2)
+        ''' <summary>Between the parts of a described table cell (stored inside Separator lines).</summary>
+        Public Const Field As String = ChrW(3)
+        ''' <summary>Between the lines inside a section of a settings file.</summary>
+        Public Const ItemSeparator As String = ChrW(4)
+        ''' <summary>Between the records of an entry index.</summary>
+        Public Const eCR As String = ChrW(5)
+        ' The saved-table format: header | payload, settings | sections, section, key-value pair,
+        ' key | value.
+        Public Const cxr As String = ChrW(6)
+        Public Const cxt As String = ChrW(7)
+        Public Const cxu As String = ChrW(14)
+        Public Const cyj As String = ChrW(15)
+        Public Const cyi As String = ChrW(16)
+        ''' <summary>Fixed first part of the saved-table file key.</summary>
+        Public Const cvo As String = "TableKey"
+
+        ' Decimals of the grid's number columns (passed to ValueConverter.GetColorText).
+        Public Const cwa As Integer = 2
+        Public Const cwb As Integer = 2
+        Public Const cwc As Integer = 0
+        Public Const cwd As Integer = 2
+
+        ' Ids of the searchable grid columns, by their letter.
+        Public Const cwf As Integer = 0
+        Public Const cwg As Integer = 1
+        Public Const cwh As Integer = 2
+        Public Const cwi As Integer = 3
+        Public Const cwj As Integer = 4
+        Public Const cws As Integer = 13
+        Public Const cwt As Integer = 14
+        Public Const cwu As Integer = 15
+        Public Const cwv As Integer = 16
+
+        ''' <summary>Path of the current document, printed by the header and footer codes.</summary>
+        Public cwe As String = ""
+        ''' <summary>When False the grid builds no key map and does not scroll.</summary>
+        Public IsActive As Boolean = True
+        ''' <summary>Whether the print preview shows the margin guides.</summary>
+        Public ShowMarginGrids As Boolean = False
+        ''' <summary>Whether the printer's hard-margin offsets are added to the margins.</summary>
+        Public ApplyOffset As Boolean = False
+        ''' <summary>Whether the guides of the print preview can be dragged.</summary>
+        Public daa As Boolean = True
+
+        ''' <summary>Culture for reading workbooks.</summary>
+        Public ReadOnly Property Culture As Globalization.CultureInfo
+            Get
+                Return Globalization.CultureInfo.CurrentCulture
+            End Get
+        End Property
+
+        ' Fonts.
+        Public ReadOnly TitleFont As New Font("Times New Roman", 14, FontStyle.Bold)
+        Public ReadOnly SubtitleFont As New Font("Times New Roman", 12, FontStyle.Bold Or FontStyle.Italic)
+        ''' <summary>Label font of the grid's typed rows.</summary>
+        Public ReadOnly czs As New Font("Microsoft Sans Serif", 8.25F, FontStyle.Italic)
+        ''' <summary>Page header and footer font.</summary>
+        Public ReadOnly czt As New Font("Times New Roman", 10)
+        ''' <summary>Group heading font.</summary>
+        Public ReadOnly HeaderFont As New Font("Times New Roman", 10, FontStyle.Bold)
+
+        ' Text formats.
+        ''' <summary>Grid text: left, top.</summary>
+        Public ReadOnly cyv As StringFormat = MakeFormat(StringAlignment.Near, StringAlignment.Near)
+        ''' <summary>Grid numbers: right, top.</summary>
+        Public ReadOnly cyw As StringFormat = MakeFormat(StringAlignment.Far, StringAlignment.Near)
+        ''' <summary>Left, middle.</summary>
+        Public ReadOnly cyx As StringFormat = MakeFormat(StringAlignment.Near, StringAlignment.Center)
+        ''' <summary>Centre, middle.</summary>
+        Public ReadOnly cyy As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center)
+        ''' <summary>Right, middle.</summary>
+        Public ReadOnly cyz As StringFormat = MakeFormat(StringAlignment.Far, StringAlignment.Center)
+        ''' <summary>Row numbers: centre, middle, one line.</summary>
+        Public ReadOnly czb As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center, StringFormatFlags.NoWrap)
+        Public ReadOnly CENTER_ALIGNED As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center)
+        ''' <summary>Group heading text: centre, middle.</summary>
+        Public ReadOnly TextFormat As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center)
+
+        Private Function MakeFormat(ByVal alignment As StringAlignment, ByVal lineAlignment As StringAlignment, Optional ByVal flags As StringFormatFlags = 0) As StringFormat
+            Dim result As New StringFormat(flags)
+            result.Alignment = alignment
+            result.LineAlignment = lineAlignment
+            Return result
+        End Function
+
+        ' Cursors (read when used, so that loading this module needs no display).
+        ''' <summary>Over a column border of the grid header.</summary>
+        Public ReadOnly Property SplitCursor As Cursor
+            Get
+                Return Cursors.VSplit
+            End Get
+        End Property
+        ''' <summary>Elsewhere in the grid header.</summary>
+        Public ReadOnly Property HeaderCursor As Cursor
+            Get
+                Return Cursors.Hand
+            End Get
+        End Property
+        ''' <summary>Over the grid cells.</summary>
+        Public ReadOnly Property NormalCursor As Cursor
+            Get
+                Return Cursors.Default
+            End Get
+        End Property
+        ''' <summary>Over the print preview picture.</summary>
+        Public ReadOnly Property czh As Cursor
+            Get
+                Return Cursors.Default
+            End Get
+        End Property
+
+        ''' <summary>Whether the point lies in the rectangle (hit test of a print guide).</summary>
+        Public Function dal(ByVal pt As Point, ByVal rect As Rectangle) As Boolean
+            Return rect.Contains(pt)
+        End Function
+
+        ''' <summary>
+        ''' The item array of one grid row, in column order: 24 display values, the row number,
+        ''' 0, and 11 further texts (the 36th is the row kind).
+        ''' </summary>
+        Public Function CreateRow(ByVal a1 As String, ByVal a2 As String, ByVal a3 As String, ByVal a4 As String, ByVal a5 As String, ByVal a6 As String, ByVal a7 As String, ByVal a8 As String, ByVal a9 As String, ByVal a10 As String, ByVal a11 As String, ByVal a12 As String, ByVal a13 As String, ByVal a14 As String, ByVal a15 As String, ByVal a16 As String, ByVal a17 As String, ByVal a18 As String, ByVal a19 As String, ByVal a20 As String, ByVal a21 As String, ByVal a22 As String, ByVal a23 As String, ByVal a24 As String, ByVal rowNo As Integer, ByVal zero As Integer, ByVal a27 As String, ByVal a28 As String, ByVal a29 As String, ByVal a30 As String, ByVal a31 As String, ByVal a32 As String, ByVal a33 As String, ByVal a34 As String, ByVal a35 As String, ByVal a36 As String, ByVal a37 As String) As Object()
+            Return New Object() {a1, a2, a3, a4, a5, a6, a7, a8, a9, a10, a11, a12, a13, a14, a15, a16, a17, a18, a19, a20, a21, a22, a23, a24, rowNo, zero, a27, a28, a29, a30, a31, a32, a33, a34, a35, a36, a37}
+        End Function
+
+        ' ---- Part-specific tables (Entries, Defaults, BangDonGia_ProvinceName) are added below by their parts. ----
+
+    End Module
+End Namespace
