@@ -1,0 +1,112 @@
+Imports System.Globalization
+Imports System.Text
+Imports System.Threading
+Imports Xunit
+
+Public Class HelperModulesTests
+
+    Private Shared Sub WithCulture(ByVal name As String, ByVal body As Action)
+        Dim saved As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New CultureInfo(name)
+        Try
+            body()
+        Finally
+            Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BlobCodec_RoundTripsWithItsKeyAndRefusesOthers()
+        Dim data As Byte() = Encoding.UTF8.GetBytes("Bảng lương" & Reporting.Separators.Separator & "12")
+        Dim encoded As Byte() = Security.BlobCodec.Encode(data, "key A")
+        Dim err As Exception = Nothing
+        Assert.NotEqual(data, encoded)
+        Assert.Equal(data, Security.BlobCodec.Decode(encoded, "key A", err))
+        Assert.Null(err)
+        ' A wrong key (the settings loader tries several in turn) and foreign bytes give Nothing and an error.
+        Assert.Null(Security.BlobCodec.Decode(encoded, "key B", err))
+        Assert.NotNull(err)
+        err = Nothing
+        Assert.Null(Security.BlobCodec.Decode(data, "key A", err))
+        Assert.NotNull(err)
+    End Sub
+
+    <Fact>
+    Public Sub ValueConverter_ReadsNumbersInTheCurrentCultureAndFallsBackToDefaults()
+        WithCulture("vi-VN", Sub()
+                                 Assert.Equal(1.5, az.ValueConverter.ToDouble("1,5", 0))
+                                 Assert.Equal(1.5, az.ValueConverter.ToDouble(CStr(1.5), 0))
+                                 Assert.Equal("1.234.567,89", az.ValueConverter.GetColorText(1234567.891, 2, False, True))
+                             End Sub)
+        WithCulture("en-US", Sub()
+                                 Assert.Equal(1.5, az.ValueConverter.ToDouble(" 1.5 ", 0))
+                                 Assert.Equal("1234.5", az.ValueConverter.GetColorText(1234.5, 2, False, False))
+                             End Sub)
+        Assert.Equal(7.0, az.ValueConverter.ToDouble("abc", 7))
+        Assert.Equal(3.0, az.ValueConverter.ToDouble(DBNull.Value, 3))
+        Assert.Equal(2.0, az.ValueConverter.ToDouble(2, 0))
+        Assert.Equal(12, az.ValueConverter.ToInteger("12", 0))
+        Assert.Equal(4, az.ValueConverter.ToInteger(Nothing, 4))
+        Assert.Equal("d", az.ValueConverter.ToText(Nothing, "d"))
+        Assert.Equal("d", az.ValueConverter.ToText(DBNull.Value, "d"))
+        Assert.Equal("5", az.ValueConverter.ToText(5, "d"))
+        ' Zero is blank unless asked for.
+        Assert.Equal("", az.ValueConverter.GetColorText(0, 2, False, True))
+        Assert.Equal("0", az.ValueConverter.GetColorText(0, 4, True, False))
+    End Sub
+
+    <Fact>
+    Public Sub ValueConverter_TextAndStyleConversions()
+        ' Kind 2 (Unicode font) keeps the text; 0 reads TCVN3 codes, 1 reads VNI letter-and-mark codes.
+        Assert.Equal("Vieät", az.ValueConverter.ConvertText("Vieät", 2))
+        Assert.Equal("Việt đá", az.ValueConverter.ConvertText("Vi" & ChrW(&HD6) & "t " & ChrW(&HAE) & ChrW(&HB8), 0))
+        Assert.Equal("Việt Trường", az.ValueConverter.ConvertText("Vieät Tröôøng", 1))
+        ' Painting the selection twice erases it.
+        Dim c As Color = Color.FromArgb(200, 10, 120, 250)
+        Assert.NotEqual(c, az.ValueConverter.dff(c))
+        Assert.Equal(c, az.ValueConverter.dff(az.ValueConverter.dff(c)))
+        Assert.Equal(c, az.ValueConverter.ToColor(az.ValueConverter.ColorToString(c)))
+        Dim f As Font = az.ValueConverter.ToFont(az.ValueConverter.FontToString(New Font(FontFamily.GenericSerif, 12, FontStyle.Bold)))
+        Assert.Equal(12.0F, f.Size)
+        Assert.Equal(FontStyle.Bold, f.Style)
+        Assert.NotNull(az.ValueConverter.ToFont(""))
+    End Sub
+
+    <Fact>
+    Public Sub Separators_AreDistinctUntypedCharacters()
+        Dim all As String() = {Reporting.Separators.Separator, Reporting.Separators.RecordSeparator, Reporting.Separators.Field,
+                               Reporting.Separators.ItemSeparator, Reporting.Separators.eCR, Reporting.Separators.cxr,
+                               Reporting.Separators.cxt, Reporting.Separators.cxu, Reporting.Separators.cyj, Reporting.Separators.cyi}
+        Assert.Equal(all.Length, all.Distinct().Count())
+        For Each s As String In all
+            Assert.True(s.Length > 0 AndAlso s.All(Function(ch) Char.IsControl(ch) AndAlso ch <> vbTab AndAlso ch <> vbCr AndAlso ch <> vbLf), "separator " & AscW(s(0)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ColumnNames2_LettersAndFormulas()
+        Assert.Equal("A", be.ColumnNames2.ToColumnName(0))
+        Assert.Equal("Z", be.ColumnNames2.ToColumnName(25))
+        Assert.Equal("AB", be.ColumnNames2.ToColumnName(27))
+        Assert.Equal("AAA", be.ColumnNames2.ToColumnName(702))
+        Assert.Equal("", be.ColumnNames2.ToColumnName(-1))
+        Assert.Equal(15.0, be.ColumnNames2.Evaluate("2*(3+4.5)", False))
+        Assert.Equal(3.5, be.ColumnNames2.Evaluate("7/2", False))
+        Assert.Null(be.ColumnNames2.Evaluate("abc", False))
+        Assert.Null(be.ColumnNames2.Evaluate("", False))
+        Assert.Null(be.ColumnNames2.Evaluate("1/0", False))
+    End Sub
+
+    <Fact>
+    Public Sub DateFormatter_FindsDatesInTextAndPrintsThem()
+        Assert.Equal(New Date(2024, 3, 15, 8, 30, 5), bc.DateFormatter.ChuyenChuoiThanhNgayThangNamGio("<td>Cập nhật 15/03/2024 08:30:05</td>"))
+        Assert.Equal(New Date(2013, 2, 1), bc.DateFormatter.ChuyenChuoiThanhNgayThangNamGio("31/02/2024 is no date; 1/2/2013 is"))
+        Assert.Equal(New Date(2020, 12, 31, 23, 59, 0), bc.DateFormatter.ChuyenChuoiThanhNgayThangNamGio("at 2020-12-31T23:59"))
+        Assert.Equal(Date.MinValue, bc.DateFormatter.ChuyenChuoiThanhNgayThangNamGio("no date here 123"))
+        Dim d As New Date(2024, 12, 25, 14, 5, 0)
+        Assert.Equal("25/12/2024", bc.DateFormatter.djw(d))
+        Assert.Equal("25/12/2024 14:05", bc.DateFormatter.djy(d))
+        Assert.Equal(d.Date, bc.DateFormatter.ChuyenChuoiThanhNgayThangNamGio(bc.DateFormatter.djw(d)))
+    End Sub
+
+End Class
