@@ -1,23 +1,18 @@
-Imports System.Globalization
-Imports System.Text
-Imports System.Threading
-Imports Xunit
-
 Public Class HelperModulesTests
 
     Private Shared Sub WithCulture(ByVal name As String, ByVal body As Action)
-        Dim saved As CultureInfo = Thread.CurrentThread.CurrentCulture
-        Thread.CurrentThread.CurrentCulture = New CultureInfo(name)
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(name)
         Try
             body()
         Finally
-            Thread.CurrentThread.CurrentCulture = saved
+            Threading.Thread.CurrentThread.CurrentCulture = saved
         End Try
     End Sub
 
     <Fact>
     Public Sub BlobCodec_RoundTripsWithItsKeyAndRefusesOthers()
-        Dim data As Byte() = Encoding.UTF8.GetBytes("Bảng lương" & Reporting.Separators.Separator & "12")
+        Dim data As Byte() = Text.Encoding.UTF8.GetBytes("Bảng lương" & Reporting.Separators.Separator & "12")
         Dim encoded As Byte() = Security.BlobCodec.Encode(data, "key A")
         Dim err As Exception = Nothing
         Assert.NotEqual(data, encoded)
