@@ -19,6 +19,7 @@ Partial Class MainForm
     Private Sub InitializeComponent()
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
+        Me.UTienLuong1 = New Formulas.FormulaPanel()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -39,11 +40,18 @@ Partial Class MainForm
         Me.ProgressBar1.TabIndex = 1
         Me.ProgressBar1.Visible = False
         '
+        'UTienLuong1
+        '
+        Me.UTienLuong1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.UTienLuong1.Name = "UTienLuong1"
+        Me.UTienLuong1.TabIndex = 2
+        '
         'MainForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(984, 661)
+        Me.Controls.Add(Me.UTienLuong1)
         Me.Controls.Add(Me.ProgressBar1)
         Me.Controls.Add(Me.MenuStrip1)
         Me.MainMenuStrip = Me.MenuStrip1
@@ -58,5 +66,6 @@ Partial Class MainForm
 
     Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+    Friend WithEvents UTienLuong1 As Formulas.FormulaPanel
 
 End Class

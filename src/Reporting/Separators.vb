@@ -138,5 +138,14 @@ Namespace Reporting
 
         ' ---- Part-specific tables (Entries, Defaults, BangDonGia_ProvinceName) are added below by their parts. ----
 
+        ' ---- Entries (grid part) ----
+        ''' <summary>
+        ''' The unit-price catalogue ReportPanel.ProcessImport checks rows against: code -> fields joined
+        ''' by Separator. A Hashtable, so a missing code reads as Nothing. Nothing fills it in the
+        ''' program, so it starts empty.
+        ''' </summary>
+        Public Entries As New Hashtable
+        ' ---- end Entries ----
+
     End Module
 End Namespace

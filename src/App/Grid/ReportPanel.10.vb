@@ -1,5 +1,4 @@
 Imports SpreadsheetGear
-Imports az
 Imports Grid
 Imports Logging
 Imports Reporting
