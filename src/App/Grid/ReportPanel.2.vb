@@ -174,8 +174,8 @@ Partial Friend Class ReportPanel
         Me.pn_Bottom.Controls.Add(Me.chkHienCV_ChuaTD)
         Me.pn_Bottom.Controls.Add(Me.chkHienCV_Sai)
         Me.pn_Bottom.Controls.Add(Me.HScrollBar2)
-        Me.pn_Bottom.Controls.Add(Me.HScrollBar1)
         Me.pn_Bottom.Controls.Add(Me.Excel2003TabPanel1)
+        Me.pn_Bottom.Controls.Add(Me.HScrollBar1)
         Me.pn_Bottom.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.pn_Bottom.Location = New System.Drawing.Point(0, 469)
         Me.pn_Bottom.Name = "pn_Bottom"
