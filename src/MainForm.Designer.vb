@@ -20,11 +20,13 @@ Partial Class MainForm
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
         Me.UTienLuong1 = New Formulas.FormulaPanel()
+        Me.mnuTinhLai = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
         'MenuStrip1
         '
+        Me.MenuStrip1.Items.Add(Me.mnuTinhLai)
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Renderer = New ToolStripRendering.FlatToolStripRenderer()
@@ -39,6 +41,11 @@ Partial Class MainForm
         Me.ProgressBar1.Size = New System.Drawing.Size(984, 14)
         Me.ProgressBar1.TabIndex = 1
         Me.ProgressBar1.Visible = False
+        '
+        'mnuTinhLai
+        '
+        Me.mnuTinhLai.Name = "mnuTinhLai"
+        Me.mnuTinhLai.Text = "Tính lại bảng lương"
         '
         'UTienLuong1
         '
@@ -67,5 +74,6 @@ Partial Class MainForm
     Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
     Friend WithEvents UTienLuong1 As Formulas.FormulaPanel
+    Friend WithEvents mnuTinhLai As System.Windows.Forms.ToolStripMenuItem
 
 End Class

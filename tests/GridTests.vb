@@ -245,7 +245,7 @@ Public Class GridTests
                  grid.mnu_RowInsert.PerformClick()         ' insert: the renumbering Select
                  grid.OkMenuItem.PerformClick()            ' state mark: the menu item's name property
                  grid.chkHienCV_Sai.Checked = False        ' state filter: the status Select
-                 grid.RefreshGrid()                        ' recompute: the amount column is missing
+                 Form().mnuTinhLai.PerformClick()          ' recompute (MainForm menu): the amount column is missing
                  Raise(grid.txt_Focus, "OnKeyDown", New KeyEventArgs(Keys.F2))   ' edit: FindRow's filter
                  grid.mnu_Copy.PerformClick()
                  Raise(grid.txt_Focus, "OnKeyDown", New KeyEventArgs(Keys.Delete))
