@@ -259,13 +259,18 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub TabStrip_HoverSwapsTheButtonImage()
+    Public Sub HoverImages_TabStripAndSearchButtonsSwapTheirImage()
         OnUi(Sub()
                  Dim tabs As TabControls.TabStrip = Panel().Excel2003TabPanel1
                  Dim before As Image = tabs.cmd_TabBack.Image
                  Raise(tabs.cmd_TabBack, "OnMouseEnter", EventArgs.Empty)
                  Assert.NotNull(tabs.cmd_TabBack.Image)
                  Assert.NotSame(before, tabs.cmd_TabBack.Image)
+                 Dim bar As SearchBar.SearchBarControl = Form().UTienLuong1.UFormulaBar1
+                 Raise(bar.cmd_FindPrev, "OnMouseEnter", EventArgs.Empty)
+                 Assert.NotNull(bar.cmd_FindPrev.Image)
+                 Raise(bar.cmd_FindNext, "OnMouseEnter", EventArgs.Empty)
+                 Assert.NotNull(bar.cmd_FindNext.Image)
              End Sub)
     End Sub
 

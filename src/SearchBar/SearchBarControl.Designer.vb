@@ -161,9 +161,9 @@ Namespace SearchBar
             '
             Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
             Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
-            Me.ImageList1.Images.SetKeyName(0, "")
-            Me.ImageList1.Images.SetKeyName(1, "")
-            Me.ImageList1.Images.SetKeyName(2, "")
+            Me.ImageList1.Images.SetKeyName(0, "view-zoom-actual-24_94107.png")
+            Me.ImageList1.Images.SetKeyName(1, "view-zoom-actual-11_94103.png")
+            Me.ImageList1.Images.SetKeyName(2, "view-zoom-actual_94104.png")
             Me.ImageList1.Images.SetKeyName(3, "view-zoom-actual-11_94098.png")
             '
             'SearchBarControl
