@@ -147,5 +147,39 @@ Namespace Reporting
         Public Entries As New Hashtable
         ' ---- end Entries ----
 
+        ' ---- Defaults (settings part) ----
+        ''' <summary>
+        ''' The built-in default catalogue the templates fall back to: DefaultValues holds catalogue
+        ''' lines by item code (as a template's Cache), DefaultFiles composition lists by list key (as
+        ''' a template's Values). Nothing fills them in the program, so they start empty.
+        ''' </summary>
+        Friend NotInheritable Class Defaults
+            Friend Shared ReadOnly DefaultValues As New Hashtable
+            Friend Shared ReadOnly DefaultFiles As New Hashtable
+
+            ''' <summary>The catalogue item of that code, or Nothing.</summary>
+            Friend Shared Function FindItem(ByVal name As String) As j.TextValue
+                Dim text As String = Convert.ToString(DefaultValues(name))
+                If text = "" Then Return Nothing
+                Dim item As New j.TextValue(text)
+                If item.GetKey() = "" Then Return Nothing
+                Return item
+            End Function
+
+            ''' <summary>
+            ''' A node of the catalogue item of that code with Number1 = amount under parent, or
+            ''' Nothing. flag and section are taken as the one caller passes them: no use of them
+            ''' can be worked out from it, and the catalogue holds no templates.
+            ''' </summary>
+            Friend Shared Function CreateItem(ByVal code As String, ByVal flag As Boolean, ByVal amount As Double, ByVal parent As App.Model.ModelNode, ByVal section As String) As App.Model.ModelNode
+                Dim item As j.TextValue = FindItem(code)
+                If item Is Nothing Then Return Nothing
+                Dim node As App.Model.ModelNode = item.ToNode(amount)
+                node.SetParent(parent)
+                Return node
+            End Function
+        End Class
+        ' ---- end Defaults ----
+
     End Module
 End Namespace
