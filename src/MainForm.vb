@@ -3,8 +3,18 @@
 ''' </summary>
 Friend Class MainForm
 
+    Private Sub mnuTinhLai_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuTinhLai.Click
+        UTienLuong1.GridTL1.RefreshGrid()
+    End Sub
+
     Private Sub BudgetSourceMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BudgetSourceMenuItem.Click
         Using form As New App.TrackedForms.TrackingForm
+            form.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub PriceListMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles PriceListMenuItem.Click
+        Using form As New PriceTool.PriceListForm
             form.ShowDialog(Me)
         End Using
     End Sub

@@ -117,6 +117,33 @@ Public Class MiscTests
 
 #Region "Jobs"
     <Fact>
+    Public Sub PriceListMenuItemChecksTheServerAndListsOneRowPerProvinceTable()
+        Dim server As Sockets.TcpListener = StartServer(New Dictionary(Of String, Byte()) From {{"/", Text.Encoding.UTF8.GetBytes("<html>Cập nhật 14/12/2026 08:30</html>")}})
+        Dim main As MainForm = StartTests.StartProgram()
+        Try
+            ' Nothing answers on the first address: the dialog says the connection is lost.
+            My.MySettings.Default("PriceListCheckUrl") = "http://127.0.0.1:1/"
+            main.BeginInvoke(Sub() main.PriceListMenuItem.PerformClick())
+            WaitFor(Function() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().Any(Function(f) f.lb_ConnectError.Visible), "the connection-lost label")
+            main.Invoke(Sub() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().First().Button1.PerformClick())
+            ' The loopback server's page carries a date after 2012: one row per table, sorted by key.
+            My.MySettings.Default("PriceListCheckUrl") = BaseUrl(server)
+            My.MySettings.Default("PriceListDownloadUrl") = BaseUrl(server) & "tables/"
+            main.BeginInvoke(Sub() main.PriceListMenuItem.PerformClick())
+            WaitFor(Function() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().Any(Function(f) f.pn_DSDonGia.Controls.OfType(Of FileDownloader.DownloadItem)().Count() = 63), "the province rows")
+            Dim rows As FileDownloader.DownloadItem() = CType(main.Invoke(Function() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().First().pn_DSDonGia.Controls.OfType(Of FileDownloader.DownloadItem)().OrderBy(Function(r) r.Top).ToArray()), FileDownloader.DownloadItem())
+            Assert.Equal("An Giang", rows(0).GetTitleText())
+            Assert.Equal(BaseUrl(server) & "tables/AnGiang.rar", rows(0).GetSourceUrl())
+            Assert.Equal(bf.AppEnvironment.GetDataFolder(), rows(0).GetTargetFolder())
+            Assert.Equal("", rows(0).lb_DaCo.Text)
+            Assert.Equal("Yên Bái", rows(62).GetTitleText())
+            main.Invoke(Sub() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().First().Button1.PerformClick())
+        Finally
+            server.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DownloadedArchiveIsUnpackedByTheExtractionDialog()
         Dim folder As String = NewFolder()
         Dim archive As String = IO.Path.Combine(folder, "HaNoi.rar")
@@ -173,6 +200,79 @@ Public Class MiscTests
         Assert.Equal("Bính Dần", chart.LunarMonthPillar)
         Assert.Equal("Giáp Thìn", chart.DayPillar)
         Assert.Equal(29.0, chart.Offset)
+    End Sub
+#End Region
+
+#Region "Price adjustment"
+    ''' <summary>A catalogue line of template "A": code and price.</summary>
+    Private Shared Function CatalogueLine(ByVal code As String, ByVal price As String) As String
+        Return New j.TextValue("name " & code, code, "", "unit", "", "", price, "", "", "", "").Serialize()
+    End Function
+
+    ''' <summary>One price-adjustment line: item code, quantity, kind and group columns.</summary>
+    Private Shared Function PriceLine(ByVal code As String, ByVal quantity As String, ByVal kind As String, ByVal group As String) As String
+        Dim c As String = Resources2.StringTable.GetString(2500)
+        Return "x" & c & code & c & quantity & c & kind & c & group
+    End Function
+
+    ''' <summary>Template "A" with the catalogue items VL01, VL02 and SC01; item DG1 holds the given lines.</summary>
+    Private Shared Function PriceTemplates(ByVal lines As String()) As App.Settings.SettingsStore
+        Dim e As New Payroll.SettingsStore
+        e.Status = "A"
+        For Each code As String In {"VL01", "VL02", "SC01"}
+            e.Cache(code) = CatalogueLine(code, "100")
+        Next
+        e.Values("DG1") = String.Join(Reporting.Separators.Separator, lines)
+        Dim store As New App.Settings.SettingsStore
+        store.LoadEntries("")
+        store.PutEntry(e)
+        store.SetActiveKey("A")
+        Return store
+    End Function
+
+    <Fact>
+    Public Sub PriceAdjustmentLoadsTheGroupsAndMergesThem()
+        Dim primary As String = Resources2.StringTable.GetString(2506)
+        Dim repair As String = Resources2.StringTable.GetString(2520)
+        Dim store As App.Settings.SettingsStore = PriceTemplates(New String() {
+            PriceLine("VL01", "2", "K", primary), PriceLine("VL02", "1", "K", Resources2.StringTable.GetString(2512)),
+            PriceLine("SC01", "3", repair, primary), PriceLine("VL01", "1", repair, primary),
+            PriceLine("VL02", "5", "K", Resources2.StringTable.GetString(2610)), PriceLine("VL02", "4", "K", Resources2.StringTable.GetString(2618))})
+        Dim calc As New Pricing.PriceCalculator
+        Assert.True(calc.LoadItemsFromLine("dg1", store, New Hashtable From {{"VL02", 7}}))
+        ' Lines go to the production, repair (by kind), third and fourth groups by their group column.
+        Assert.Equal({2, 2, 1, 1}, {calc.GetPrimaryItems().Length, calc.GetSecondaryItems().Length, calc.GetTertiaryItems().Length, calc.GetQuaternaryItems().Length})
+        Assert.Contains("VL02", calc.GetTertiaryItems()(0).GetStore().bhj())
+        ' Merging keeps the production items first, then the repair items.
+        Dim merged As App.Model.ModelNode() = calc.MergeItems()
+        Assert.Equal(calc.GetPrimaryItems().Concat(calc.GetSecondaryItems()).ToArray(), merged)
+        ' Every node reads its values under other hidden keys than it writes them: from here on
+        ' each value reads as empty, so nothing is collected, rolled up or reported.
+        Assert.Equal(0.0, calc.TotalPrimaryRate(Zendaria.Enums.mEnums.GiaEnum.GiaGoc))
+        Assert.Null(calc.CollectMatchingItems())
+        Assert.False(calc.UpdateItemValues())
+        Assert.NotEqual("", calc.BuildItemSummary())
+        Assert.Equal("", calc.BuildItemReport())
+    End Sub
+
+    <Fact>
+    Public Sub PriceLinesThatCannotBeReadStopTheLoad()
+        Dim primary As String = Resources2.StringTable.GetString(2506)
+        Dim calc As New Pricing.PriceCalculator
+        ' A code no template lists, or no code, loads nothing.
+        Assert.False(calc.LoadItemsFromLine("NONE", PriceTemplates(New String() {PriceLine("VL01", "1", "K", primary)})))
+        Assert.False(calc.LoadItemsFromLine("", PriceTemplates(New String() {PriceLine("VL01", "1", "K", primary)})))
+        Assert.True(calc.IsReady())
+        ' An unknown item: a stand-in node in the production group, Nothing in the third group;
+        ' lines of any other group are skipped.
+        Assert.True(calc.LoadItemsFromLine("DG1", PriceTemplates(New String() {PriceLine("XX", "1", "K", primary), PriceLine("XX", "1", "K", Resources2.StringTable.GetString(2610)), PriceLine("VL01", "1", "K", "other")})))
+        Assert.NotNull(calc.GetPrimaryItems()(0))
+        Assert.Null(calc.GetTertiaryItems()(0))
+        Assert.Null(calc.GetSecondaryItems())
+        ' A line with fewer than five columns stops the load; the lines before it stay loaded.
+        Assert.False(calc.LoadItemsFromLine("DG1", PriceTemplates(New String() {PriceLine("VL01", "1", "K", primary), "x" & Resources2.StringTable.GetString(2500) & "VL02"})))
+        Assert.Single(calc.GetPrimaryItems())
+        Assert.False(calc.IsReady())
     End Sub
 #End Region
 
