@@ -21,6 +21,8 @@ Partial Class MainForm
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
         Me.UTienLuong1 = New Formulas.FormulaPanel()
         Me.mnuTinhLai = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuPrintPreview = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuPrint = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -32,6 +34,18 @@ Partial Class MainForm
         Me.MenuStrip1.Renderer = New ToolStripRendering.FlatToolStripRenderer()
         Me.MenuStrip1.Size = New System.Drawing.Size(984, 24)
         Me.MenuStrip1.TabIndex = 0
+        Me.MenuStrip1.Items.Add(Me.mnuPrintPreview)
+        Me.MenuStrip1.Items.Add(Me.mnuPrint)
+        '
+        'mnuPrintPreview
+        '
+        Me.mnuPrintPreview.Name = "mnuPrintPreview"
+        Me.mnuPrintPreview.Text = "Xem trước khi in"
+        '
+        'mnuPrint
+        '
+        Me.mnuPrint.Name = "mnuPrint"
+        Me.mnuPrint.Text = "In"
         '
         'ProgressBar1
         '
@@ -75,5 +89,7 @@ Partial Class MainForm
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
     Friend WithEvents UTienLuong1 As Formulas.FormulaPanel
     Friend WithEvents mnuTinhLai As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrintPreview As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrint As System.Windows.Forms.ToolStripMenuItem
 
 End Class

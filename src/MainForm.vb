@@ -7,4 +7,12 @@ Friend Class MainForm
         UTienLuong1.GridTL1.RefreshGrid()
     End Sub
 
+    Private Sub mnuPrintPreview_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuPrintPreview.Click
+        bo.AppState.IN_XU_LY_XEM_TRUOC()
+    End Sub
+
+    Private Sub mnuPrint_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuPrint.Click
+        bo.AppState.INN2Paper_Use_Excel()
+    End Sub
+
 End Class

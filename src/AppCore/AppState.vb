@@ -1,4 +1,4 @@
-Imports System.Drawing.Printing
+﻿Imports System.Drawing.Printing
 
 Namespace AppCore
 Friend Module AppState
@@ -12,6 +12,19 @@ Friend Module AppState
     ''' Sizes are in hundredths of an inch, so 827 x 1169 is 8.27 x 11.69 inches, A4.
     ''' </summary>
     Friend PaperSize_Default As PaperSize = New PaperSize(Resources2.StringTable.GetString(73976), 827, 1169)
+    ''' <summary>
+    ''' The paper every page is laid out on. It starts as the built-in A4 above; the preview replaces it
+    ''' with the A4 size the default printer reports, and the print dialog gives it to the printer.
+    ''' </summary>
+    Friend CurrentPaperSize As PaperSize = PaperSize_Default
+    ''' <summary>
+    ''' Set once the printer's A4 size has been found, so the preview looks it up only once.
+    ''' </summary>
+    Friend IsPaperSizeLoaded As Boolean = False
+    ''' <summary>
+    ''' The preview's "old-style group printing" check box. No page routine reads it.
+    ''' </summary>
+    Friend PrintGroupOldStyle As Boolean = False
     Friend KHONG_CO_PHAN_MEM_GO_CHU_THAP_PHAN_VAN_TAY As Boolean = False
 
     Private FLAG_CLOSE_AFTER_PRINT As Boolean = False
@@ -92,7 +105,8 @@ Friend Module AppState
 
             Dim str As String() = New String(PrinterSettings.InstalledPrinters.Count - 1) {}
 
-            PrinterSettings.InstalledPrinters.CopyTo(str, 0)
+            ' Mono's printer list has no CopyTo (NotImplementedException), so the names are copied one by one.
+            PrinterSettings.InstalledPrinters.Cast(Of String)().ToArray().CopyTo(str, 0)
             Return str
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(74140), "")

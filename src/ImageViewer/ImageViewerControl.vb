@@ -321,6 +321,11 @@ Namespace ImageViewer
 
 #Region "pic_Main.MouseMove"
         Private Sub pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pic_Main.MouseMove
+            ' While no button is held, the guide under the pointer (in page units) is remembered, so
+            ' a press on it keeps the press point and the release moves that guide.
+            If Separators.daa AndAlso e.Button = MouseButtons.None Then
+                fi_PicSave = GetPicName(New Point(CInt(e.X * fi_ImageWidth / pic_Main.Width), CInt(e.Y * fi_ImageHeight / pic_Main.Height)))
+            End If
         End Sub
 #End Region
 

@@ -23,7 +23,7 @@ Friend Class PageSetupForm
             Dim w As Integer = bo.AppState.CurrentPrintOptions.GetPageHeight()
             Dim h As Integer = CInt(w * pic_Header.Height / pic_Header.Width)
             Dim b As New Bitmap(w, h)
-            Dim ph As New Zendaria.Zendaria.EtaPrint.cPageHeader
+            Dim ph As New Zendaria.Zendaria.ZendariaPrint.cPageHeader
             ph.Sections = _headerText
             ' The header is drawn in a 20 pixel band starting 17 pixels below the top, with the
             ' same left edge and width as the print rectangle.
@@ -78,8 +78,8 @@ Friend Class PageSetupForm
     Private Sub frmPrint_Load(ByVal Sender As Object, ByVal MyArgs As EventArgs) Handles MyBase.Load
         Try
             With bo.AppState.CurrentPrintOptions
-                ' Commas are shown as dots. The OK handler turns them back into commas before
-                ' parsing.
+                ' Commas are shown as dots. The OK handler turns them back into the culture's
+                ' decimal mark before parsing.
                 txt_MarginLeft.Text = .LeftMarginFactor.ToString.Replace(",", ".")
                 txt_MarginRight.Text = .RightMarginFactor.ToString.Replace(",", ".")
                 txt_MarginTop.Text = .TopMarginFactor.ToString.Replace(",", ".")
@@ -134,34 +134,34 @@ Friend Class PageSetupForm
             Dim s As String = txt_MarginLeft.Text
             ' An empty field is saved as 10, not as 0 or as the value it held before.
             If s = "" Then s = "10"
-            s = s.Replace(".", ",")
+            s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             ' The result goes through CStr and then CSng, both using the current culture, so it is
             ' stored as a Single.
             s = CStr(az.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.LeftMarginFactor = CSng(s)
             s = txt_MarginRight.Text
             If s = "" Then s = "10"
-            s = s.Replace(".", ",")
+            s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.RightMarginFactor = CSng(s)
             s = txt_MarginTop.Text
             If s = "" Then s = "10"
-            s = s.Replace(".", ",")
+            s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.TopMarginFactor = CSng(s)
             s = txt_MarginBottom.Text
             If s = "" Then s = "10"
-            s = s.Replace(".", ",")
+            s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.BottomMarginFactor = CSng(s)
             s = txt_MarginHeader.Text
             If s = "" Then s = "10"
-            s = s.Replace(".", ",")
+            s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.HeaderFactor = CSng(s)
             s = txt_MarginFooter.Text
             If s = "" Then s = "10"
-            s = s.Replace(".", ",")
+            s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.SpacingFactor = CSng(s)
             ' This is reached only after all six fields have been stored.
@@ -206,7 +206,7 @@ Friend Class PageSetupForm
         Try
             Dim f As New App.HeaderFooter.HeaderFooterDialog()
             f.Text = "Kopfzeile definieren"
-            f.SetFormat(cb_Header.Text)
+            f.Format = cb_Header.Text
             If f.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 _headerText = f.Format()
                 Dim found As Boolean = False
@@ -244,9 +244,10 @@ Friend Class PageSetupForm
     Private Sub cmd_Footer_Click(ByVal Sender As Object, ByVal MyArgs As EventArgs) Handles cmd_Footer.Click
         Dim f As New App.HeaderFooter.HeaderFooterDialog()
         f.Text = "Fußline definieren"
-        f.SetFormat(cb_Footer.Text)
+        f.IsFooter = True
+        f.Format = cb_Footer.Text.Replace("^", "|")
         If f.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            _footerText = f.Format()
+            _footerText = f.Format().Replace("|", "^")
             Dim found As Boolean = False
             Dim c As Integer
             For c = 0 To cb_Footer.Items.Count - 1

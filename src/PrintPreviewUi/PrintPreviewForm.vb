@@ -100,7 +100,7 @@ Partial Friend Class PrintPreviewForm
                     With New PrinterSettings
                         For Each Pg In .PaperSizes
                             If Pg.Kind = PaperKind.A4 Then
-                                bo.AppState.DefaultPaperSize = Pg
+                                bo.AppState.CurrentPaperSize = Pg
                                 bo.AppState.IsPaperSizeLoaded = True
                                 Exit For
                             End If

@@ -28,6 +28,11 @@ Partial Friend Class PageLayout
     Friend Collate As Boolean
     Friend UseColor As Boolean
     Friend Copies As Integer
+    ''' <summary>
+    ''' The total page count that the header and footer codes print. The report sets it before it
+    ''' draws a page.
+    ''' </summary>
+    Friend dvw As Integer
 
     Public Sub New()
         Bootstrap.AppBootstrap.RegisterInstance(Me)
@@ -80,11 +85,11 @@ Partial Friend Class PageLayout
         If IsPrinting() Then
             ' The strip of page beyond the print area is added only when it is positive. An empty
             ' or oversized print area adds nothing.
-            If GetPageHeight() - GetPrintArea().Bottom > 0 Then
+            If Not GetPrintArea().IsEmpty AndAlso GetPageHeight() - GetPrintArea().Bottom > 0 Then
                 edge = CInt(edge + (GetPageHeight() - GetPrintArea().Bottom))
             End If
         Else
-            If GetPageHeight() - GetPrintArea().Right > 0 Then
+            If Not GetPrintArea().IsEmpty AndAlso GetPageHeight() - GetPrintArea().Right > 0 Then
                 edge = CInt(edge + (GetPageHeight() - GetPrintArea().Right))
             End If
         End If
@@ -94,11 +99,11 @@ Partial Friend Class PageLayout
     Friend Function RightEdge() As Single
         Dim edge As Integer = CInt(BottomMarginFactor * UnitScale)
         If IsPrinting() Then
-            If GetPageWidth() - GetPrintArea().Right > 0 Then
+            If Not GetPrintArea().IsEmpty AndAlso GetPageWidth() - GetPrintArea().Right > 0 Then
                 edge = CInt(edge + (GetPageWidth() - GetPrintArea().Right))
             End If
         Else
-            If GetPageWidth() - GetPrintArea().Bottom > 0 Then
+            If Not GetPrintArea().IsEmpty AndAlso GetPageWidth() - GetPrintArea().Bottom > 0 Then
                 edge = CInt(edge + (GetPageWidth() - GetPrintArea().Bottom))
             End If
         End If
@@ -114,6 +119,16 @@ Partial Friend Class PageLayout
         End If
         Return edge
     End Function
+
+    ''' <summary>
+    ''' What the header and footer codes add to a 1-based page number: with the start number
+    ''' (PageSpacing) at 5, page 1 prints as 5.
+    ''' </summary>
+    Friend ReadOnly Property dvz() As Integer
+        Get
+            Return PageSpacing - 1
+        End Get
+    End Property
 
     Friend Function GetSpacing() As Single
         Return SpacingFactor * UnitScale
@@ -183,6 +198,8 @@ Partial Friend Class PageLayout
             Dim position As Integer
             With bo.AppState.CurrentPrintOptions
                 area = .GetPrintArea()
+                ' An empty print area (no printer chosen yet) stands for the whole sheet, as in the edges.
+                If area.IsEmpty Then area = New RectangleF(0, 0, bo.AppState.CurrentPaperSize.Width, bo.AppState.CurrentPaperSize.Height)
                 pageHeight = .GetPageHeight()
                 pageWidth = .GetPageWidth()
                 ' This reads the shared CurrentPrintOptions, not this instance. Each guide is a
@@ -226,7 +243,9 @@ Partial Friend Class PageLayout
             .Collate = Collate
             ' CShort throws OverflowException when Copies is above 32767.
             .Copies = CShort(Copies)
-            .PrintRange = PrintRange
+            ' Mono's PrinterSettings takes no CurrentPage: the current page goes as Selection, which the
+            ' print dialog and the report read as the current page too.
+            .PrintRange = If(PrintRange = System.Drawing.Printing.PrintRange.CurrentPage, System.Drawing.Printing.PrintRange.Selection, PrintRange)
             .FromPage = FromPage
             .ToPage = ToPage
         End With

@@ -8,7 +8,9 @@ Namespace PrintingUi
     Friend Class PrintDialog
 
 #Region "Members"
-        Private _printerSettings As PrinterSettings
+        ' Set before InitializeComponent runs: the designer checks a range option, and its handler
+        ' writes into this object before any caller has passed one in.
+        Private _printerSettings As PrinterSettings = New PrinterSettings
 #End Region
 
 #Region "Properties"
@@ -46,7 +48,7 @@ Namespace PrintingUi
                     ' The printer list is filled only once, so calling this again does not add
                     ' duplicates.
                     If cb_Printers.Items.Count = 0 Then
-                        cb_Printers.Items.AddRange(bo.AppState.ezs())
+                        cb_Printers.Items.AddRange(bo.AppState.Get_ListPrinter_SystemInstall())
                     End If
                     ' In a DropDownList this selects the matching item. An unknown name leaves
                     ' SelectedIndex at -1.
@@ -82,7 +84,7 @@ Namespace PrintingUi
                     pic_Collate.Image = ImageList1.Images.Item("Collate.bmp")
                 End If
                 If cb_Printers.Items.Count = 0 Then
-                    cb_Printers.Items.AddRange(bo.AppState.ezs())
+                    cb_Printers.Items.AddRange(bo.AppState.Get_ListPrinter_SystemInstall())
                 End If
             Catch ex As Exception
                 Logging.ErrorLogger.LogError(ex, "Lỗi tại Collate_CheckedChanged", "")
@@ -114,8 +116,8 @@ Namespace PrintingUi
         Private Sub Do_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Printers.SelectedIndexChanged
             Try
                 _printerSettings.PrinterName = CStr(cb_Printers.Items(cb_Printers.SelectedIndex))
-                _printerSettings.DefaultPageSettings.PaperSize = bo.AppState.ezl
-                bo.AppState.CurrentPrintOptions.dxb(_printerSettings.DefaultPageSettings.PrintableArea)
+                _printerSettings.DefaultPageSettings.PaperSize = bo.AppState.CurrentPaperSize
+                bo.AppState.CurrentPrintOptions.SetPrintArea(_printerSettings.DefaultPageSettings.PrintableArea)
                 ' The WMI lookup runs on the next timer tick, not inside this handler.
                 Timer_GetPrinterInfo.Enabled = True
             Catch ex As Exception
@@ -146,7 +148,7 @@ Namespace PrintingUi
                 For Each printer As Object In printers
                     ' With no matching name the labels keep the previous printer's details.
                     If printer.Name = printerName Then
-                        lb_prStatus.Text = Zendaria.Zendaria.ZendariaPrint.prEnums.GetPrinterStatus(CByte(az.ValueConverter.ToInteger(printer.PrinterStatus, 0)))
+                        lb_prStatus.Text = Zendaria.Zendaria.EtaPrint.prEnums.GetPrinterStatus(CByte(az.ValueConverter.ToInteger(printer.PrinterStatus, 0)))
                         lb_prType.Text = az.ValueConverter.ToText(printer.DriverName, "")
                         lb_prWhere.Text = az.ValueConverter.ToText(printer.PortName, "")
                         lb_prComment.Text = az.ValueConverter.ToText(printer.Comment, "")
@@ -168,7 +170,7 @@ Namespace PrintingUi
             Try
                 With _printerSettings
                     If opt_PrintCurrentPage.Checked Then
-                        .PrintRange = PrintRange.CurrentPage
+                        .PrintRange = PrintRange.Selection
                     ElseIf opt_PrintAllPage.Checked Then
                         .PrintRange = PrintRange.AllPages
                     ElseIf opt_PrintFromTo.Checked Then
@@ -200,7 +202,9 @@ Namespace PrintingUi
         Private Sub Do_CheckedChanged_2(ByVal sender As Object, ByVal e As System.EventArgs) Handles opt_PrintCurrentPage.CheckedChanged
             Dim isChecked As Boolean = opt_PrintCurrentPage.Checked
             If isChecked Then
-                _printerSettings.PrintRange = PrintRange.CurrentPage
+                ' Mono's PrinterSettings takes no CurrentPage; Selection, which SetPrinterSettings reads as
+                ' the current page too, carries it.
+                _printerSettings.PrintRange = PrintRange.Selection
             End If
         End Sub
 

@@ -29,14 +29,43 @@ Partial Class HeaderFooterDialog
     ''' Until a box gets focus, inserts go to this TextBox, which is not on the form.
     ''' </summary>
     Private _TBX As TextBox = New TextBox()
+    ''' <summary>
+    ''' Set when the dialog edits a page footer, whose codes differ from the header's.
+    ''' </summary>
+    Friend IsFooter As Boolean = False
+    ''' <summary>
+    ''' The code a field button inserts (the part of its name after "cmdX_"): the codes cPageHeader
+    ''' and cPageFooter replace when they draw. The header has no folder code it can match.
+    ''' </summary>
+    Private Function FieldCode(ByVal field As String) As String
+        If IsFooter Then
+            Select Case field
+                Case "Page" : Return "#Row#"
+                Case "Pages" : Return "#Page#"
+                Case "Date" : Return "#Date#"
+                Case "Time" : Return Resources2.StringTable.GetString(75068)
+                Case "Path" : Return Resources2.StringTable.GetString(75090)
+                Case "File" : Return Resources2.StringTable.GetString(75106)
+            End Select
+        Else
+            Select Case field
+                Case "Page" : Return "&P"
+                Case "Pages" : Return "&GTP"
+                Case "Date" : Return "&D"
+                Case "Time" : Return "&N"
+                Case "File" : Return "&FN"
+            End Select
+        End If
+        Return ""
+    End Function
     Private Sub cmdX_CRLF_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdX_Page.Click, cmdX_Pages.Click, cmdX_Date.Click, cmdX_File.Click, cmdX_Path.Click, cmdX_Time.Click
         Dim tB As TextBox
         Try
-            Dim FldVariable As String = CStr(sender.[Object])
+            Dim FldVariable As String = CStr(sender.Name)
             FldVariable = FldVariable.Substring(5)
-            _TBX.SelectedText = "A" & FldVariable & "A"
+            _TBX.SelectedText = FieldCode(FldVariable)
             tB = _TBX
-            tB.SelectionStart += ("A" & FldVariable & "A").Length()
+            tB.SelectionStart += FieldCode(FldVariable).Length()
             _TBX.SelectionLength = 0
             _TBX.Focus()
         Catch ex As Exception

@@ -145,20 +145,15 @@ Partial Public Class cPageFooter
         fm = fm.Replace("#Date#", bc.DateFormatter.djw(Now))
         fm = fm.Replace(Resources2.StringTable.GetString(75068), bc.DateFormatter.djy(Now))
         middleLine = Reporting.Separators.cwe
-        ' Two empty slots let the two Replace calls below index safely when no separator text or
-        ' no marker exists. A null replacement removes the placeholder.
+        ' Two empty slots let the two Replace calls below index safely when no path is set. A
+        ' null replacement removes the placeholder.
         strArr = New String(1) {}
         Is_Run = (middleLine <> "")
         If Is_Run Then
-            strArr = Split(middleLine, "#MiddleLine#")
-            Is_Run = strArr.Length >= 2
-            If Is_Run Then
-                ' The prefix keeps everything up to and including the last marker. Example:
-                ' "ab#MiddleLine#cd" (16 chars) splits to "ab" and "cd", so part 0 is Substring(0,
-                ' 14) = "ab#MiddleLine#".
-                strArr(0) = middleLine.Substring(0, middleLine.Length - strArr(1).Length)
-                strArr(1) = strArr(strArr.Length - 1)
-            End If
+            ' Part 0 is the folder with its trailing separator, part 1 the file name: "/home/a/b.txt"
+            ' gives "/home/a/" and "b.txt".
+            strArr(1) = IO.Path.GetFileName(middleLine)
+            strArr(0) = middleLine.Substring(0, middleLine.Length - strArr(1).Length)
         End If
         fm = fm.Replace(Resources2.StringTable.GetString(75090), strArr(0))
         fm = fm.Replace(Resources2.StringTable.GetString(75106), strArr(1))
@@ -167,9 +162,9 @@ Partial Public Class cPageFooter
     Friend Sub DrawFooter(ByVal g As Graphics, ByVal ArgRow As Integer)
         Dim rect As Rectangle, CenterSection_ As String, is_run As Boolean
         rect = Me.Rectangle
-        is_run = (bo.AppState.CurrentPrintOptions.dvq = 0.0F)
+        is_run = (bo.AppState.CurrentPrintOptions.SpacingFactor = 0.0F)
         If is_run Then
-            ' This lifts the footer about 2.85 units, only when dvq is 0. CInt rounds, so Top 100
+            ' This lifts the footer about 2.85 units, only when SpacingFactor is 0. CInt rounds, so Top 100
             ' becomes 97.
             rect.Location = New Point(rect.Left, CInt(rect.Top - 2.845275669629963))
         End If

@@ -144,8 +144,8 @@ Public Class cReportFooter
                     locate = cellData <> ""
                     If locate Then
                         cell = New Grid.TableCell(-1, -1, 0, 0)
-                        cell.bbz(1, 1, cellData)
-                        ' The drawn text is the cell's Value after bbz, so it is tested for empty
+                        cell.Load(1, 1, cellData)
+                        ' The drawn text is the cell's Value after Load, so it is tested for empty
                         ' again.
                         cellData = CStr(cell.Value)
                         locate = cellData <> ""

@@ -87,7 +87,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
     ''' margin left 50, widths {100, 80, 120}, Column 4, ColumnSpan 2 gives Left 150 and Width 200.
     ''' </summary>
     Private Function CalculateCellBounds(ByRef cell As TableCell, ByVal rows() As DataRow, ByVal headerRowIndexStart As Int32, ByVal cellTop As Int32) As Boolean
-      Dim bounds As Rectangle = AppState.CurrentPrintOptions.GetMarginBounds()
+      Dim bounds As Rectangle = bo.AppState.CurrentPrintOptions.GetPrintRectangle()
       Dim leftHeader As Int32 = bounds.Left
       cell.Width = 0
       Dim ColIndex As Int32
@@ -172,7 +172,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
               value = CStr(rows(rowIndex)(colIndex))
               If value <> "" Then
                 HeaderCell = New TableCell(-1, -1, 0, 0)
-                HeaderCell.SetContent(1, 1, value)
+                HeaderCell.Load(1, 1, value)
                 value = HeaderCell.Note
                 If value = "*" Then
                   HeaderCell.Value = ""
@@ -236,7 +236,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
               value = CStr(rows(headerRow)(colIndex))
               If value <> "" Then
                 HeaderCell = New TableCell(-1, -1, 0, 0)
-                HeaderCell.SetContent(1, 1, value)
+                HeaderCell.Load(1, 1, value)
                 value = HeaderCell.Note
                 If value <> "*" Then
                   If value <> "" Then

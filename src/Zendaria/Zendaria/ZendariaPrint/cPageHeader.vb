@@ -205,13 +205,10 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                 ' null replacement deletes the folder and file codes from the text.
                 parts = New String(1) {}
                 If path <> "" Then
-                    parts = Split(path, "\")
-                    If parts.Length >= 2 Then
-                        ' The folder keeps its trailing backslash. For "C:\Docs\a.txt" the folder
-                        ' is the first 13 - 5 = 8 characters, "C:\Docs\", and the file is "a.txt".
-                        parts(0) = path.Substring(0, Len(path) - Len(parts(parts.Length - 1)))
-                        parts(1) = parts(parts.Length - 1)
-                    End If
+                    ' The folder keeps its trailing separator. For "/home/a/b.txt" the folder is the
+                    ' first 13 - 5 = 8 characters, "/home/a/", and the file is "b.txt".
+                    parts(1) = IO.Path.GetFileName(path)
+                    parts(0) = path.Substring(0, Len(path) - Len(parts(1)))
                 End If
                 result = result.Replace("|&P|", parts(0))
                 result = result.Replace("&FN", parts(1))

@@ -123,7 +123,7 @@ Public Class cReportHeader
                     ' A row with no text still moves y down by its stored height.
                     If val = "" Then GoTo ly
                     Dim col As Grid.TableCell = New Grid.TableCell(-1, -1, 0, 0)
-                    col.bbz(1, 1, val)
+                    col.Load(1, 1, val)
                     val = GetCellValue(col)
                     If val = "" Then GoTo ly
                     ' The text wraps to the header width, so long text takes several lines.
