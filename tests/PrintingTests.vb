@@ -165,15 +165,31 @@ Public Class PrintingTests
     Public Sub PrintingWritesThePagesWithHeaderAndFooterCodes()
         ResetOptions()
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
-        options.PrinterName = "PDF"
-        options.PrintRange = PrintRange.AllPages
         options.PageSpacing = 7
         Reporting.Separators.cwe = "/data/luong/thang12.xls"
         Dim doc As New prTienLuong(SalaryTable(80))
         doc.txt_Month.Text = "&FN|Trang &P / &GTP|"
         doc.txt_Year.Text = "So #Row# cua #Page#^^Tep " & Resources2.StringTable.GetString(75106)
         Dim pages As Integer = doc.pk
-        Dim text As String = PrintAndRead(Sub() doc.ApplySettings())
+        ' The preview's print button: the dialog picks the PDF printer and all pages.
+        Dim text As String = PrintAndRead(Sub() OnUi(Function()
+                                                          Dim f As New PrintPreviewUi.PrintPreviewForm
+                                                          f.SetDocument(doc)
+                                                          f.Show()
+                                                          Dim t As New Timer With {.Interval = 200}
+                                                          AddHandler t.Tick, Sub()
+                                                                                 Dim dialog As PrintingUi.PrintDialog = Application.OpenForms.OfType(Of PrintingUi.PrintDialog)().FirstOrDefault()
+                                                                                 If dialog Is Nothing Then Exit Sub
+                                                                                 t.Stop()
+                                                                                 dialog.cb_Printers.SelectedItem = "PDF"
+                                                                                 dialog.opt_PrintAllPage.Checked = True
+                                                                                 dialog.cmd_OK.PerformClick()
+                                                                             End Sub
+                                                          t.Start()
+                                                          f.cmd_Print.PerformClick()
+                                                          f.Close()
+                                                          Return True
+                                                      End Function))
         Assert.Equal(pages, text.Split(ChrW(12)).Count(Function(p) p.Trim() <> ""))
         Assert.Contains("Trang 7 / " & pages, text)
         Assert.Contains("Trang " & (6 + pages) & " / " & pages, text)
@@ -258,9 +274,50 @@ Public Class PrintingTests
         Assert.Equal("ABC True", result)
     End Sub
 
-    ''' <summary>Runs print, waits for cups-pdf's new file in ~/PDF and gives its text.</summary>
+    <Fact>
+    Public Sub MenuPrintPreviewBuildsTheReportFromTheGridAndStopsAtAHiddenMemberName()
+        ResetOptions()
+        Dim log As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "error.log")
+        Dim before As Integer = If(File.Exists(log), File.ReadAllText(log).Length, 0)
+        Dim open As Integer = OnUi(Function()
+                                       Dim form As MainForm = StartTests.StartProgram()
+                                       Dim kept As DataTable = form.UTienLuong1.GridTL1.GetTable()
+                                       form.UTienLuong1.GridTL1.SetTable(SalaryTable(3))
+                                       form.mnuPrintPreview.PerformClick()
+                                       form.UTienLuong1.GridTL1.SetTable(kept)
+                                       Return Application.OpenForms.OfType(Of PrintPreviewUi.PrintPreviewForm)().Count()
+                                   End Function)
+        Assert.Equal(0, open)
+        ' The document is built from the grid's table; then AppState reads a document member whose
+        ' name is a hidden string (74026) and returns before the preview is shown.
+        Dim added As String = File.ReadAllText(log).Substring(before)
+        Assert.Contains("74048", added)
+        Assert.Contains("'74026' on type 'prTienLuong'", added)
+    End Sub
+
+    <Fact>
+    Public Sub MenuPrintOpensThePrintDialog()
+        Dim result As String = OnUi(Function()
+                                        Dim form As MainForm = StartTests.StartProgram()
+                                        Dim seen As String = ""
+                                        Dim t As New Timer With {.Interval = 200}
+                                        AddHandler t.Tick, Sub()
+                                                               Dim dialog As PrintingUi.PrintDialog = Application.OpenForms.OfType(Of PrintingUi.PrintDialog)().FirstOrDefault()
+                                                               If dialog Is Nothing Then Exit Sub
+                                                               t.Stop()
+                                                               seen = dialog.opt_PrintCurrentPage.Checked & " " & dialog.GetPrinterSettings().PrintRange.ToString()
+                                                               dialog.cmd_Cancel.PerformClick()
+                                                           End Sub
+                                        t.Start()
+                                        form.mnuPrint.PerformClick()
+                                        Return seen
+                                    End Function)
+        Assert.Equal("True Selection", result)
+    End Sub
+
+    ''' <summary>Runs print, waits for cups-pdf's new file in ~/PDF (its default Out folder) and gives its text.</summary>
     Friend Shared Function PrintAndRead(ByVal print As Action) As String
-        Dim folder As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
+        Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Dim before As New HashSet(Of String)(If(Directory.Exists(folder), Directory.GetFiles(folder, "*.pdf"), New String() {}))
         print()
         Dim found As String = Nothing
