@@ -1,4 +1,4 @@
-﻿Imports System.Drawing.Printing
+Imports System.Drawing.Printing
 
 Namespace AppCore
 Friend Module AppState
@@ -105,7 +105,7 @@ Friend Module AppState
 
             Dim str As String() = New String(PrinterSettings.InstalledPrinters.Count - 1) {}
 
-            ' Mono's printer list has no CopyTo (NotImplementedException), so the names are copied one by one.
+            ' Mono's printer list has no CopyTo (NotImplementedException), so the names are read through its enumerator.
             PrinterSettings.InstalledPrinters.Cast(Of String)().ToArray().CopyTo(str, 0)
             Return str
         Catch ex As Exception
