@@ -327,7 +327,12 @@ Public Class PrintingTests
             If Directory.Exists(folder) Then found = Directory.GetFiles(folder, "*.pdf").FirstOrDefault(Function(p) Not before.Contains(p))
         Loop
         Assert.True(found IsNot Nothing, "no PDF appeared in " & folder)
-        Threading.Thread.Sleep(1000)
+        ' cups-pdf may still be writing: wait until the size stays the same.
+        Dim size As Long = -1
+        Do While size <> New FileInfo(found).Length AndAlso Now < until
+            size = New FileInfo(found).Length
+            Threading.Thread.Sleep(500)
+        Loop
         Dim psi As New Diagnostics.ProcessStartInfo("pdftotext", "-layout """ & found & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Diagnostics.Process = Diagnostics.Process.Start(psi)
             Dim text As String = p.StandardOutput.ReadToEnd()
