@@ -95,9 +95,9 @@ Module TableImport
 
             cell = New TableCell(-1, -1, 0, 0)
             SetCaption(cell, StringTable.GetString(9774) & cauHinh.bhf(StringTable.GetString(9800), "", True))
-            cell.Font(Separators.SubtitleFont)
+            cell.Font = Separators.SubtitleFont
             SetHorizontalAlignment(cell, StringAlignment.Center)
-            cell.LineAlignment(StringAlignment.Center)
+            cell.LineAlignment = StringAlignment.Center
             dong = Separators.CreateRow("", CStr(GetCellValue(cell)), "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", CStr(IntToText(1)), CStr(1), CStr(1), RowID, 0, "", "", "", "", "", "", "", "", "", StringTable.GetString(9814), "")
             S.Rows.Add(dong)
             RowID = RowID + 1
@@ -203,19 +203,19 @@ Module TableImport
     End Sub
 
     Friend Sub SetCaption(ByVal du_lieu As Object, ByVal du_lieu2 As Object)
-        CType(du_lieu, TableCell).Value(du_lieu2)
+        CType(du_lieu, TableCell).Value = du_lieu2
     End Sub
 
     Friend Sub SetFont(ByVal du_lieu As Object, ByVal du_lieu2 As Object)
-        CType(du_lieu, TableCell).Font(CType(du_lieu2, Font))
+        CType(du_lieu, TableCell).Font = CType(du_lieu2, Font)
     End Sub
 
     Friend Sub SetHorizontalAlignment(ByVal du_lieu As Object, ByVal du_lieu2 As StringAlignment)
-        CType(du_lieu, TableCell).Alignment(du_lieu2)
+        CType(du_lieu, TableCell).Alignment = du_lieu2
     End Sub
 
     Friend Sub SetVerticalAlignment(ByVal du_lieu As Object, ByVal du_lieu2 As StringAlignment)
-        CType(du_lieu, TableCell).LineAlignment(du_lieu2)
+        CType(du_lieu, TableCell).LineAlignment = du_lieu2
     End Sub
 
     Friend Function GetCellValue(ByVal du_lieu As Object) As Object

@@ -26,6 +26,7 @@ Partial Class OptionsForm
     Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
     Friend WithEvents cmd_OK As System.Windows.Forms.Button
     Friend WithEvents cmd_Cancel As System.Windows.Forms.Button
+    Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
 
     <DebuggerStepThrough()>
     Private Sub InitializeComponent()
@@ -34,6 +35,7 @@ Partial Class OptionsForm
         TabPage2 = New System.Windows.Forms.TabPage()
         cmd_OK = New System.Windows.Forms.Button()
         cmd_Cancel = New System.Windows.Forms.Button()
+        ProgressBar1 = New System.Windows.Forms.ProgressBar()
         TabControl1.SuspendLayout()
         SuspendLayout()
         ' 
@@ -85,11 +87,19 @@ Partial Class OptionsForm
         cmd_Cancel.Text = "Cancel"
         cmd_Cancel.UseVisualStyleBackColor = True
         ' 
+        ' ProgressBar1
+        ' 
+        ProgressBar1.Location = New System.Drawing.Point(6, 308)
+        ProgressBar1.Name = "ProgressBar1"
+        ProgressBar1.Size = New System.Drawing.Size(291, 23)
+        ProgressBar1.TabIndex = 3
+        ' 
         ' OptionsForm
         ' 
         AutoScaleDimensions = New System.Drawing.SizeF(6.0F, 13.0F)
         AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         ClientSize = New System.Drawing.Size(462, 337)
+        Controls.Add(ProgressBar1)
         Controls.Add(cmd_Cancel)
         Controls.Add(cmd_OK)
         Controls.Add(TabControl1)

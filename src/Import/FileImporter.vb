@@ -42,9 +42,9 @@ Friend Module FileImporter
 
             ' The file is decoded before it is read as UTF-8 text, so the line and field
             ' separators are only searched in the decoded bytes.
-            fileData = BlobCodec.Decode(fileData, "DECODE_KEY_PLACEHOLDER", Nothing)
+            fileData = BlobCodec.Decode(fileData, Resources2.StringTable.GetString(22120), Nothing)
             Dim nData As String = System.Text.Encoding.UTF8.GetString(fileData)
-            Dim data() As String = Nothing
+            Dim data() As String = New String() {}
             If nData <> "" Then
                 data = Split(nData, Separators.RecordSeparator)
             End If
@@ -64,8 +64,8 @@ Friend Module FileImporter
                     ' Empty lines add no row and do not advance rowIndex.
                     If data(i) <> "" Then
                         Dim rowData() As String = Split(data(i), Separators.Separator)
-                        ' Lines with ten or fewer fields are skipped without a message.
-                        If rowData.Length > 10 Then
+                        ' Lines with fewer than sixteen fields are skipped without a message.
+                        If rowData.Length > 15 Then
                             Dim nhom As String = rowData(0).Trim
                             Dim stt As Integer = 0
                             If nhom <> "" Then

@@ -30,7 +30,7 @@ Namespace Records
             Dim i As Integer
             Try
                 Dim bytes As Byte() = File.ReadAllBytes(filePath)
-                content = Encoding.Default.GetString(bytes)
+                content = Encoding.GetEncoding(1252).GetString(bytes)
                 startIndex = content.IndexOf(Resources2.StringTable.GetString(31176))
                 position = content.IndexOf(Resources2.StringTable.GetString(31190))
                 lines = Nothing

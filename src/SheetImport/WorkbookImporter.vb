@@ -8,6 +8,7 @@ Imports be
 Imports Resources2
 Imports ab
 Imports y
+Imports Dialogs
 
 Namespace SheetImport
     Partial Friend Class WorkbookImporter
@@ -103,7 +104,7 @@ Namespace SheetImport
                 record = Nothing
                 sheet = Nothing
                 If found Then
-                    LocateSheet(record, sheet)
+                    PrepareSheet(record, sheet, found)
                 End If
 
                 ' An empty Title is how every detection path reports that no layout was
@@ -342,8 +343,22 @@ Namespace SheetImport
             End Try
         End Function
 
+        ''' <summary>
+        ''' Picks the sheet: the first one named in the list, else the one the user chooses. record
+        ''' gets its layout (Title "" when none is recognised); found tells whether a sheet was picked.
+        ''' </summary>
         Private Sub PrepareSheet(ByRef record As SheetRecord, ByRef sheet As IWorksheet, ByRef found As Boolean)
-
+            Dim book As IWorkbook = workbookView.ActiveWorkbook
+            Dim index As Integer = FindSheetIndex(book)
+            If index < 0 Then
+                Using picker As New SheetSelector.SheetSelectionForm()
+                    picker.SetWorkbook(workbookView)
+                    If picker.ShowDialog(CType(_Owner, IWin32Window)) = DialogResult.OK Then index = picker.GetSelectedSheetIndex()
+                End Using
+            End If
+            record = GetRecordForSheet(book, index)
+            If index > -1 Then sheet = book.Worksheets(index)
+            found = sheet IsNot Nothing
         End Sub
 
         ''' <summary>

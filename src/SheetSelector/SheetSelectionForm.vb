@@ -66,10 +66,10 @@ Friend Class SheetSelectionForm
     'Liet ke cac sheet tinh tham dinh
     Private Sub setsheetTinh()
         Try
-            _ThamDinhExcelWB.GetLock()
             Dim i As Integer
             cb_TenSheet.Items.Clear()
             If _ThamDinhExcelWB Is Nothing Then Exit Sub
+            _ThamDinhExcelWB.GetLock()
 
             i = -1
 
@@ -96,12 +96,12 @@ Friend Class SheetSelectionForm
 
     Private Sub cmd_OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_OK.Click
         ' Setting DialogResult closes the dialog when it is shown modally.
-        DialogResult = Windows.Forms.DialogResult.OK
+        DialogResult = System.Windows.Forms.DialogResult.OK
 
     End Sub
 
     Private Sub cmd_Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_Cancel.Click
-        DialogResult = Windows.Forms.DialogResult.Cancel
+        DialogResult = System.Windows.Forms.DialogResult.Cancel
     End Sub
 End Class
 End Namespace

@@ -1,0 +1,34 @@
+Namespace aj
+    Module ResourceLoader
+        ''' <summary>
+        ''' Reads a comma-separated file (UTF-8, fields may be quoted). Returns the rows as the other
+        ''' readers do: 16 fields a row, each ended by Separator, rows joined by RecordSeparator,
+        ''' UTF-8, encoded. Nothing when no line has text or on an error.
+        ''' </summary>
+        Friend Function byl(filePath As String) As Byte()
+            Try
+                Dim rows As New List(Of String)
+                Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(filePath, System.Text.Encoding.UTF8)
+                    parser.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
+                    parser.SetDelimiters(",")
+                    parser.HasFieldsEnclosedInQuotes = True
+                    While Not parser.EndOfData
+                        Dim fields As String() = parser.ReadFields()
+                        If fields IsNot Nothing AndAlso String.Join("", fields).Trim() <> "" Then
+                            Dim row As String = ""
+                            For i As Integer = 0 To 15
+                                row = row & If(i < fields.Length, fields(i).Trim(), "") & Reporting.Separators.Separator
+                            Next
+                            rows.Add(row)
+                        End If
+                    End While
+                End Using
+                If rows.Count = 0 Then Return Nothing
+                Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
+            Catch ex As Exception
+                Logging.ErrorLogger.LogError(ex, "aj.ResourceLoader.byl", filePath)
+                Return Nothing
+            End Try
+        End Function
+    End Module
+End Namespace

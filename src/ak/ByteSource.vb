@@ -1,0 +1,29 @@
+Namespace ak
+    Module ByteSource
+        ''' <summary>
+        ''' Reads a text file (UTF-8): one row a line, fields separated by tabs. Returns the rows as
+        ''' the other readers do: 16 fields a row, each ended by Separator, rows joined by
+        ''' RecordSeparator, UTF-8, encoded. Nothing when no line has text or on an error.
+        ''' </summary>
+        Friend Function bzm(filePath As String) As Byte()
+            Try
+                Dim rows As New List(Of String)
+                For Each line As String In System.IO.File.ReadAllLines(filePath, System.Text.Encoding.UTF8)
+                    If line.Trim() <> "" Then
+                        Dim fields As String() = line.Split(ControlChars.Tab)
+                        Dim row As String = ""
+                        For i As Integer = 0 To 15
+                            row = row & If(i < fields.Length, fields(i).Trim(), "") & Reporting.Separators.Separator
+                        Next
+                        rows.Add(row)
+                    End If
+                Next
+                If rows.Count = 0 Then Return Nothing
+                Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
+            Catch ex As Exception
+                Logging.ErrorLogger.LogError(ex, "ak.ByteSource.bzm", filePath)
+                Return Nothing
+            End Try
+        End Function
+    End Module
+End Namespace
