@@ -19,16 +19,33 @@ Partial Class MainForm
     Private Sub InitializeComponent()
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
+        Me.UTienLuong1 = New Formulas.FormulaPanel()
+        Me.mnuTinhLai = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuPrintPreview = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuPrint = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
         'MenuStrip1
         '
+        Me.MenuStrip1.Items.Add(Me.mnuTinhLai)
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Renderer = New ToolStripRendering.FlatToolStripRenderer()
         Me.MenuStrip1.Size = New System.Drawing.Size(984, 24)
         Me.MenuStrip1.TabIndex = 0
+        Me.MenuStrip1.Items.Add(Me.mnuPrintPreview)
+        Me.MenuStrip1.Items.Add(Me.mnuPrint)
+        '
+        'mnuPrintPreview
+        '
+        Me.mnuPrintPreview.Name = "mnuPrintPreview"
+        Me.mnuPrintPreview.Text = "Xem trước khi in"
+        '
+        'mnuPrint
+        '
+        Me.mnuPrint.Name = "mnuPrint"
+        Me.mnuPrint.Text = "In"
         '
         'ProgressBar1
         '
@@ -39,11 +56,23 @@ Partial Class MainForm
         Me.ProgressBar1.TabIndex = 1
         Me.ProgressBar1.Visible = False
         '
+        'mnuTinhLai
+        '
+        Me.mnuTinhLai.Name = "mnuTinhLai"
+        Me.mnuTinhLai.Text = "Tính lại bảng lương"
+        '
+        'UTienLuong1
+        '
+        Me.UTienLuong1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.UTienLuong1.Name = "UTienLuong1"
+        Me.UTienLuong1.TabIndex = 2
+        '
         'MainForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(984, 661)
+        Me.Controls.Add(Me.UTienLuong1)
         Me.Controls.Add(Me.ProgressBar1)
         Me.Controls.Add(Me.MenuStrip1)
         Me.MainMenuStrip = Me.MenuStrip1
@@ -58,5 +87,9 @@ Partial Class MainForm
 
     Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+    Friend WithEvents UTienLuong1 As Formulas.FormulaPanel
+    Friend WithEvents mnuTinhLai As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrintPreview As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPrint As System.Windows.Forms.ToolStripMenuItem
 
 End Class
