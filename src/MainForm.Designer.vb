@@ -23,6 +23,8 @@ Partial Class MainForm
         Me.mnuTinhLai = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuPrintPreview = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuPrint = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuNapFile = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuMoBangLuong = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -36,6 +38,8 @@ Partial Class MainForm
         Me.MenuStrip1.TabIndex = 0
         Me.MenuStrip1.Items.Add(Me.mnuPrintPreview)
         Me.MenuStrip1.Items.Add(Me.mnuPrint)
+        Me.MenuStrip1.Items.Add(Me.mnuNapFile)
+        Me.MenuStrip1.Items.Add(Me.mnuMoBangLuong)
         '
         'mnuPrintPreview
         '
@@ -46,6 +50,16 @@ Partial Class MainForm
         '
         Me.mnuPrint.Name = "mnuPrint"
         Me.mnuPrint.Text = "In"
+        '
+        'mnuNapFile
+        '
+        Me.mnuNapFile.Name = "mnuNapFile"
+        Me.mnuNapFile.Text = "Nạp file dữ liệu"
+        '
+        'mnuMoBangLuong
+        '
+        Me.mnuMoBangLuong.Name = "mnuMoBangLuong"
+        Me.mnuMoBangLuong.Text = "Mở bảng lương đã lưu"
         '
         'ProgressBar1
         '
@@ -91,5 +105,7 @@ Partial Class MainForm
     Friend WithEvents mnuTinhLai As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuPrintPreview As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuPrint As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuNapFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMoBangLuong As System.Windows.Forms.ToolStripMenuItem
 
 End Class

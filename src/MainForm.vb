@@ -15,4 +15,17 @@ Friend Class MainForm
         bo.AppState.INN2Paper_Use_Excel()
     End Sub
 
+    Private Sub mnuNapFile_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuNapFile.Click
+        If Import.FileImporter.ImportFile() Then UTienLuong1.GridTL1.RepaintGrid()
+    End Sub
+
+    Private Sub mnuMoBangLuong_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuMoBangLuong.Click
+        Using dialog As New OpenFileDialog()
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
+            If DataImport.TableImport.LoadTable(dialog.FileName) Is Nothing Then Return
+        End Using
+        UTienLuong1.GridTL1.RebuildKeyMap(-1)
+        UTienLuong1.GridTL1.RepaintGrid()
+    End Sub
+
 End Class
