@@ -23,21 +23,21 @@ Partial Class MainForm
         Me.mnuTinhLai = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuPrintPreview = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuPrint = New System.Windows.Forms.ToolStripMenuItem()
-        Me.BudgetSourceMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.PriceListMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuNguonNganSach = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuBangDonGia = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuNapFile = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuMoBangLuong = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
         'MenuStrip1
         '
-        Me.MenuStrip1.Items.Add(Me.mnuTinhLai)
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuNapFile, Me.mnuMoBangLuong, Me.mnuTinhLai, Me.mnuPrintPreview, Me.mnuPrint, Me.mnuBangDonGia, Me.mnuNguonNganSach})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Renderer = New ToolStripRendering.FlatToolStripRenderer()
         Me.MenuStrip1.Size = New System.Drawing.Size(984, 24)
         Me.MenuStrip1.TabIndex = 0
-        Me.MenuStrip1.Items.Add(Me.mnuPrintPreview)
-        Me.MenuStrip1.Items.Add(Me.mnuPrint)
         '
         'mnuPrintPreview
         '
@@ -48,18 +48,26 @@ Partial Class MainForm
         '
         Me.mnuPrint.Name = "mnuPrint"
         Me.mnuPrint.Text = "In"
-        Me.MenuStrip1.Items.Add(Me.BudgetSourceMenuItem)
-        Me.MenuStrip1.Items.Add(Me.PriceListMenuItem)
         '
-        'BudgetSourceMenuItem
+        'mnuNguonNganSach
         '
-        Me.BudgetSourceMenuItem.Name = "BudgetSourceMenuItem"
-        Me.BudgetSourceMenuItem.Text = "Đăng ký nguồn ngân sách"
+        Me.mnuNguonNganSach.Name = "mnuNguonNganSach"
+        Me.mnuNguonNganSach.Text = "Đăng ký nguồn ngân sách"
         '
-        'PriceListMenuItem
+        'mnuBangDonGia
         '
-        Me.PriceListMenuItem.Name = "PriceListMenuItem"
-        Me.PriceListMenuItem.Text = "Bảng đơn giá"
+        Me.mnuBangDonGia.Name = "mnuBangDonGia"
+        Me.mnuBangDonGia.Text = "Bảng đơn giá"
+        '
+        'mnuNapFile
+        '
+        Me.mnuNapFile.Name = "mnuNapFile"
+        Me.mnuNapFile.Text = "Nạp file dữ liệu"
+        '
+        'mnuMoBangLuong
+        '
+        Me.mnuMoBangLuong.Name = "mnuMoBangLuong"
+        Me.mnuMoBangLuong.Text = "Mở bảng lương đã lưu"
         '
         'ProgressBar1
         '
@@ -105,7 +113,9 @@ Partial Class MainForm
     Friend WithEvents mnuTinhLai As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuPrintPreview As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuPrint As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents BudgetSourceMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents PriceListMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuNguonNganSach As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBangDonGia As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuNapFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMoBangLuong As System.Windows.Forms.ToolStripMenuItem
 
 End Class

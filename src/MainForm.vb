@@ -15,16 +15,29 @@ Friend Class MainForm
         bo.AppState.INN2Paper_Use_Excel()
     End Sub
 
-    Private Sub BudgetSourceMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BudgetSourceMenuItem.Click
+    Private Sub mnuNguonNganSach_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuNguonNganSach.Click
         Using form As New App.TrackedForms.TrackingForm
             form.ShowDialog(Me)
         End Using
     End Sub
 
-    Private Sub PriceListMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles PriceListMenuItem.Click
+    Private Sub mnuBangDonGia_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuBangDonGia.Click
         Using form As New PriceTool.PriceListForm
             form.ShowDialog(Me)
         End Using
+    End Sub
+
+    Private Sub mnuNapFile_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuNapFile.Click
+        If Import.FileImporter.ImportFile() Then UTienLuong1.GridTL1.RepaintGrid()
+    End Sub
+
+    Private Sub mnuMoBangLuong_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuMoBangLuong.Click
+        Using dialog As New OpenFileDialog()
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
+            If DataImport.TableImport.LoadTable(dialog.FileName) Is Nothing Then Return
+        End Using
+        UTienLuong1.GridTL1.RebuildKeyMap(-1)
+        UTienLuong1.GridTL1.RepaintGrid()
     End Sub
 
 End Class

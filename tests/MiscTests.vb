@@ -117,19 +117,19 @@ Public Class MiscTests
 
 #Region "Jobs"
     <Fact>
-    Public Sub PriceListMenuItemChecksTheServerAndListsOneRowPerProvinceTable()
+    Public Sub mnuBangDonGiaChecksTheServerAndListsOneRowPerProvinceTable()
         Dim server As Sockets.TcpListener = StartServer(New Dictionary(Of String, Byte()) From {{"/", Text.Encoding.UTF8.GetBytes("<html>Cập nhật 14/12/2026 08:30</html>")}})
         Dim main As MainForm = StartTests.StartProgram()
         Try
             ' Nothing answers on the first address: the dialog says the connection is lost.
             My.MySettings.Default("PriceListCheckUrl") = "http://127.0.0.1:1/"
-            main.BeginInvoke(Sub() main.PriceListMenuItem.PerformClick())
+            main.BeginInvoke(Sub() main.mnuBangDonGia.PerformClick())
             WaitFor(Function() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().Any(Function(f) f.lb_ConnectError.Visible), "the connection-lost label")
             main.Invoke(Sub() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().First().Button1.PerformClick())
             ' The loopback server's page carries a date after 2012: one row per table, sorted by key.
             My.MySettings.Default("PriceListCheckUrl") = BaseUrl(server)
             My.MySettings.Default("PriceListDownloadUrl") = BaseUrl(server) & "tables/"
-            main.BeginInvoke(Sub() main.PriceListMenuItem.PerformClick())
+            main.BeginInvoke(Sub() main.mnuBangDonGia.PerformClick())
             WaitFor(Function() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().Any(Function(f) f.pn_DSDonGia.Controls.OfType(Of FileDownloader.DownloadItem)().Count() = 63), "the province rows")
             Dim rows As FileDownloader.DownloadItem() = CType(main.Invoke(Function() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().First().pn_DSDonGia.Controls.OfType(Of FileDownloader.DownloadItem)().OrderBy(Function(r) r.Top).ToArray()), FileDownloader.DownloadItem())
             Assert.Equal("An Giang", rows(0).GetTitleText())
@@ -180,9 +180,9 @@ Public Class MiscTests
     End Sub
 
     <Fact>
-    Public Sub BudgetSourceMenuItemOpensItsForm()
+    Public Sub mnuNguonNganSachOpensItsForm()
         Dim main As MainForm = StartTests.StartProgram()
-        main.BeginInvoke(Sub() main.BudgetSourceMenuItem.PerformClick())
+        main.BeginInvoke(Sub() main.mnuNguonNganSach.PerformClick())
         WaitFor(Function() Application.OpenForms.OfType(Of App.TrackedForms.TrackingForm)().Any(Function(f) f.Visible), "the budget-source form")
         main.Invoke(Sub() Application.OpenForms.OfType(Of App.TrackedForms.TrackingForm)().First().Close())
     End Sub
