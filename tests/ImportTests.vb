@@ -37,8 +37,8 @@ Public Class ImportTests
     Private Shared Function CloseWhenShown(Of T As Form)(act As Action(Of T)) As Timer
         Dim tick As New Timer() With {.Interval = 100}
         AddHandler tick.Tick, Sub()
-                                  Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                  If shown IsNot Nothing AndAlso shown.Visible Then
+                                  Dim shown As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.Modal)
+                                  If shown IsNot Nothing Then
                                       tick.Stop()
                                       act(shown)
                                   End If
@@ -46,6 +46,61 @@ Public Class ImportTests
         tick.Start()
         Return tick
     End Function
+
+    Private Shared Function LogAfter(before As Long) As String
+        Dim log As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "error.log")
+        Return IO.File.ReadAllText(log).Substring(CInt(before))
+    End Function
+
+    Private Shared Function LogLength() As Long
+        Dim log As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "error.log")
+        Return If(IO.File.Exists(log), New FileInfo(log).Length, 0)
+    End Function
+
+    ' J1 and J2, on the running program's thread: a data file is handed to DocumentLoader, whose
+    ' reader is chosen by a hidden extension name, so no reader takes it; the user is told the
+    ' file could not be read, it is logged, and the grid is left as it was.
+    <Fact>
+    Public Sub ImportFileTellsWhenNoReaderTakesTheFile()
+        Dim form As MainForm = StartTests.StartProgram()
+        Dim txt As String = TempFile("txt")
+        IO.File.WriteAllText(txt, "NV01" & vbTab & "Lê Thị B" & vbCrLf, Encoding.UTF8)
+        Dim before As Long = LogLength()
+        Dim told As Boolean = False
+        Dim imported As Boolean = CBool(form.Invoke(Function()
+                                                         Dim tick As Timer = CloseWhenShown(Of Form)(Sub(box)
+                                                                                                          told = True
+                                                                                                          box.Close()
+                                                                                                      End Sub)
+                                                         Dim result As Boolean = Import.FileImporter.ImportFile(txt)
+                                                         tick.Dispose()
+                                                         Return result
+                                                     End Function))
+        Assert.False(imported)
+        Assert.True(told)
+        Assert.Contains("NapFileDMNVTongHop - Khong doc duoc so lieu" & vbTab & txt, LogAfter(before))
+        IO.File.Delete(txt)
+    End Sub
+
+    ' J7, on the running program's thread: a saved table encoded with its key is decoded and split
+    ' into settings and sections, then the grid's table is rebuilt, whose column types are hidden
+    ' strings, so the load is logged and gives Nothing.
+    <Fact>
+    Public Sub LoadTableDecodesTheFileAndStopsAtHiddenColumnTypes()
+        Dim form As MainForm = StartTests.StartProgram()
+        Dim line As String = String.Join(Reporting.Separators.Separator, Enumerable.Repeat("x", 37))
+        Dim section As String = "10326" & Reporting.Separators.cyi & line & Reporting.Separators.cyj & "10364" & Reporting.Separators.cyi & "Tháng 1"
+        Dim text As String = "BangLuong" & Reporting.Separators.cxr & "" & Reporting.Separators.cxt & section
+        Dim file As String = TempFile("dat")
+        IO.File.WriteAllBytes(file, Security.BlobCodec.Encode(Encoding.UTF8.GetBytes(text), Reporting.Separators.cvo & "2025"))
+        Dim before As Long = LogLength()
+        Dim table As Object = form.Invoke(Function() DataImport.TableImport.LoadTable(file, "2025"))
+        Assert.Null(table)
+        Dim added As String = LogAfter(before)
+        Assert.Contains(vbTab & "10436" & vbTab, added)
+        Assert.Contains("BuildTableColumns", added)
+        IO.File.Delete(file)
+    End Sub
 
     ' SheetHelpers through the workbook stand-in, on a real .xls and .xlsx: text (trimmed to ""
     ' when blank), numbers (default for a blank cell, a formula's cached value) and the deepest
@@ -118,8 +173,7 @@ Public Class ImportTests
                 Next
                 book.CreateSheet("28966")
             End Sub)
-        Dim log As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "error.log")
-        Dim before As Long = If(IO.File.Exists(log), New FileInfo(log).Length, 0)
+        Dim before As Long = LogLength()
         Dim listed As Integer = -1
         Dim tick As Timer = CloseWhenShown(Of SheetSelector.SheetSelectionForm)(
             Sub(picker)
@@ -131,7 +185,7 @@ Public Class ImportTests
         tick.Dispose()
         Assert.Equal(2, listed)
         Assert.Null(result)
-        Dim added As String = IO.File.ReadAllText(log).Substring(CInt(before))
+        Dim added As String = LogAfter(before)
         Assert.Contains(vbTab & "22308" & vbTab, added)
         Assert.Contains("260866", added)
         IO.File.Delete(file)
