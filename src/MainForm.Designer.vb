@@ -25,6 +25,8 @@ Partial Class MainForm
         Me.mnuPrint = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuNapFile = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuMoBangLuong = New System.Windows.Forms.ToolStripMenuItem()
+        Me.BudgetSourceMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.PriceListMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -50,6 +52,18 @@ Partial Class MainForm
         '
         Me.mnuPrint.Name = "mnuPrint"
         Me.mnuPrint.Text = "In"
+        Me.MenuStrip1.Items.Add(Me.BudgetSourceMenuItem)
+        Me.MenuStrip1.Items.Add(Me.PriceListMenuItem)
+        '
+        'BudgetSourceMenuItem
+        '
+        Me.BudgetSourceMenuItem.Name = "BudgetSourceMenuItem"
+        Me.BudgetSourceMenuItem.Text = "Đăng ký nguồn ngân sách"
+        '
+        'PriceListMenuItem
+        '
+        Me.PriceListMenuItem.Name = "PriceListMenuItem"
+        Me.PriceListMenuItem.Text = "Bảng đơn giá"
         '
         'mnuNapFile
         '
@@ -107,5 +121,7 @@ Partial Class MainForm
     Friend WithEvents mnuPrint As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuNapFile As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuMoBangLuong As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BudgetSourceMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PriceListMenuItem As System.Windows.Forms.ToolStripMenuItem
 
 End Class

@@ -28,4 +28,16 @@ Friend Class MainForm
         UTienLuong1.GridTL1.RepaintGrid()
     End Sub
 
+    Private Sub BudgetSourceMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BudgetSourceMenuItem.Click
+        Using form As New App.TrackedForms.TrackingForm
+            form.ShowDialog(Me)
+        End Using
+    End Sub
+
+    Private Sub PriceListMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles PriceListMenuItem.Click
+        Using form As New PriceTool.PriceListForm
+            form.ShowDialog(Me)
+        End Using
+    End Sub
+
 End Class

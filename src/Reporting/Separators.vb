@@ -181,5 +181,28 @@ Namespace Reporting
         End Class
         ' ---- end Defaults ----
 
+        ' ---- BangDonGia_ProvinceName (misc part) ----
+        Private _bangDonGiaProvinceName As Dictionary(Of String, String)
+
+        ''' <summary>
+        ''' The province price tables the price-list dialog offers: table key (the download address
+        ''' piece and folder name) -> province name. Read once from Data\BangDonGia_ProvinceName.txt,
+        ''' which ships with the program: one table a line, key and name separated by a tab.
+        ''' </summary>
+        Public ReadOnly Property BangDonGia_ProvinceName As Dictionary(Of String, String)
+            Get
+                If _bangDonGiaProvinceName Is Nothing Then
+                    Dim table As New Dictionary(Of String, String)
+                    For Each line As String In IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "BangDonGia_ProvinceName.txt"), Text.Encoding.UTF8)
+                        Dim fields() As String = line.Split(ControlChars.Tab)
+                        If fields.Length = 2 Then table(fields(0)) = fields(1)
+                    Next
+                    _bangDonGiaProvinceName = table
+                End If
+                Return _bangDonGiaProvinceName
+            End Get
+        End Property
+        ' ---- end BangDonGia_ProvinceName ----
+
     End Module
 End Namespace
