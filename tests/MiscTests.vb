@@ -117,7 +117,7 @@ Public Class MiscTests
 
 #Region "Jobs"
     <Fact>
-    Public Sub mnuBangDonGiaChecksTheServerAndListsOneRowPerProvinceTable()
+    Public Sub PriceListMenuItemChecksTheServerAndListsOneRowPerProvinceTable()
         Dim server As Sockets.TcpListener = StartServer(New Dictionary(Of String, Byte()) From {{"/", Text.Encoding.UTF8.GetBytes("<html>Cập nhật 14/12/2026 08:30</html>")}})
         Dim main As MainForm = StartTests.StartProgram()
         Try
@@ -180,7 +180,7 @@ Public Class MiscTests
     End Sub
 
     <Fact>
-    Public Sub mnuNguonNganSachOpensItsForm()
+    Public Sub BudgetSourceMenuItemOpensItsForm()
         Dim main As MainForm = StartTests.StartProgram()
         main.BeginInvoke(Sub() main.mnuNguonNganSach.PerformClick())
         WaitFor(Function() Application.OpenForms.OfType(Of App.TrackedForms.TrackingForm)().Any(Function(f) f.Visible), "the budget-source form")
