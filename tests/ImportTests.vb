@@ -49,7 +49,8 @@ Public Class ImportTests
 
     Private Shared Function LogAfter(before As Long) As String
         Dim log As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "error.log")
-        Return IO.File.ReadAllText(log).Substring(CInt(before))
+        Dim bytes As Byte() = IO.File.ReadAllBytes(log)
+        Return Encoding.UTF8.GetString(bytes, CInt(before), bytes.Length - CInt(before))
     End Function
 
     Private Shared Function LogLength() As Long
