@@ -9,6 +9,13 @@ Imports NPOI.XSSF.UserModel
 ''' </summary>
 Public Class ImportTests
 
+    ' Some of these tests show forms on the test's own thread: the program is started first, so
+    ' that its thread, not this one, is the first to use Windows Forms (under Mono the shared
+    ' synchronization context posts to the thread that first used it).
+    Public Sub New()
+        StartTests.StartProgram()
+    End Sub
+
     Private Shared Function TempFile(extension As String) As String
         Return Path.Combine(Path.GetTempPath(), "import-" & Guid.NewGuid().ToString("N") & "." & extension)
     End Function
