@@ -1,5 +1,5 @@
 ''' <summary>
-''' Cua so chinh: bang luong va menu goi cac chuc nang.
+''' The main window: the salary grid, and a menu that calls the program's functions.
 ''' </summary>
 Friend Class MainForm
 

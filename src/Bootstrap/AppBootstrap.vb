@@ -1,6 +1,6 @@
 Namespace Bootstrap
 ''' <summary>
-''' Diem goi khoi dong chung. Khong dong nao doc ket qua cua cac ham nay, nen chung khong lam gi.
+''' Shared start-up calls. No line reads any effect of them, so they do nothing.
 ''' </summary>
 Friend Module AppBootstrap
 

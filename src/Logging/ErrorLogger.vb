@@ -2,8 +2,8 @@ Imports System.IO
 
 Namespace Logging
 ''' <summary>
-''' Nhat ky loi cua chuong trinh: ghi thoi gian, noi xay ra, thong tin them va loi vao tap tin
-''' canh chuong trinh. Khong bao gio nem loi, khong mo cua so.
+''' The program's error log: appends the time, where, extra and the exception to a file beside
+''' the program. It never throws and opens no window.
 ''' </summary>
 Friend Module ErrorLogger
 

@@ -1,7 +1,7 @@
 Imports System.Drawing.Drawing2D
 
 ''' <summary>
-''' Mau va cach ve dung chung cho FlatToolStripRenderer.
+''' Colours and the rounded outline that FlatToolStripRenderer draws with.
 ''' </summary>
 Friend Class ColorTable
 
