@@ -136,18 +136,13 @@ Namespace Reporting
             Return New Object() {a1, a2, a3, a4, a5, a6, a7, a8, a9, a10, a11, a12, a13, a14, a15, a16, a17, a18, a19, a20, a21, a22, a23, a24, rowNo, zero, a27, a28, a29, a30, a31, a32, a33, a34, a35, a36, a37}
         End Function
 
-        ' ---- Part-specific tables (Entries, Defaults, BangDonGia_ProvinceName) are added below by their parts. ----
-
-        ' ---- Entries (grid part) ----
         ''' <summary>
         ''' The unit-price catalogue ReportPanel.ProcessImport checks rows against: code -> fields joined
         ''' by Separator. A Hashtable, so a missing code reads as Nothing. Nothing fills it in the
         ''' program, so it starts empty.
         ''' </summary>
         Public Entries As New Hashtable
-        ' ---- end Entries ----
 
-        ' ---- Defaults (settings part) ----
         ''' <summary>
         ''' The built-in default catalogue the templates fall back to: DefaultValues holds catalogue
         ''' lines by item code (as a template's Cache), DefaultFiles composition lists by list key (as
@@ -179,9 +174,7 @@ Namespace Reporting
                 Return node
             End Function
         End Class
-        ' ---- end Defaults ----
 
-        ' ---- BangDonGia_ProvinceName (misc part) ----
         Private _bangDonGiaProvinceName As Dictionary(Of String, String)
 
         ''' <summary>
@@ -202,7 +195,6 @@ Namespace Reporting
                 Return _bangDonGiaProvinceName
             End Get
         End Property
-        ' ---- end BangDonGia_ProvinceName ----
 
     End Module
 End Namespace
