@@ -162,6 +162,24 @@ Public Class PrintingTests
     End Sub
 
     <Fact>
+    Public Sub PrintDialogShowsThePrintersDetailsFromTheManagementService()
+        ResetOptions()
+        Dim result As String = OnUi(Function()
+                                        Dim f As New PrintingUi.PrintDialog
+                                        Dim ps As New PrinterSettings With {.PrinterName = "PDF"}
+                                        Dim details As String = Nothing
+                                        AddHandler f.Timer_GetPrinterInfo.Tick, Sub()
+                                                                                    details = f.lb_prStatus.Text & "|" & f.lb_prType.Text & "|" & f.lb_prWhere.Text & "|" & f.lb_prComment.Text
+                                                                                    f.cmd_Cancel.PerformClick()
+                                                                                End Sub
+                                        f.SetPrinterSettings(ps)
+                                        f.ShowDialog()
+                                        Return details
+                                    End Function)
+        Assert.Equal("Idle|Generic CUPS-PDF Printer (w/ options)|cups-pdf:/|PDF", result)
+    End Sub
+
+    <Fact>
     Public Sub PrintingWritesThePagesWithHeaderAndFooterCodes()
         ResetOptions()
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
