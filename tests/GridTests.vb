@@ -49,6 +49,7 @@ Public Class GridTests
         Dim title As New TableCell(-1, -1, 0, 0)
         title.Value = "BẢNG LƯƠNG"
         title.Font = Reporting.Separators.TitleFont
+        title.ForeColor = Color.Blue
         For id As Integer = 0 To 4 + dataRows
             Dim values As Object() = Reporting.Separators.CreateRow("", If(id = 0, title.Describe(), "r" & id), "", "mô tả " & id, "", "", "", "", "", "", "", "", "100", "2", "", "", "", "", "", "", "", "1", "1", "1", id, 0, "", "", "", "", "", "", "", "", "", "", "")
             table.Rows.Add(values)
@@ -76,12 +77,16 @@ Public Class GridTests
                  Assert.Equal(grid.Pic_Main.Size, image.Size)
                  ' Title row 0 (the Describe text of column 1) is drawn from column 1 on, below the header band.
                  Dim inked As Integer = 0
+                 Dim blue As Integer = 0
                  For x As Integer = 80 To 400
                      For y As Integer = 21 To 45
                          If image.GetPixel(x, y).R < 128 Then inked += 1
+                         If image.GetPixel(x, y).R < 128 AndAlso image.GetPixel(x, y).B > 200 Then blue += 1
                      Next
                  Next
                  Assert.True(inked > 20)
+                 ' ... in the title cell's fore colour.
+                 Assert.True(blue > 20)
                  Dim top As Integer = Painter(grid).GetRowBounds(0).Top
                  Assert.Equal(grid.FooterHeight, top)
                  ' Rows 3 on need the table's hidden column names: the painter stops at title row 2.

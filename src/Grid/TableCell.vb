@@ -351,7 +351,9 @@ Namespace Grid
 			If Me._bounds.Height <= 0 Then Return
 			If Me._value Is Nothing Then Return
 			Me._renderedText = CStr(Me.Value)
-			g.DrawString(Me._renderedText, Me._font, System.Drawing.Brushes.Black, CType(Me._bounds, RectangleF), Me._format)
+			Using brush As New SolidBrush(Me._foreColor)
+				g.DrawString(Me._renderedText, Me._font, brush, CType(Me._bounds, RectangleF), Me._format)
+			End Using
 		End Sub
 
 		Public Property Text() As String
