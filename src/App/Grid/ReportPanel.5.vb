@@ -28,7 +28,7 @@ Partial Friend Class ReportPanel
     Private Sub SetRow(ByVal rowId As Integer, ByVal row As DataRow)
         Dim rows() As DataRow = _dataTable.Select(StringTable.GetString(84108) & rowId)
         If rows Is Nothing OrElse rows.Length = 0 Then Return
-        rows(0) = row
+        rows(0).ItemArray = row.ItemArray
     End Sub
 
     ''' <summary>
