@@ -75,7 +75,7 @@ Namespace Grid
 				Me._text = .Text
 				Me._comment = .Comment
 				Me._parent = .Parent
-				Me._format = .Format
+				Me._format = CType(.Format.Clone(), StringFormat)
 				Me._tag = .Tag
 				Me._rawText = .RawText
 			End With
