@@ -59,6 +59,8 @@ Namespace Grid
 			Me._format = New StringFormat
 			' A missing source yields a copy of a default, unplaced cell.
 			If source Is Nothing Then source = New TableCell()
+			Me._font.Dispose()
+			Me._format.Dispose()
 			With source
 				Me._row = .Row
 				Me._column = .Column
