@@ -200,32 +200,32 @@ Partial Friend Class ReportPanel
                                 r(StringTable.GetString(88700)) = curItemStr
                             End If
 
-                            ' The comparison is an exact floating-point check with no tolerance,
-                            ' so any difference at all marks the row.
-                            If Math.Abs(refValue1 - curValue1) > 0 Then
+                            ' A difference of 0.0001 or more marks the row, as in FillRowDetails,
+                            ' so a rounding rest of the division alone does not.
+                            If Math.Abs(refValue1 - curValue1) >= 0.0001 Then
                                 r(StringTable.GetString(88716)) = (curValue1 * factor1) & StringTable.GetString(88728) & (refValue1 * factor1)
                                 r(StringTable.GetString(88736)) = StringTable.GetString(88750)
                             Else
                                 r(StringTable.GetString(88764)) = curValue1 * factor1
                             End If
 
-                            ' This compares both sides multiplied by factor1. Because factor1 is
-                            ' never 0, the result is the same as comparing the unscaled values.
-                            If Math.Abs(refValue2 * factor1 - curValue2 * factor1) > 0 Then
+                            ' This compares both sides multiplied by factor1 (never 0), so here the
+                            ' tolerance holds for the scaled values.
+                            If Math.Abs(refValue2 * factor1 - curValue2 * factor1) >= 0.0001 Then
                                 r(StringTable.GetString(88776)) = (curValue2 * factor1) & StringTable.GetString(88790) & (refValue2 * factor1)
                                 r(StringTable.GetString(88798)) = StringTable.GetString(88812)
                             Else
                                 r(StringTable.GetString(88826)) = curValue2 * factor1
                             End If
 
-                            If Math.Abs(refValue3 - curValue3) > 0 Then
+                            If Math.Abs(refValue3 - curValue3) >= 0.0001 Then
                                 r(StringTable.GetString(88840)) = (curValue3 * factor2) & StringTable.GetString(88852) & (refValue3 * factor2)
                                 r(StringTable.GetString(88860)) = StringTable.GetString(88874)
                             Else
                                 r(StringTable.GetString(88888)) = curValue3 * factor2
                             End If
 
-                            If Math.Abs(refValue4 - curValue4) > 0 Then
+                            If Math.Abs(refValue4 - curValue4) >= 0.0001 Then
                                 r(StringTable.GetString(88900)) = (curValue4 * factor3) & StringTable.GetString(88910) & (refValue4 * factor3)
                                 r(StringTable.GetString(88918)) = StringTable.GetString(88932)
                             Else
