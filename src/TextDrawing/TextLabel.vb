@@ -107,7 +107,8 @@ Namespace TextDrawing
             Dim startWMem As Boolean
             str = BuildDescription
             ' A fresh brush is made on each call, so writable cells always use RGB(0, 0, 200)
-            ' whatever the field held before.
+            ' whatever the field held before; the one it held is disposed.
+            If _highlightBrush IsNot Nothing Then _highlightBrush.Dispose()
             _highlightBrush = New SolidBrush(Color.FromArgb(0, 0, 200))
             If "" <> str Then
                 ' Text ending with this suffix is drawn with the fallback brush even when the cell
