@@ -142,9 +142,7 @@ Partial Friend Class ReportPanel
             LoadData()
             RepaintGrid()
         Catch ex As Exception
-            ' Unlike the other handlers, a failed load clears the error state instead of recording
-            ' the error.
-            CompilerServices.ProjectData.ClearProjectError()
+            CompilerServices.ProjectData.SetProjectError(ex)
         End Try
     End Sub
 
