@@ -275,10 +275,10 @@ Namespace App.Grid
                 VScrollBar1.Enabled = (_cellCache.Count >= 5)
                 If VScrollBar1.Value > _cellCache.Count - 1 Then
                     IsVerticalUpdate = True
-                    VScrollBar1.Value = _cellCache.Count - 1
+                    VScrollBar1.Value = Math.Max(_cellCache.Count - 1, 0)
                     IsVerticalUpdate = False
                 End If
-                VScrollBar1.Maximum = _cellCache.Count - 1
+                VScrollBar1.Maximum = Math.Max(_cellCache.Count - 1, 0)
             Catch ex As Exception
             End Try
         End Sub
