@@ -262,8 +262,9 @@ Partial Friend Class ReportPanel
         If itemStr.StartsWith(StringTable.GetString(89032)) Then Return
         If itemStr.StartsWith(StringTable.GetString(89038)) Then Return
 
-        ' This is not wrapped in Try. If the value is not numeric, the exception goes up to
-        ' PopulateRows, whose loop stops and leaves the later rows unchecked.
+        ' A row whose group index is empty or not a number is skipped, so PopulateRows goes on
+        ' with the later rows.
+        If Not IsNumeric(row(StringTable.GetString(89044))) Then Return
         Dim groupIdx As Integer = CInt(row(StringTable.GetString(89044)))
         Dim tourRows() As DataRow = _dataTable.Select(StringTable.GetString(89064) & groupIdx & StringTable.GetString(89088), StringTable.GetString(89120))
 
