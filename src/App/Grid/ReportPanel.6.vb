@@ -106,7 +106,7 @@ Namespace App.Grid
                             ' text stays clear of the top border. The full rectangle below only
                             ' supplies the right edge line.
                             rect = New Rectangle(x, rowTop + 1, _columnWidths2(dataCol), cellHeight - 1)
-                            e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                            e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                             rect = New Rectangle(x, rowTop, _columnWidths2(dataCol), cellHeight)
                             e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                             x += rect.Width
@@ -127,7 +127,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(leadCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(leadCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -150,7 +150,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth
@@ -166,7 +166,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(CurrentColumn), cellHeight - 1)
-                    e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                     rect = New Rectangle(x, rowTop, _columnWidths2(CurrentColumn), cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += _columnWidths2(CurrentColumn)
@@ -180,7 +180,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(RangeStart), cellHeight - 1)
-                    e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                     rect = New Rectangle(x, rowTop, _columnWidths2(RangeStart), cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += _columnWidths2(RangeStart)
@@ -197,7 +197,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(groupCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(groupCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -216,7 +216,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth
@@ -233,7 +233,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(summaryCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(summaryCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -249,7 +249,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth
@@ -266,7 +266,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(tailCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(tailCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -282,7 +282,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, New SolidBrush(Color.Black), rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth
@@ -302,7 +302,9 @@ Namespace App.Grid
             ' This is filled after the header, so it covers anything drawn in the first
             ' FooterHeight pixels of the canvas.
             rect = New Rectangle(0, 0, _canvasSize.Width, FooterHeight)
-            e.FillRectangle(New SolidBrush(FillColor), rect)
+            Using brush As New SolidBrush(FillColor)
+                e.FillRectangle(brush, rect)
+            End Using
             e.DrawRectangle(_borderPen2, rect)
             ' rowTop is ByRef, so the caller continues below both bands.
             rowTop += topHeight + bottomHeight
