@@ -124,11 +124,15 @@ Namespace App.Grid
                 ' fill and top and bottom lines. Both fill colours are white here.
                 rec1 = New Rectangle(TotalWidth + 1, y + 1, x - TotalWidth - 1, h - 1)
                 If loai = StringTable.GetString(85196) Or loai = StringTable.GetString(85204) Then
-                    e.FillRectangle(New SolidBrush(mau), rec1)
+                    Using brush As New SolidBrush(mau)
+                        e.FillRectangle(brush, rec1)
+                    End Using
                     e.DrawLine(_gridPen, TotalWidth + 1, y, x, y)
                     e.DrawLine(_gridPen, TotalWidth + 1, y + h, x, y + h)
                 ElseIf loai = StringTable.GetString(85214) Or loai = StringTable.GetString(85220) Then
-                    e.FillRectangle(New SolidBrush(mau1), rec1)
+                    Using brush As New SolidBrush(mau1)
+                        e.FillRectangle(brush, rec1)
+                    End Using
                     e.DrawLine(_gridPen, TotalWidth + 1, y, x, y)
                     e.DrawLine(_gridPen, TotalWidth + 1, y + h, x, y + h)
                 End If
