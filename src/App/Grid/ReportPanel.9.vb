@@ -140,6 +140,7 @@ Partial Friend Class ReportPanel
                             _lastMouseX = e.X
                             g.DrawLine(_borderPen, e.X, 0, e.X, Pic_Main.Height - 1)
                         End If
+                        g.Dispose()
                     End If
                 Else
                     Dim borderIndex As Integer = FindColumnBorder(e.Location)
