@@ -178,6 +178,7 @@ Partial Friend Class ReportPanel
             If askPlacement Then
                 dialog = New RowPlacementDialog()
                 If dialog.ShowDialog() <> DialogResult.OK Then
+                    dialog.Dispose()
                     Exit Sub
                 End If
                 offset = 1
@@ -187,6 +188,7 @@ Partial Friend Class ReportPanel
                 ' Offset 1 inserts below the cursor row, 0 inserts above it; cancelling the dialog
                 ' leaves the table unchanged.
                 InsertRecords(Cursor.Row + offset, dialog.ChosenRowCount)
+                dialog.Dispose()
             Else
                 InsertRecords(Cursor.Row, 1)
             End If
@@ -267,11 +269,13 @@ Partial Friend Class ReportPanel
     ''' </summary>
     Private Sub PaintGrid()
         Dim area As New Rectangle(0, 0, _canvasSize.Width, FooterHeight)
-        _graphics.FillRectangle(New SolidBrush(FillColor), area)
-        _graphics.DrawRectangle(_borderPen2, area)
-        area = New Rectangle(0, 0, TotalWidth, _canvasSize.Height)
-        _graphics.FillRectangle(New SolidBrush(FillColor), area)
-        _graphics.DrawRectangle(_borderPen2, area)
+        Using brush As New SolidBrush(FillColor)
+            _graphics.FillRectangle(brush, area)
+            _graphics.DrawRectangle(_borderPen2, area)
+            area = New Rectangle(0, 0, TotalWidth, _canvasSize.Height)
+            _graphics.FillRectangle(brush, area)
+            _graphics.DrawRectangle(_borderPen2, area)
+        End Using
         _graphics.DrawLine(_borderPen2, 1, FooterHeight, TotalWidth - 1, FooterHeight)
     End Sub
 
