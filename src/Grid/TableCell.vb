@@ -59,6 +59,8 @@ Namespace Grid
 			Me._format = New StringFormat
 			' A missing source yields a copy of a default, unplaced cell.
 			If source Is Nothing Then source = New TableCell()
+			Me._font.Dispose()
+			Me._format.Dispose()
 			With source
 				Me._row = .Row
 				Me._column = .Column
@@ -75,7 +77,7 @@ Namespace Grid
 				Me._text = .Text
 				Me._comment = .Comment
 				Me._parent = .Parent
-				Me._format = .Format
+				Me._format = CType(.Format.Clone(), StringFormat)
 				Me._tag = .Tag
 				Me._rawText = .RawText
 			End With
@@ -351,7 +353,9 @@ Namespace Grid
 			If Me._bounds.Height <= 0 Then Return
 			If Me._value Is Nothing Then Return
 			Me._renderedText = CStr(Me.Value)
-			g.DrawString(Me._renderedText, Me._font, System.Drawing.Brushes.Black, CType(Me._bounds, RectangleF), Me._format)
+			Using brush As New SolidBrush(Me._foreColor)
+				g.DrawString(Me._renderedText, Me._font, brush, CType(Me._bounds, RectangleF), Me._format)
+			End Using
 		End Sub
 
 		Public Property Text() As String
