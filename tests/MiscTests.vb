@@ -262,17 +262,42 @@ Public Class MiscTests
         ' A code no template lists, or no code, loads nothing.
         Assert.False(calc.LoadItemsFromLine("NONE", PriceTemplates(New String() {PriceLine("VL01", "1", "K", primary)})))
         Assert.False(calc.LoadItemsFromLine("", PriceTemplates(New String() {PriceLine("VL01", "1", "K", primary)})))
-        Assert.True(calc.IsReady())
+        Assert.False(calc.IsReady())
         ' An unknown item: a stand-in node in the production group, Nothing in the third group;
         ' lines of any other group are skipped.
         Assert.True(calc.LoadItemsFromLine("DG1", PriceTemplates(New String() {PriceLine("XX", "1", "K", primary), PriceLine("XX", "1", "K", Resources2.StringTable.GetString(2610)), PriceLine("VL01", "1", "K", "other")})))
         Assert.NotNull(calc.GetPrimaryItems()(0))
         Assert.Null(calc.GetTertiaryItems()(0))
         Assert.Null(calc.GetSecondaryItems())
+        ' A group of Nothing entries gives an empty section, not an empty summary.
+        Assert.NotEqual("", calc.BuildItemSummary())
         ' A line with fewer than five columns stops the load; the lines before it stay loaded.
         Assert.False(calc.LoadItemsFromLine("DG1", PriceTemplates(New String() {PriceLine("VL01", "1", "K", primary), "x" & Resources2.StringTable.GetString(2500) & "VL02"})))
         Assert.Single(calc.GetPrimaryItems())
-        Assert.False(calc.IsReady())
+        Assert.True(calc.IsReady())
+    End Sub
+
+    <Fact>
+    Public Sub PriceAdjustmentStepsChangeOnlyTheirOwnGroup()
+        Dim id As Func(Of Integer, String) = Function(n) Resources2.StringTable.GetString(n)
+        ' The third group's total row (Text2 is the total code) takes the group's rate; the
+        ' fourth group's total row is left alone.
+        Dim third As New App.Model.ModelNode(""), fourth As New App.Model.ModelNode("")
+        third.GetStore().SetValue(id(1352), "", True, id(2690))
+        fourth.GetStore().SetValue(id(1352), "", True, id(2690))
+        Dim calc As New Pricing.PriceCalculator
+        calc.SetTertiaryItems({third})
+        calc.SetQuaternaryItems({fourth})
+        calc.ApplyRatesToTertiary(Zendaria.Enums.mEnums.GiaEnum.GiaGoc)
+        Assert.True(third.GetStore().HasKey(id(1492)))
+        Assert.False(fourth.GetStore().HasKey(id(1492)))
+        ' Flattening the repair group scales copies of a flagged parent's children, not the children.
+        Dim child As New App.Model.ModelNode("")
+        Dim parent As New App.Model.ModelNode("")
+        parent.SetChildren({child})
+        calc.SetSecondaryItems({parent})
+        Assert.Single(calc.FilterSecondaryItems())
+        Assert.False(child.GetStore().HasKey(id(1468)))
     End Sub
 #End Region
 

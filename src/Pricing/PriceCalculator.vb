@@ -135,11 +135,11 @@ Friend Class PriceCalculator
     End Function
 
     Public Function IsReady() As Boolean
-        If Not Me.TSSanXuatCot Is Nothing Then Return False
-        If Not Me.TSSuaChuaCot Is Nothing Then Return False
-        If Not Me.TSAnCotBaoGia Is Nothing Then Return False
-        If Not Me.TSKhongKhaoSat Is Nothing Then Return False
-        Return True
+        If Not Me.TSSanXuatCot Is Nothing Then Return True
+        If Not Me.TSSuaChuaCot Is Nothing Then Return True
+        If Not Me.TSAnCotBaoGia Is Nothing Then Return True
+        If Not Me.TSKhongKhaoSat Is Nothing Then Return True
+        Return False
     End Function
 
     ''' <summary>
@@ -197,10 +197,9 @@ Friend Class PriceCalculator
                         dHeSo = Me.TSSuaChuaCot(i).GetNumber1()
                         For j As Integer = 0 To Me.TSSuaChuaCot(i).GetChildren().Length - 1
                             ReDim Preserve arrKetQua(n)
-                            ' The child object itself is stored here and scaled in place, so its
-                            ' Number1 stays multiplied inside the group and compounds on repeated
-                            ' calls.
-                            arrKetQua(n) = Me.TSSuaChuaCot(i).GetChildren()(j)
+                            ' Each child is wrapped in a new ModelNode before it is scaled, so the
+                            ' group's own child keeps its Number1.
+                            arrKetQua(n) = New ModelNode(Me.TSSuaChuaCot(i).GetChildren()(j))
                             arrKetQua(n).SetNumber1(arrKetQua(n).GetNumber1() * dHeSo)
                             n += 1
                         Next
@@ -237,9 +236,9 @@ Friend Class PriceCalculator
             ' it can be moved to the very end of the list.
             If arrKetQua(i).GetText2() = StringTable.GetString(2324) Then nViTri = i
             For j As Integer = 0 To arrSuaChua.Length - 1
-                ' Each secondary item's Text1 is cleared and set again for every primary item, so
-                ' after this loop it only reflects the match against the last primary item.
-                arrSuaChua(j).SetText1("")
+                ' Each secondary item's Text1 is cleared once, with the first primary item, so a
+                ' match against any primary item stays marked.
+                If i = 0 Then arrSuaChua(j).SetText1("")
                 If arrKetQua(i).MatchesNode(arrSuaChua(j), True, True, True) Then
                     ' The matched secondary quantity is added onto the primary item in place, so
                     ' the primary list keeps the combined Number1 after this call.
@@ -496,19 +495,19 @@ Friend Class PriceCalculator
     Friend Sub ApplyRatesToTertiary(ByVal eKieuGia As mEnums.GiaEnum)
         Dim dTong As Double = 0
         Dim nViTri As Integer = -1
-        If Not Me.TSKhongKhaoSat Is Nothing Then
-            For i As Integer = 0 To Me.TSKhongKhaoSat.Length - 1
-                If Not Me.TSKhongKhaoSat(i) Is Nothing Then
-                    If Me.TSKhongKhaoSat(i).GetText2().ToUpper() = StringTable.GetString(2690) Then
+        If Not Me.TSAnCotBaoGia Is Nothing Then
+            For i As Integer = 0 To Me.TSAnCotBaoGia.Length - 1
+                If Not Me.TSAnCotBaoGia(i) Is Nothing Then
+                    If Me.TSAnCotBaoGia(i).GetText2().ToUpper() = StringTable.GetString(2690) Then
                         nViTri = i
                     Else
-                        dTong += Me.TSKhongKhaoSat(i).GetProductByKind(eKieuGia)
+                        dTong += Me.TSAnCotBaoGia(i).GetProductByKind(eKieuGia)
                     End If
                 End If
             Next
         End If
         If nViTri >= 0 Then
-            Me.TSKhongKhaoSat(nViTri).SetValueByKind(eKieuGia, dTong / 100)
+            Me.TSAnCotBaoGia(nViTri).SetValueByKind(eKieuGia, dTong / 100)
         End If
     End Sub
 
@@ -693,10 +692,9 @@ Friend Class PriceCalculator
                         sNhom = sNhom & StringTable.GetString(2800) & Me.TSSanXuatCot(i).BuildTreeText()
                     End If
                 Next
-                ' Substring(2) drops the first two characters of the joined text. If a group is
-                ' not Nothing but holds no non-Nothing items, the text is empty, this throws, and
-                ' the whole summary comes back as "".
-                sNhom = sNhom.Substring(2)
+                ' Substring(2) drops the first two characters of the joined text. A group that
+                ' holds no non-Nothing items gives an empty section.
+                If sNhom <> "" Then sNhom = sNhom.Substring(2)
             End If
             sKetQua = sNhom
             sNhom = ""
@@ -706,7 +704,7 @@ Friend Class PriceCalculator
                         sNhom = sNhom & StringTable.GetString(2808) & Me.TSSuaChuaCot(i).BuildTreeText()
                     End If
                 Next
-                sNhom = sNhom.Substring(2)
+                If sNhom <> "" Then sNhom = sNhom.Substring(2)
             End If
             ' The four group sections are always joined in the same order, even when a group is
             ' empty, so section positions stay fixed.
@@ -718,7 +716,7 @@ Friend Class PriceCalculator
                         sNhom = sNhom & StringTable.GetString(2824) & Me.TSAnCotBaoGia(i).BuildTreeText()
                     End If
                 Next
-                sNhom = sNhom.Substring(2)
+                If sNhom <> "" Then sNhom = sNhom.Substring(2)
             End If
             sKetQua = sKetQua & StringTable.GetString(2832) & sNhom
             sNhom = ""
@@ -728,7 +726,7 @@ Friend Class PriceCalculator
                         sNhom = sNhom & StringTable.GetString(2840) & Me.TSKhongKhaoSat(i).BuildTreeText()
                     End If
                 Next
-                sNhom = sNhom.Substring(2)
+                If sNhom <> "" Then sNhom = sNhom.Substring(2)
             End If
             sKetQua = sKetQua & StringTable.GetString(2848) & sNhom
             Return sKetQua
