@@ -77,6 +77,9 @@ Public Class SettingsTests
         store.Commit()
         Dim side As String = IO.File.ReadAllText(file & StringTable.GetString(6596))
         Assert.StartsWith("Module T1" & store.FindEntry().Separator & "T1", side)
+        ' A template that refuses its save makes the save of all templates fail.
+        store.FindEntry().IsReadOnly = True
+        Assert.False(store.Commit("", True))
     End Sub
 
     <Fact>
@@ -115,6 +118,11 @@ Public Class SettingsTests
         Assert.True(e.AddRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
         Assert.Contains("VL01", CStr(e.Values("DM1")))
         Assert.False(e.AddRecord("XX", "Cement", "VL01", 2, "kg", "VL", "", ""))
+        ' A stored record with the code in field 1, after the label, is replaced (the list also
+        ' holds the code before the other hidden delimiter the search looks for).
+        e.Values("DM1") = "Old" & StringTable.GetString(6822) & "VL01" & StringTable.GetString(6822) & "VL01" & StringTable.GetString(6816)
+        Assert.True(e.AddRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
+        Assert.DoesNotContain("Old", CStr(e.Values("DM1")))
         ' A list in the layout Items reads gives one node per known code.
         e.Values("DM2") = "Cement" & StringTable.GetString(7610) & "x" & StringTable.GetString(7616) & "VL01" & StringTable.GetString(7616) & "2"
         Assert.Single(e.Items("DM2"))
@@ -123,6 +131,9 @@ Public Class SettingsTests
         Assert.True(store.ComposeRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
         Assert.Contains("VL01", CStr(store.FindEntry("A").Values("DM1")))
         Assert.Equal("A", store.FindInheritedValue("DM1"))
+        store.FindEntry("A").Values("DM1") = "Old" & StringTable.GetString(9110) & "VL01" & StringTable.GetString(9110) & "VL01" & StringTable.GetString(9104)
+        Assert.True(store.ComposeRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
+        Assert.DoesNotContain("Old", CStr(store.FindEntry("A").Values("DM1")))
     End Sub
 
     <Fact>
@@ -158,6 +169,7 @@ Public Class SettingsTests
         index.SetRootName("root")
         index.CreateEntry("g", "name", "", "K1", "label", "42", "", "", "", "")
         index.CreateEntry("g", "name2", "", "K2", "label2", "7", "", "", "", "x")
+        index.AddEntry("K3", Nothing)
         Dim copy As New Cache.EntryIndex(index.BuildPath())
         Assert.Equal("root", copy.GetRootName())
         Assert.Equal(2, copy.CountEntries())

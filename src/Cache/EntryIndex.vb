@@ -91,7 +91,7 @@ Namespace Cache
             ReDim re(0 To (arr.Length - 1))
 
             For i As Integer = 0 To arr.Length - 1
-                re(i) = arr(i).ComposeText()
+                re(i) = If(arr(i) Is Nothing, "", arr(i).ComposeText())
             Next
             arr = Nothing
             Return re

@@ -413,8 +413,8 @@ Namespace Payroll
         ''' cleared before anything is written.
         ''' </summary>
         Public Function SaveFile(Optional ByVal fileName As String = "", Optional ByVal overwrite As Boolean = True, Optional ByVal checkReadOnly As Boolean = False) As Boolean
-            ' When checkReadOnly is True, the save only goes ahead if IsReadOnly is True.
-            If checkReadOnly And Not IsReadOnly Then Return False
+            ' When checkReadOnly is True, a read-only store is not saved.
+            If checkReadOnly And IsReadOnly Then Return False
             IsDirty = False
             If fileName = "" Then
                 fileName = LastPath
@@ -558,6 +558,8 @@ Namespace Payroll
                         End If
                     End If
                 Next
+                If count = 0 Then Return Nothing
+                ReDim Preserve nodes(count - 1)
                 Return nodes
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(6746), "")
@@ -589,7 +591,8 @@ Namespace Payroll
                         ' Order and empty entries are kept. The leading separator from the rebuild
                         ' is stripped afterwards.
                         For i As Integer = 0 To entries.Length - 1
-                            If entries(i).StartsWith(code & StringTable.GetString(6822)) Then
+                            Dim fields As String() = Split(entries(i), StringTable.GetString(6822))
+                            If fields.Length > 1 AndAlso fields(1) = code Then
                                 entries(i) = label & StringTable.GetString(6828) & code & StringTable.GetString(6834) & CStr(amount) & StringTable.GetString(6840) & unit & StringTable.GetString(6846) & group & StringTable.GetString(6852) & note & StringTable.GetString(6858) & extra
                             End If
                             text = text & Separators.Separator & entries(i)

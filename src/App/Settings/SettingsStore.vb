@@ -325,11 +325,12 @@ Namespace App.Settings
                 End If
                 keys = EntryNames()
                 If keys Is Nothing Then Return False
+                Dim saved As Boolean = True
                 For i As Integer = 0 To keys.Length - 1
                     entry = FindEntry(keys(i))
-                    If entry IsNot Nothing Then entry.SaveFile("", True, flag)
+                    If entry IsNot Nothing Then saved = entry.SaveFile("", True, flag) And saved
                 Next
-                Return True
+                Return saved
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(8432), "")
                 Return False
@@ -908,6 +909,7 @@ Namespace App.Settings
         Public Function ComposeRecord(ByVal key As String, ByVal category As String, ByVal code As String, ByVal amount As Double, ByVal unit As String, ByVal kind As String, ByVal note As String, ByVal extra As String) As Boolean
             Dim keys() As String
             Dim parts() As String
+            Dim fields() As String
             Dim text As String
             Try
                 If key = "" Then Return False
@@ -931,7 +933,8 @@ Namespace App.Settings
                                 parts = Split(text, Separators.Separator, -1, CompareMethod.Binary)
                                 text = ""
                                 For j As Integer = 0 To parts.Length - 1
-                                    If parts(j).StartsWith(code & StringTable.GetString(9110)) Then
+                                    fields = Split(parts(j), StringTable.GetString(9110), -1, CompareMethod.Binary)
+                                    If fields.Length > 1 AndAlso fields(1) = code Then
                                         parts(j) = category & StringTable.GetString(9116) & code & StringTable.GetString(9122) & CStr(amount) & StringTable.GetString(9128) & unit & StringTable.GetString(9134) & kind & StringTable.GetString(9140) & note & StringTable.GetString(9146) & extra
                                     End If
                                     text = text & Separators.Separator & parts(j)
