@@ -206,7 +206,7 @@ Public Class ImportTests
     Public Sub RecordFileRowsKeepTheirFieldsInSingleByteText()
         Dim record As Func(Of String, String, String) =
             Function(code, description) code.PadRight(10) & description.PadRight(200) & "01/25".PadRight(10) &
-                "1500".PadLeft(11) & "2500".PadLeft(15) & "3500".PadLeft(15) & "4500".PadLeft(15) & "3".PadLeft(5) & "4".PadLeft(5)
+                "1500".PadRight(11) & "2500".PadRight(15) & "3500".PadRight(15) & "4500".PadRight(15) & "3".PadRight(5) & "4".PadRight(5)
         Dim text As String = "31176" & "31190" & record("NV01", "Cafe Ã©") & record("NV02", "Tra") & ChrW(26)
         Dim file As String = TempFile("dat")
         IO.File.WriteAllBytes(file, Encoding.GetEncoding(1252).GetBytes(text))

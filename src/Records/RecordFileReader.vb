@@ -75,7 +75,7 @@ Namespace Records
                         code = Trim(lines(i).Substring(0, 10))
                         description = az.ValueConverter.dfc(Trim(lines(i).Substring(10, 200)))
                         dateText = CStr(az.ValueConverter.dfc(Trim(lines(i).Substring(210, 5))))
-                        value1 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(220, 15)), 0))
+                        value1 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(220, 11)), 0))
                         value2 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(231, 15)), 0))
                         value3 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(246, 15)), 0))
                         value4 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(261, 15)), 0))
