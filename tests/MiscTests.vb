@@ -160,14 +160,20 @@ Public Class MiscTests
         Dim server As Sockets.TcpListener = StartServer(New Dictionary(Of String, Byte()) From {{"/list42024HaNoi.rar", payload}})
         Try
             Dim folder As String = NewFolder()
+            Dim retry As Boolean = False
             Dim row As FileDownloader.DownloadItem = OnUi(Function()
                                                               Dim item As New FileDownloader.DownloadItem
+                                                              ' An address without its scheme cannot be parsed: the row goes back to its download button.
+                                                              item.SetSourceUrl("127.0.0.1/list42024HaNoi.rar")
+                                                              item.cmd_Download.PerformClick()
+                                                              retry = item.pn_Right.Visible AndAlso Not item.pn_Center.Visible
                                                               ' The file name is what follows the hidden separator 42024 in the address.
                                                               item.SetSourceUrl(BaseUrl(server) & "list42024HaNoi.rar")
                                                               item.SetTargetFolder(folder)
                                                               item.cmd_Download.PerformClick()
                                                               Return item
                                                           End Function)
+            Assert.True(retry)
             ' The target path joins folder and name with the hidden separator 42080.
             Dim target As String = folder & "42080HaNoi.rar"
             WaitFor(Function() row.ProgressBar1.Value = 100 AndAlso File.Exists(target) AndAlso New FileInfo(target).Length = payload.Length, "the download")

@@ -68,6 +68,7 @@ Partial Friend Class DownloadItem
             If _sourceUrl = "" Then
                 MsgBox(StringTable.GetString(41974), vbOKOnly)
                 currentFile = ""
+                Cancel()
                 Exit Sub
             End If
 
@@ -79,14 +80,17 @@ Partial Friend Class DownloadItem
                 If GetFileName() = "" Then
                     MsgBox(StringTable.GetString(42030), vbOKOnly)
                     currentFile = ""
+                    Cancel()
                     Exit Sub
                 End If
                 ' DownloadFileAsync returns at once and completion arrives in Download_Complete. A
-                ' malformed address throws here and is only logged.
+                ' malformed address throws here; it is logged and the row goes back to its download
+                ' button.
                 WC.DownloadFileAsync(New Uri(_sourceUrl), _targetFolder & StringTable.GetString(42080) & GetFileName()) ' Start download
             End If
         Catch ex As Exception
             ErrorLogger.LogError(ex, StringTable.GetString(42096), "")
+            Cancel()
         End Try
     End Sub
 
