@@ -140,7 +140,8 @@ Public Class ImportTests
     End Sub
 
     ' The sheet picker lists the workbook's sheets and preselects the last one the filter names;
-    ' handed no workbook it empties the list (the lock used to be taken before that check).
+    ' handed no workbook it empties the list (the lock used to be taken before that check); a view
+    ' whose listing fails gives its lock back.
     <Fact>
     Public Sub SheetPickerListsSheetsAndPreselectsFromFilter()
         Dim file As String = MakeWorkbook("xlsx", Sub(book)
@@ -159,6 +160,9 @@ Public Class ImportTests
             Assert.Equal("Thang2", picker.GetSelectedSheetName())
             picker.SetWorkbook(Nothing)
             Assert.Equal(0, picker.cb_TenSheet.Items.Count)
+            Dim empty As New SpreadsheetGear.Windows.Forms.WorkbookView()
+            picker.SetWorkbook(empty)
+            Assert.True(Threading.Tasks.Task.Run(AddressOf empty.GetLock).Wait(2000))
         End Using
         IO.File.Delete(file)
     End Sub

@@ -90,6 +90,7 @@ Friend Class SheetSelectionForm
             cb_TenSheet.SelectedIndex = i
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(29584), "")
+            If _ThamDinhExcelWB IsNot Nothing Then _ThamDinhExcelWB.ReleaseLock()
         End Try
 
     End Sub
