@@ -334,6 +334,8 @@ Public Class GridTests
         Assert.Equal(1, sheet.FindRowAt(30))
         Assert.Equal(1, sheet.FindRowAt(300))
         Assert.Equal(-1, New SheetRenderer().FindRowAt(5))
+        ' No row count set yet: a row with no entry has an empty rectangle.
+        Assert.Equal(New Rectangle(), sheet.GetRowBounds(5))
         Assert.Equal(New Rectangle(10, 0, 90, 40), sheet.GetRangeBounds(New TableCell(0, 1, 2, 2)))
         sheet.LoadColumnKeys(New Integer() {0, 40, 0, 25})
         Assert.Equal(New Integer() {1, 3}, sheet._columnKeys)

@@ -89,9 +89,8 @@ Namespace Spreadsheet.Rendering
         Public Function GetRowBounds(ByVal row As Integer) As Rectangle
             If Not _rowBounds.ContainsKey(row) Then
                 ' Asking for a row at or past _rowCount gives a zero-size rectangle placed from
-                ' the entry for row _rowCount - 1. This branch expects _rowCount > 0 and that row
-                ' to be present.
-                If row >= _rowCount Then
+                ' the entry for row _rowCount - 1. With _rowCount 0 it gives an empty rectangle.
+                If row >= _rowCount And _rowCount > 0 Then
                     ' CallByName reads a property of the boxed Rectangle by name at run time, so
                     ' the string from the table must name a Rectangle property.
                     Return New Rectangle(0, ToInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.GetString(3038), CallType.Get)), 0, 0)
