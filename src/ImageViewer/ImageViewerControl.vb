@@ -394,13 +394,15 @@ Namespace ImageViewer
             Dim objGR As System.Drawing.Graphics
             Try
                 objGR = pn_Main.CreateGraphics()
-                With objGR
-                    .Clear(Color.Gray)
-                    .DrawRectangle(Pens.Black, New Rectangle(Me.pic_Main.Left - 1, Me.pic_Main.Top - 1, _
-                            Me.pic_Main.Width + 1, Me.pic_Main.Height + 1))
-                    .FillRectangle(Brushes.Black, New Rectangle(Me.pic_Main.Right + 1, Me.pic_Main.Top + 2, 3, Me.pic_Main.Height + 2))
-                    .FillRectangle(Brushes.Black, New Rectangle(Me.pic_Main.Left + 2, Me.pic_Main.Bottom + 1, Me.pic_Main.Width, 3))
-                End With
+                Using objGR
+                    With objGR
+                        .Clear(Color.Gray)
+                        .DrawRectangle(Pens.Black, New Rectangle(Me.pic_Main.Left - 1, Me.pic_Main.Top - 1, _
+                                Me.pic_Main.Width + 1, Me.pic_Main.Height + 1))
+                        .FillRectangle(Brushes.Black, New Rectangle(Me.pic_Main.Right + 1, Me.pic_Main.Top + 2, 3, Me.pic_Main.Height + 2))
+                        .FillRectangle(Brushes.Black, New Rectangle(Me.pic_Main.Left + 2, Me.pic_Main.Bottom + 1, Me.pic_Main.Width, 3))
+                    End With
+                End Using
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(65038), "")
             End Try
