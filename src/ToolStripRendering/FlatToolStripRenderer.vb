@@ -19,6 +19,8 @@ Friend Class FlatToolStripRenderer
         e.Graphics.FillRectangle(g, _
                         e.AffectedBounds)
         e.Graphics.FillRectangle(b, r)
+        g.Dispose()
+        b.Dispose()
     End Sub
 
     Protected Overrides Sub OnRenderButtonBackground(ByVal e As System.Windows.Forms.ToolStripItemRenderEventArgs)
@@ -34,6 +36,8 @@ Friend Class FlatToolStripRenderer
             ' The border colour goes down first and the gradient is painted over it, starting one
             ' pixel in.
             e.Graphics.FillRectangle(highlightFillGradient, highlightInnerRect)
+            highlightFillGradient.Dispose()
+            br.Dispose()
         End If
         ' Checked after the selected highlight, so a pressed button shows the pressed gradient
         ' over it.
@@ -44,6 +48,8 @@ Friend Class FlatToolStripRenderer
             Dim borderBrush As SolidBrush = New SolidBrush(Global.ColorTable.ButtonBorder)
             e.Graphics.FillRectangle(borderBrush, outerBorder)
             e.Graphics.FillRectangle(fillGradient, innerRect)
+            fillGradient.Dispose()
+            borderBrush.Dispose()
         End If
     End Sub
 
@@ -57,6 +63,8 @@ Friend Class FlatToolStripRenderer
                 Dim fillBrush As SolidBrush = New SolidBrush(Color.FromArgb(193, 210, 238))
                 Dim borderBrush As SolidBrush = New SolidBrush(Global.ColorTable.ButtonBorder)
                 e.Graphics.FillRectangle(fillBrush, highlightOuterBorder)
+                fillBrush.Dispose()
+                borderBrush.Dispose()
                 Global.ColorTable.DrawRoundedRectangle(e.Graphics, highlightOuterBorder.Left - 1, highlightOuterBorder.Top - 1, highlightOuterBorder.Width, highlightOuterBorder.Height + 1, 4, Global.ColorTable.ButtonBorder)
                 ' A white outline one pixel outside the coloured border.
                 Global.ColorTable.DrawRoundedRectangle(e.Graphics, highlightOuterBorder.Left - 2, highlightOuterBorder.Top - 2, highlightOuterBorder.Width + 2, highlightOuterBorder.Height + 3, 4, Color.White)
@@ -67,6 +75,8 @@ Friend Class FlatToolStripRenderer
                 Dim fillGradient As LinearGradientBrush = New LinearGradientBrush(highlightRect, Global.ColorTable.MenuItemSelectedGradientBegin, Global.ColorTable.MenuItemSelectedGradientEnd, LinearGradientMode.Vertical)
                 Dim borderBrush As SolidBrush = New SolidBrush(Global.ColorTable.MenuItemSelectedBorder)
                 e.Graphics.FillRectangle(fillGradient, highlightRect)
+                fillGradient.Dispose()
+                borderBrush.Dispose()
                 Global.ColorTable.DrawRoundedRectangle(e.Graphics, highlightRect.Left - 1, highlightRect.Top - 1, highlightRect.Width, highlightRect.Height + 1, 6, Global.ColorTable.MenuItemSelectedBorder)
                 e.Item.ForeColor = Color.Black
             End If
@@ -78,6 +88,8 @@ Friend Class FlatToolStripRenderer
                 Dim fillBrush As SolidBrush = New SolidBrush(Color.FromArgb(251, 251, 247))
                 Dim borderBrush As SolidBrush = New SolidBrush(Global.ColorTable.MenuItemBorder)
                 e.Graphics.FillRectangle(fillBrush, highlightOuterBorder)
+                fillBrush.Dispose()
+                borderBrush.Dispose()
 
                 Global.ColorTable.DrawRoundedRectangle(e.Graphics, highlightOuterBorder.Left - 1, highlightOuterBorder.Top - 1, highlightOuterBorder.Width, highlightOuterBorder.Height + 1, 4, Global.ColorTable.MenuItemBorder)
 
