@@ -471,10 +471,14 @@ Namespace Spreadsheet.Rendering
                         bounds = New Rectangle(1, top + 1, _marginWidth - 1, bottom - top - 1)
                         If selected Then
                             linePen = New Pen(_selectionLine)
-                            FillGraphicsRect(g, New SolidBrush(_selectionFill), bounds)
+                            Using fill As New SolidBrush(_selectionFill)
+                                FillGraphicsRect(g, fill, bounds)
+                            End Using
                         Else
                             linePen = New Pen(_lineColor)
-                            g.FillRectangle(New SolidBrush(_backColor), bounds)
+                            Using fill As New SolidBrush(_backColor)
+                                g.FillRectangle(fill, bounds)
+                            End Using
                         End If
                         g.DrawLine(linePen, _marginWidth, top + 1, _marginWidth, bottom)
                         y = top
@@ -492,6 +496,7 @@ Namespace Spreadsheet.Rendering
                                 End If
                             End If
                         Next
+                        linePen.Dispose()
                     End If
                 End If
             Catch ex As Exception
@@ -525,10 +530,14 @@ Namespace Spreadsheet.Rendering
                     bounds = New Rectangle(leftX + 1, 1, rightX - leftX - 1, _headerHeight - 1)
                     If selected Then
                         linePen = New Pen(_selectionLine)
-                        g.FillRectangle(New SolidBrush(_selectionFill), bounds)
+                        Using fill As New SolidBrush(_selectionFill)
+                            g.FillRectangle(fill, bounds)
+                        End Using
                     Else
                         linePen = New Pen(_lineColor)
-                        g.FillRectangle(New SolidBrush(_backColor), bounds)
+                        Using fill As New SolidBrush(_backColor)
+                            g.FillRectangle(fill, bounds)
+                        End Using
                     End If
                     DrawGraphicsLine(g, linePen, leftX + 1, _headerHeight, rightX, _headerHeight)
                     x = leftX
@@ -546,6 +555,7 @@ Namespace Spreadsheet.Rendering
                             g.DrawLine(linePen, x, 1, x, _headerHeight - 1)
                         End If
                     Next
+                    linePen.Dispose()
                 End If
             End If
         End Sub
@@ -598,8 +608,10 @@ Namespace Spreadsheet.Rendering
                 Return
             End If
             bounds = New Rectangle(0, top, width, height)
-            g.FillRectangle(New SolidBrush(_backColor), bounds)
-            g.DrawRectangle(New Pen(_lineColor), bounds)
+            Using fill As New SolidBrush(_backColor), border As New Pen(_lineColor)
+                g.FillRectangle(fill, bounds)
+                g.DrawRectangle(border, bounds)
+            End Using
             bounds = New Rectangle(-2, top, width + 4, height)
             g.DrawString(DirectCast(FormatNumber(row + 1), String), _headerFont, Brushes.Black, CType(bounds, RectangleF), Reporting.Separators.czb)
         End Sub
