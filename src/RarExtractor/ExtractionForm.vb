@@ -17,6 +17,7 @@ Friend Class ExtractionForm
             DC.UnPackAll(Me.DestinationPath)
         Catch ex As Exception
             ErrorLogger.LogError(ex, "650FDC02114D4E8485364B8ADFFF8E20", "")
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
         End Try
     End Sub
     Private Sub DC_Unpack(ByVal total As Long, ByVal unpacked As Long, ByRef disposition As RARNET.Decompressor.RarDisposition) Handles DC.Unpacking
