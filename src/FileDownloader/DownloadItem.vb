@@ -160,10 +160,16 @@ Partial Friend Class DownloadItem
             Exit Sub
         End If
 
-        If Not File.Exists(_targetFolder & StringTable.GetString(42262) & GetFileName()) Then Exit Sub
-        ' The file is deleted only after this processing step returns True; otherwise the row is
-        ' left as it is.
-        If Not ay.FileManager.def(_targetFolder & StringTable.GetString(42278) & GetFileName(), _targetFolder) Then Exit Sub
+        If Not File.Exists(_targetFolder & StringTable.GetString(42262) & GetFileName()) Then
+            Cancel()
+            Exit Sub
+        End If
+        ' The file is deleted only after this processing step returns True; otherwise the row goes
+        ' back to its download button.
+        If Not ay.FileManager.def(_targetFolder & StringTable.GetString(42278) & GetFileName(), _targetFolder) Then
+            Cancel()
+            Exit Sub
+        End If
 
         ' This handler runs on the UI thread, so the pause freezes the control for 100 ms.
         System.Threading.Thread.Sleep(100)
