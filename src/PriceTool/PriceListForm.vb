@@ -114,7 +114,7 @@ Friend Class PriceListForm
             Reporting.Separators.BangDonGia_ProvinceName.Keys.CopyTo(arrKey, 0)
             Array.Sort(arrKey)
             ' With an empty dictionary, Maximum becomes -1, which ProgressBar rejects by throwing,
-            ' and the Catch below handles it.
+            ' and the Catch below logs it and resumes the panel's layout.
             Me.ProgressBar1.Maximum = arrKey.Length - 1
             Me.ProgressBar1.Visible = True
             For i = 0 To arrKey.Length - 1
@@ -148,6 +148,9 @@ Friend Class PriceListForm
 
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "", "")
+            Me.ProgressBar1.Visible = False
+            Me.lb_Status.Text = ""
+            Me.pn_DSDonGia.ResumeLayout()
         End Try
 
     End Sub
