@@ -727,6 +727,7 @@ Namespace SheetImport
 
                 If o.Font IsNot Nothing Then
                     kind = SheetHelpers.ClassifyFormatCode(o.Font.Name)
+                    cellText = ValueConverter.ConvertText(cellText, CByte(kind))
                     ' ignoreCase is used only when the cell has a font. The no-font path always
                     ' compares in upper case.
                     If ignoreCase Then
