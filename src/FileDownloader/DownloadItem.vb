@@ -68,6 +68,7 @@ Partial Friend Class DownloadItem
             If _sourceUrl = "" Then
                 MsgBox(StringTable.GetString(41974), vbOKOnly)
                 currentFile = ""
+                Cancel()
                 Exit Sub
             End If
 
@@ -79,14 +80,17 @@ Partial Friend Class DownloadItem
                 If GetFileName() = "" Then
                     MsgBox(StringTable.GetString(42030), vbOKOnly)
                     currentFile = ""
+                    Cancel()
                     Exit Sub
                 End If
                 ' DownloadFileAsync returns at once and completion arrives in Download_Complete. A
-                ' malformed address throws here and is only logged.
+                ' malformed address throws here; it is logged and the row goes back to its download
+                ' button.
                 WC.DownloadFileAsync(New Uri(_sourceUrl), _targetFolder & StringTable.GetString(42080) & GetFileName()) ' Start download
             End If
         Catch ex As Exception
             ErrorLogger.LogError(ex, StringTable.GetString(42096), "")
+            Cancel()
         End Try
     End Sub
 
@@ -156,10 +160,16 @@ Partial Friend Class DownloadItem
             Exit Sub
         End If
 
-        If Not File.Exists(_targetFolder & StringTable.GetString(42262) & GetFileName()) Then Exit Sub
-        ' The file is deleted only after this processing step returns True; otherwise the row is
-        ' left as it is.
-        If Not ay.FileManager.def(_targetFolder & StringTable.GetString(42278) & GetFileName(), _targetFolder) Then Exit Sub
+        If Not File.Exists(_targetFolder & StringTable.GetString(42262) & GetFileName()) Then
+            Cancel()
+            Exit Sub
+        End If
+        ' The file is deleted only after this processing step returns True; otherwise the row goes
+        ' back to its download button.
+        If Not ay.FileManager.def(_targetFolder & StringTable.GetString(42278) & GetFileName(), _targetFolder) Then
+            Cancel()
+            Exit Sub
+        End If
 
         ' This handler runs on the UI thread, so the pause freezes the control for 100 ms.
         System.Threading.Thread.Sleep(100)

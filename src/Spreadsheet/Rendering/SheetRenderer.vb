@@ -89,9 +89,8 @@ Namespace Spreadsheet.Rendering
         Public Function GetRowBounds(ByVal row As Integer) As Rectangle
             If Not _rowBounds.ContainsKey(row) Then
                 ' Asking for a row at or past _rowCount gives a zero-size rectangle placed from
-                ' the entry for row _rowCount - 1. This branch expects _rowCount > 0 and that row
-                ' to be present.
-                If row >= _rowCount Then
+                ' the entry for row _rowCount - 1. With _rowCount 0 it gives an empty rectangle.
+                If row >= _rowCount And _rowCount > 0 Then
                     ' CallByName reads a property of the boxed Rectangle by name at run time, so
                     ' the string from the table must name a Rectangle property.
                     Return New Rectangle(0, ToInt(CallByName(_rowBounds(_rowCount - 1), Resources2.StringTable.GetString(3038), CallType.Get)), 0, 0)
@@ -472,10 +471,14 @@ Namespace Spreadsheet.Rendering
                         bounds = New Rectangle(1, top + 1, _marginWidth - 1, bottom - top - 1)
                         If selected Then
                             linePen = New Pen(_selectionLine)
-                            FillGraphicsRect(g, New SolidBrush(_selectionFill), bounds)
+                            Using fill As New SolidBrush(_selectionFill)
+                                FillGraphicsRect(g, fill, bounds)
+                            End Using
                         Else
                             linePen = New Pen(_lineColor)
-                            g.FillRectangle(New SolidBrush(_backColor), bounds)
+                            Using fill As New SolidBrush(_backColor)
+                                g.FillRectangle(fill, bounds)
+                            End Using
                         End If
                         g.DrawLine(linePen, _marginWidth, top + 1, _marginWidth, bottom)
                         y = top
@@ -493,6 +496,7 @@ Namespace Spreadsheet.Rendering
                                 End If
                             End If
                         Next
+                        linePen.Dispose()
                     End If
                 End If
             Catch ex As Exception
@@ -526,10 +530,14 @@ Namespace Spreadsheet.Rendering
                     bounds = New Rectangle(leftX + 1, 1, rightX - leftX - 1, _headerHeight - 1)
                     If selected Then
                         linePen = New Pen(_selectionLine)
-                        g.FillRectangle(New SolidBrush(_selectionFill), bounds)
+                        Using fill As New SolidBrush(_selectionFill)
+                            g.FillRectangle(fill, bounds)
+                        End Using
                     Else
                         linePen = New Pen(_lineColor)
-                        g.FillRectangle(New SolidBrush(_backColor), bounds)
+                        Using fill As New SolidBrush(_backColor)
+                            g.FillRectangle(fill, bounds)
+                        End Using
                     End If
                     DrawGraphicsLine(g, linePen, leftX + 1, _headerHeight, rightX, _headerHeight)
                     x = leftX
@@ -547,6 +555,7 @@ Namespace Spreadsheet.Rendering
                             g.DrawLine(linePen, x, 1, x, _headerHeight - 1)
                         End If
                     Next
+                    linePen.Dispose()
                 End If
             End If
         End Sub
@@ -599,8 +608,10 @@ Namespace Spreadsheet.Rendering
                 Return
             End If
             bounds = New Rectangle(0, top, width, height)
-            g.FillRectangle(New SolidBrush(_backColor), bounds)
-            g.DrawRectangle(New Pen(_lineColor), bounds)
+            Using fill As New SolidBrush(_backColor), border As New Pen(_lineColor)
+                g.FillRectangle(fill, bounds)
+                g.DrawRectangle(border, bounds)
+            End Using
             bounds = New Rectangle(-2, top, width + 4, height)
             g.DrawString(DirectCast(FormatNumber(row + 1), String), _headerFont, Brushes.Black, CType(bounds, RectangleF), Reporting.Separators.czb)
         End Sub
