@@ -52,10 +52,11 @@ Public Class PrintingTests
                                         f.Show()
                                         Application.DoEvents()
                                         Dim portrait As String = f.lb_Status.Text & " " & f.EtaPrintPreview1.pic_Main.Image.Size.ToString()
+                                        Dim scrollMax As Integer = f.EtaPrintPreview1.VScrollBar1.Maximum
                                         f.cmd_Landscape.PerformClick()
                                         Dim landscape As String = f.lb_Status.Text & " " & f.EtaPrintPreview1.pic_Main.Image.Size.ToString()
                                         f.Close()
-                                        Return portrait & ";" & landscape & ";" & doc.ColumnCount
+                                        Return portrait & ";" & landscape & ";" & doc.ColumnCount & ";" & scrollMax
                                     End Function)
         Dim parts As String() = result.Split(";"c)
         Assert.StartsWith("Trang 1 / ", parts(0))
@@ -64,6 +65,8 @@ Public Class PrintingTests
         ' Landscape pages hold fewer rows, so there are more of them.
         Assert.True(CInt(parts(1).Split(" "c)(3)) > CInt(parts(0).Split(" "c)(3)), result)
         Assert.Equal("4", parts(2))
+        ' One scroll position per page.
+        Assert.Equal(CInt(parts(0).Split(" "c)(3)) - 1, CInt(parts(3)))
     End Sub
 
     <Fact>

@@ -69,7 +69,7 @@ Partial Friend Class PrintPreviewForm
                 cmd_NextPage.Enabled = False
                 cmd_PrevPage.Enabled = False
             Else
-                obj.VScrollBar1.Maximum = CInt(_document.pl - 1)
+                obj.VScrollBar1.Maximum = CInt(_document.pk - 1)
             End If
 
             obj._isUpdatingScroll = False

@@ -48,13 +48,6 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             End Get
         End Property
 
-        ''' <summary>Page count (the preview's scroll bar reads this name).</summary>
-        Public ReadOnly Property pl() As Integer
-            Get
-                Return pk
-            End Get
-        End Property
-
         ''' <summary>Number of table columns the report prints.</summary>
         Public ReadOnly Property ColumnCount() As Integer
             Get
