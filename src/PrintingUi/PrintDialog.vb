@@ -137,7 +137,7 @@ Namespace PrintingUi
             Timer_GetPrinterInfo.Enabled = False
 
             Try
-                wmiPath = "WinNT:\\"
+                wmiPath = "\\.\root\cimv2"
                 ' Read at tick time, so a fast second selection is the one looked up.
                 printerName = cb_Printers.Text
                 moniker = "winmgmts:" & wmiPath
