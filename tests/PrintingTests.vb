@@ -131,6 +131,7 @@ Public Class PrintingTests
                                                                     f.txt_Center.Focus()
                                                                     f.cmdX_Page.PerformClick()
                                                                     f.cmdX_Pages.PerformClick()
+                                                                    f.cmdX_Path.PerformClick()
                                                                     f.txt_Right.Text = "R"
                                                                     f.cmd_OK.PerformClick()
                                                                 End Sub
@@ -140,7 +141,7 @@ Public Class PrintingTests
                                         Next
                                         Return String.Join(" ", texts)
                                     End Function)
-        Assert.Equal("L|&P&GTP|R L|#Row##Page#|R", result)
+        Assert.Equal("L|&P&GTP&FP|R L|#Row##Page#" & Resources2.StringTable.GetString(75090) & "|R", result)
     End Sub
 
     <Fact>
@@ -189,7 +190,7 @@ Public Class PrintingTests
         options.PageSpacing = 7
         Reporting.Separators.cwe = "/data/luong/thang12.xls"
         Dim doc As New prTienLuong(SalaryTable(80))
-        doc.txt_Month.Text = "&FN|Trang &P / &GTP|"
+        doc.txt_Month.Text = "&FP&FN|Trang &P / &GTP|"
         doc.txt_Year.Text = "So #Row# cua #Page#^^Tep " & Resources2.StringTable.GetString(75106)
         Dim pages As Integer = doc.pk
         ' The preview's print button: the dialog picks the PDF printer and all pages.
@@ -214,7 +215,7 @@ Public Class PrintingTests
         Assert.Equal(pages, text.Split(ChrW(12)).Count(Function(p) p.Trim() <> ""))
         Assert.Contains("Trang 7 / " & pages, text)
         Assert.Contains("Trang " & (6 + pages) & " / " & pages, text)
-        Assert.Contains("thang12.xls", text)
+        Assert.Contains("/data/luong/thang12.xls", text)
         Assert.Contains("Tep thang12.xls", text)
         Assert.Contains("So 7 cua " & pages, text)
         Assert.Contains("Nhan vien 80", text)

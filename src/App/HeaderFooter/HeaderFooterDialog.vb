@@ -35,7 +35,7 @@ Partial Class HeaderFooterDialog
     Friend IsFooter As Boolean = False
     ''' <summary>
     ''' The code a field button inserts (the part of its name after "cmdX_"): the codes cPageHeader
-    ''' and cPageFooter replace when they draw. The header has no folder code it can match.
+    ''' and cPageFooter replace when they draw.
     ''' </summary>
     Private Function FieldCode(ByVal field As String) As String
         If IsFooter Then
@@ -53,6 +53,7 @@ Partial Class HeaderFooterDialog
                 Case "Pages" : Return "&GTP"
                 Case "Date" : Return "&D"
                 Case "Time" : Return "&N"
+                Case "Path" : Return "&FP"
                 Case "File" : Return "&FN"
             End Select
         End If

@@ -210,7 +210,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                     parts(1) = IO.Path.GetFileName(path)
                     parts(0) = path.Substring(0, Len(path) - Len(parts(1)))
                 End If
-                result = result.Replace("|&P|", parts(0))
+                result = result.Replace("&FP", parts(0))
                 result = result.Replace("&FN", parts(1))
             End If
             Return result
