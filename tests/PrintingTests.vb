@@ -247,6 +247,11 @@ Public Class PrintingTests
         ' A printer whose printable area leaves 16 units on each side narrows it by that strip.
         options.SetPrintArea(New RectangleF(16, 16, 795, 1137))
         Assert.Equal(New Rectangle(79, 20, 1035, 752), options.GetPrintRectangle())
+        ' With the same margin, the header guide lies on the top-margin guide.
+        options.SetPrintArea(New RectangleF(16, 30, 795, 1137))
+        options.HeaderFactor = options.TopMarginFactor
+        options.BuildPrintFields()
+        Assert.Equal(options.PrintFields(Resources2.StringTable.GetString(64372)), options.PrintFields(Resources2.StringTable.GetString(64290)))
     End Sub
 
     <Fact>

@@ -204,7 +204,7 @@ Partial Friend Class PageLayout
                 pageWidth = .GetPageWidth()
                 ' This reads the shared CurrentPrintOptions, not this instance. Each guide is a
                 ' band 4 units thick that starts 1 unit before its position.
-                position = CInt(.HeaderFactor * .UnitScale + IIf(.IsPrinting(), area.Top, area.Left))
+                position = CInt(.HeaderFactor * .UnitScale + IIf(.IsPrinting(), area.Left, area.Top))
                 fields.Add(Resources2.StringTable.GetString(64290), New Rectangle(0, position - 1, pageHeight, 4))
                 ' This guide sits 20 units further down than the bottom-margin guide built from
                 ' the same margin.
