@@ -62,7 +62,7 @@ Partial Public Class cPageFooter
             End If
             strArr = Split(Me.Sections, "^")
             If strArr.Length = 1 Then
-                Me.Sections = value & "^" & strArr(0)
+                Me.Sections = value & "^^" & strArr(0)
                 Return
             ElseIf strArr.Length = 2 Then
                 Me.Sections = value & "^" & strArr(0) & "^" & strArr(1)

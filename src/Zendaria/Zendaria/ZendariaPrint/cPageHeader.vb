@@ -81,11 +81,11 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Set(ByVal value As String)
                 Dim parts As String()
                 If Me.Sections = "" Then
-                    Me.Sections = value & "|"
+                    Me.Sections = value & "||"
                 Else
                     parts = Split(Me.Sections, "|")
                     If parts.Length = 1 Then
-                        Me.Sections = value & "|" & parts(0)
+                        Me.Sections = value & "||" & parts(0)
                     ElseIf parts.Length = 2 Then
                         Me.Sections = value & "|" & parts(0) & "|" & parts(1)
                     Else
