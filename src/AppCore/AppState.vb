@@ -75,6 +75,7 @@ Friend Module AppState
             End If
 
             fo_BaoCaoTuDo_View.ShowDialog()
+            fo_BaoCaoTuDo_View.Dispose()
             ' True only means the dialog closed without an exception.
             Return True
         Catch ex As Exception
@@ -91,6 +92,7 @@ Friend Module AppState
             Dim fo As New PrintingUi.PrintDialog
 
             fo.ShowDialog()
+            fo.Dispose()
             Return True
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(74086), "")

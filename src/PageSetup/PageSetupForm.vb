@@ -31,9 +31,10 @@ Friend Class PageSetupForm
             Dim g As Graphics = System.Drawing.Graphics.FromImage(b)
             g.Clear(System.Drawing.Color.White)
             ph.DrawSections(g, 1)
-            ' Only the Graphics object is released here. The bitmap must stay alive because the
-            ' picture box shows it.
+            ' The Graphics object and the previous bitmap are released here. The new bitmap must
+            ' stay alive because the picture box shows it.
             g.Dispose()
+            If pic_Header.Image IsNot Nothing Then pic_Header.Image.Dispose()
             pic_Header.Image = b
             DrawHeader = True
         Catch ex As Exception
@@ -56,6 +57,7 @@ Friend Class PageSetupForm
             g.Clear(System.Drawing.Color.White)
             pf.DrawFooter(g, 1)
             g.Dispose()
+            If pic_Footer.Image IsNot Nothing Then pic_Footer.Image.Dispose()
             pic_Footer.Image = b
             DrawFooter = True
         Catch ex As Exception
@@ -296,7 +298,7 @@ Friend Class PageSetupForm
                 p.Location = New Point(10, 30)
                 f.Text = "Kopfzeile"
             Else
-                p.Location = New Point(10, -30)
+                p.Location = New Point(10, 10)
                 f.Text = "Fußzeile"
             End If
             ' AutoSize must be set before the form size is computed, so that p.Width and p.Height
@@ -304,6 +306,7 @@ Friend Class PageSetupForm
             p.SizeMode = PictureBoxSizeMode.AutoSize
             f.ClientSize = New System.Drawing.Size(p.Width + 20, p.Height + 20)
             f.ShowDialog(Me)
+            f.Dispose()
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Im Moment kann die Vorschau nicht vergrößert werden!", "")
         End Try

@@ -249,9 +249,9 @@ Partial Friend Class PrintPreviewForm
     End Sub
 
     Private Sub txt_StartPageNum_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles txt_StartPageNum.KeyPress
-        ' Only digits get through. Any other key, Backspace included, becomes Chr(0). Pasted text
-        ' skips this check, so LostFocus validates again.
-        If "1234567890".Contains(e.KeyChar) = False Then
+        ' Only digits and Backspace get through. Any other key becomes Chr(0). Pasted text skips
+        ' this check, so LostFocus validates again.
+        If "1234567890".Contains(e.KeyChar) = False AndAlso e.KeyChar <> ControlChars.Back Then
             e.KeyChar = Chr(0)
         End If
     End Sub
@@ -309,7 +309,7 @@ Partial Friend Class PrintPreviewForm
 
             With New PageSetup.PageSetupForm
                 ._isLoaded = bo.AppState.CurrentPrintOptions.IsPrinting()
-                If .ShowDialog <> Windows.Forms.DialogResult.OK Then Exit Sub
+                If .ShowDialog <> Windows.Forms.DialogResult.OK Then .Dispose() : Exit Sub
                 bo.AppState.CurrentPrintOptions.HeaderText = ._headerText
                 bo.AppState.CurrentPrintOptions.FooterText = ._footerText
                 ' The document's text boxes get the new header and footer too, before the preview
@@ -317,6 +317,7 @@ Partial Friend Class PrintPreviewForm
                 _document.txt_Month.Text = ._headerText
                 _document.txt_Year.Text = ._footerText
                 RefreshPreview()
+                .Dispose()
             End With
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "something missing", "")
