@@ -52,10 +52,11 @@ Public Class PrintingTests
                                         f.Show()
                                         Application.DoEvents()
                                         Dim portrait As String = f.lb_Status.Text & " " & f.EtaPrintPreview1.pic_Main.Image.Size.ToString()
+                                        Dim scrollMax As Integer = f.EtaPrintPreview1.VScrollBar1.Maximum
                                         f.cmd_Landscape.PerformClick()
                                         Dim landscape As String = f.lb_Status.Text & " " & f.EtaPrintPreview1.pic_Main.Image.Size.ToString()
                                         f.Close()
-                                        Return portrait & ";" & landscape & ";" & doc.ColumnCount
+                                        Return portrait & ";" & landscape & ";" & doc.ColumnCount & ";" & scrollMax
                                     End Function)
         Dim parts As String() = result.Split(";"c)
         Assert.StartsWith("Trang 1 / ", parts(0))
@@ -64,6 +65,8 @@ Public Class PrintingTests
         ' Landscape pages hold fewer rows, so there are more of them.
         Assert.True(CInt(parts(1).Split(" "c)(3)) > CInt(parts(0).Split(" "c)(3)), result)
         Assert.Equal("4", parts(2))
+        ' One scroll position per page.
+        Assert.Equal(CInt(parts(0).Split(" "c)(3)) - 1, CInt(parts(3)))
     End Sub
 
     <Fact>
@@ -128,6 +131,7 @@ Public Class PrintingTests
                                                                     f.txt_Center.Focus()
                                                                     f.cmdX_Page.PerformClick()
                                                                     f.cmdX_Pages.PerformClick()
+                                                                    f.cmdX_Path.PerformClick()
                                                                     f.txt_Right.Text = "R"
                                                                     f.cmd_OK.PerformClick()
                                                                 End Sub
@@ -137,7 +141,7 @@ Public Class PrintingTests
                                         Next
                                         Return String.Join(" ", texts)
                                     End Function)
-        Assert.Equal("L|&P&GTP|R L|#Row##Page#|R", result)
+        Assert.Equal("L|&P&GTP&FP|R L|#Row##Page#" & Resources2.StringTable.GetString(75090) & "|R", result)
     End Sub
 
     <Fact>
@@ -186,7 +190,7 @@ Public Class PrintingTests
         options.PageSpacing = 7
         Reporting.Separators.cwe = "/data/luong/thang12.xls"
         Dim doc As New prTienLuong(SalaryTable(80))
-        doc.txt_Month.Text = "&FN|Trang &P / &GTP|"
+        doc.txt_Month.Text = "&FP&FN|Trang &P / &GTP|"
         doc.txt_Year.Text = "So #Row# cua #Page#^^Tep " & Resources2.StringTable.GetString(75106)
         Dim pages As Integer = doc.pk
         ' The preview's print button: the dialog picks the PDF printer and all pages.
@@ -211,7 +215,7 @@ Public Class PrintingTests
         Assert.Equal(pages, text.Split(ChrW(12)).Count(Function(p) p.Trim() <> ""))
         Assert.Contains("Trang 7 / " & pages, text)
         Assert.Contains("Trang " & (6 + pages) & " / " & pages, text)
-        Assert.Contains("thang12.xls", text)
+        Assert.Contains("/data/luong/thang12.xls", text)
         Assert.Contains("Tep thang12.xls", text)
         Assert.Contains("So 7 cua " & pages, text)
         Assert.Contains("Nhan vien 80", text)
@@ -243,6 +247,11 @@ Public Class PrintingTests
         ' A printer whose printable area leaves 16 units on each side narrows it by that strip.
         options.SetPrintArea(New RectangleF(16, 16, 795, 1137))
         Assert.Equal(New Rectangle(79, 20, 1035, 752), options.GetPrintRectangle())
+        ' With the same margin, the header guide lies on the top-margin guide.
+        options.SetPrintArea(New RectangleF(16, 30, 795, 1137))
+        options.HeaderFactor = options.TopMarginFactor
+        options.BuildPrintFields()
+        Assert.Equal(options.PrintFields(Resources2.StringTable.GetString(64372)), options.PrintFields(Resources2.StringTable.GetString(64290)))
     End Sub
 
     <Fact>

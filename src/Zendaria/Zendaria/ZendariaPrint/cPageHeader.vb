@@ -81,11 +81,11 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Set(ByVal value As String)
                 Dim parts As String()
                 If Me.Sections = "" Then
-                    Me.Sections = value & "|"
+                    Me.Sections = value & "||"
                 Else
                     parts = Split(Me.Sections, "|")
                     If parts.Length = 1 Then
-                        Me.Sections = value & "|" & parts(0)
+                        Me.Sections = value & "||" & parts(0)
                     ElseIf parts.Length = 2 Then
                         Me.Sections = value & "|" & parts(0) & "|" & parts(1)
                     Else
@@ -210,7 +210,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                     parts(1) = IO.Path.GetFileName(path)
                     parts(0) = path.Substring(0, Len(path) - Len(parts(1)))
                 End If
-                result = result.Replace("|&P|", parts(0))
+                result = result.Replace("&FP", parts(0))
                 result = result.Replace("&FN", parts(1))
             End If
             Return result
