@@ -129,19 +129,20 @@ Public Class PrintingTests
                                             f.IsFooter = footer
                                             AddHandler f.Shown, Sub()
                                                                     f.txt_Center.Focus()
+                                                                    f.txt_Center.SelectionStart = 0
                                                                     f.cmdX_Page.PerformClick()
                                                                     f.cmdX_Pages.PerformClick()
                                                                     f.cmdX_Path.PerformClick()
                                                                     f.txt_Right.Text = "R"
                                                                     f.cmd_OK.PerformClick()
                                                                 End Sub
-                                            f.Format = "L"
+                                            f.Format = "L|C"
                                             f.ShowDialog()
                                             texts.Add(f.Format)
                                         Next
                                         Return String.Join(" ", texts)
                                     End Function)
-        Assert.Equal("L|&P&GTP&FP|R L|#Row##Page#" & Resources2.StringTable.GetString(75090) & "|R", result)
+        Assert.Equal("L|&P&GTP&FPC|R L|#Row##Page#" & Resources2.StringTable.GetString(75090) & "C|R", result)
     End Sub
 
     <Fact>

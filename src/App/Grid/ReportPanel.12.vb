@@ -206,17 +206,20 @@ Namespace App.Grid
             Dim query As String
             Dim words() As String
             ' Text columns ignore the match mode and use the whole search text. Other columns
-            ' split it into words.
+            ' split it into words. Leading separators give no word, so the first word is only
+            ' empty when the text holds no word at all. The text and the words are escaped as
+            ' literal pattern text.
             If isText Then
-                query = Resources2.StringTable.GetString(90832) & columnName & Resources2.StringTable.GetString(90838) & searchText & Resources2.StringTable.GetString(90848)
+                query = Resources2.StringTable.GetString(90832) & columnName & Resources2.StringTable.GetString(90838) & EscapeFilterText(searchText) & Resources2.StringTable.GetString(90848)
             Else
                 words = Split(searchText, Resources2.StringTable.GetString(90854))
+                words = words.SkipWhile(Function(word) word = "").DefaultIfEmpty("").Select(AddressOf EscapeFilterText).ToArray()
+                searchText = EscapeFilterText(searchText)
                 Select Case matchMode
                     Case mEnums.FindMatchEnum.BeginWith
                         query = Resources2.StringTable.GetString(90860) & columnName & Resources2.StringTable.GetString(90866) & searchText & Resources2.StringTable.GetString(90878)
                     Case mEnums.FindMatchEnum.AnyMatch
-                        ' The first word is always used, even when it is empty. Later empty words,
-                        ' from repeated separators, are skipped.
+                        ' Later empty words, from repeated separators, are skipped.
                         query = Resources2.StringTable.GetString(90886) & columnName & Resources2.StringTable.GetString(90892) & words(0) & Resources2.StringTable.GetString(90910)
                         If words.Length > 1 Then
                             For i As Integer = 1 To words.Length - 1
@@ -248,6 +251,22 @@ Namespace App.Grid
                 End Select
             End If
             Return query
+        End Function
+
+        ''' <summary>
+        ''' Text as it stands inside a quoted LIKE pattern of a filter: a quote is doubled, and a
+        ''' wildcard or bracket is put in brackets, so each matches only itself.
+        ''' </summary>
+        Private Function EscapeFilterText(text As String) As String
+            Dim result As New System.Text.StringBuilder
+            For Each ch As Char In text
+                Select Case ch
+                    Case "'"c : result.Append("''")
+                    Case "*"c, "%"c, "["c, "]"c : result.Append("[").Append(ch).Append("]")
+                    Case Else : result.Append(ch)
+                End Select
+            Next
+            Return result.ToString()
         End Function
 
         Friend Function FindRowIndex(searchText As String, column As Integer, startRow As Integer, _

@@ -21,6 +21,8 @@ Namespace App.Grid
             Dim x As Integer
             Dim loai As String
             Dim rec1 As Rectangle
+            ' The cell's font before a two-part value restyles it, released once replaced.
+            Dim oldFont As Font
             Dim h As Integer
             Dim add As Integer
             Dim ds1 As String
@@ -270,7 +272,9 @@ Namespace App.Grid
                             End If
                         Else
                             ds1 = s(0)
-                            rec.Font = New Font(rec.Font, FontStyle.Strikeout)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Strikeout)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyv)
                             End If
@@ -278,7 +282,9 @@ Namespace App.Grid
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RowLimit) - 3, MaxHeight - 1)
                             ' Regular clears every style, so all columns drawn after this one use
                             ' a plain cell font, whatever style it had before.
-                            rec.Font = New Font(rec.Font, FontStyle.Regular)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Regular)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyv)
                             End If
@@ -421,13 +427,17 @@ Namespace App.Grid
                             ' The first line is limited to MaxHeight - 1 so that the
                             ' struck-through value does not run into the line of the new value.
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Strikeout)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Strikeout)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwa, False, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Regular)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Regular)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
                             End If
@@ -455,13 +465,17 @@ Namespace App.Grid
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Strikeout)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Strikeout)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Regular)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Regular)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
                             End If
@@ -488,13 +502,17 @@ Namespace App.Grid
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Strikeout)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Strikeout)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Regular)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Regular)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
                             End If
@@ -521,13 +539,17 @@ Namespace App.Grid
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Strikeout)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Strikeout)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Regular)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Regular)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
                             End If
@@ -554,13 +576,17 @@ Namespace App.Grid
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Strikeout)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Strikeout)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
-                            rec.Font = New Font(rec.Font, FontStyle.Regular)
+                            oldFont = rec.Font
+                            rec.Font = New Font(oldFont, FontStyle.Regular)
+                            oldFont.Dispose()
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
                             End If

@@ -64,9 +64,10 @@ Partial Class HeaderFooterDialog
         Try
             Dim FldVariable As String = CStr(sender.Name)
             FldVariable = FldVariable.Substring(5)
+            Dim insertAt As Integer = _TBX.SelectionStart
             _TBX.SelectedText = FieldCode(FldVariable)
             tB = _TBX
-            tB.SelectionStart += FieldCode(FldVariable).Length()
+            tB.SelectionStart = insertAt + FieldCode(FldVariable).Length()
             _TBX.SelectionLength = 0
             _TBX.Focus()
         Catch ex As Exception
