@@ -134,7 +134,7 @@ Public Class MiscTests
             Dim rows As FileDownloader.DownloadItem() = CType(main.Invoke(Function() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().First().pn_DSDonGia.Controls.OfType(Of FileDownloader.DownloadItem)().OrderBy(Function(r) r.Top).ToArray()), FileDownloader.DownloadItem())
             Assert.Equal("An Giang", rows(0).GetTitleText())
             Assert.Equal(BaseUrl(server) & "tables/AnGiang.rar", rows(0).GetSourceUrl())
-            Assert.Equal(bf.AppEnvironment.GetDataFolder(), rows(0).GetTargetFolder())
+            Assert.Equal(AppPaths.AppEnvironment.GetDataFolder(), rows(0).GetTargetFolder())
             Assert.Equal("", rows(0).lb_DaCo.Text)
             Assert.Equal("Yên Bái", rows(62).GetTitleText())
             main.Invoke(Sub() Application.OpenForms.OfType(Of PriceTool.PriceListForm)().First().Button1.PerformClick())
@@ -149,7 +149,7 @@ Public Class MiscTests
         Dim archive As String = IO.Path.Combine(folder, "HaNoi.rar")
         File.WriteAllBytes(archive, StoredRar(New Dictionary(Of String, String) From {{"HaNoi/a.txt", "don gia"}, {"HaNoi/sub/b.txt", "vat lieu"}}))
         ' FileManager.def shows ExtractionForm modally; it closes itself with OK after the last file.
-        Assert.True(OnUi(Function() ay.FileManager.def(archive, folder)))
+        Assert.True(OnUi(Function() FileDownloader.FileManager.def(archive, folder)))
         Assert.Equal("don gia", File.ReadAllText(IO.Path.Combine(folder, "HaNoi", "a.txt")))
         Assert.Equal("vat lieu", File.ReadAllText(IO.Path.Combine(folder, "HaNoi", "sub", "b.txt")))
     End Sub
@@ -212,7 +212,7 @@ Public Class MiscTests
 #Region "Price adjustment"
     ''' <summary>A catalogue line of template "A": code and price.</summary>
     Private Shared Function CatalogueLine(ByVal code As String, ByVal price As String) As String
-        Return New j.TextValue("name " & code, code, "", "unit", "", "", price, "", "", "", "").Serialize()
+        Return New Catalogue.TextValue("name " & code, code, "", "unit", "", "", price, "", "", "", "").Serialize()
     End Function
 
     ''' <summary>One price-adjustment line: item code, quantity, kind and group columns.</summary>

@@ -17,7 +17,7 @@ Public Class SettingsTests
 
     ''' <summary>A catalogue line: 11 fields, code in field 1, price in field 6.</summary>
     Private Shared Function CacheLine(ByVal code As String, ByVal price As String) As String
-        Return New j.TextValue("name " & code, code, "", "unit", "", "group", price, "", "", "", "").Serialize()
+        Return New Catalogue.TextValue("name " & code, code, "", "unit", "", "group", price, "", "", "", "").Serialize()
     End Function
 
     ''' <summary>
@@ -97,7 +97,7 @@ Public Class SettingsTests
         Assert.Equal(0.5, store.AllowanceRate(Zendaria.Enums.mEnums.PhuCapNCEnum.xPCKhuVuc))
         Assert.Equal(1000000.0, store.BaseWage)
         Assert.Equal(100000.0, store.DailyWage)
-        store.CacheItem("NC1") = New j.TextValue(CacheLine("NC1", "0"))
+        store.CacheItem("NC1") = New Catalogue.TextValue(CacheLine("NC1", "0"))
         store.CacheText("NC1", StringTable.GetString(7844)) = "2"
         Assert.Equal(740000.0 / 26, store.CalculateSalary("NC1"), 6)
         ' A wage setting by name: set and read back.
@@ -109,8 +109,8 @@ Public Class SettingsTests
     <Fact>
     Public Sub CatalogueItemsAndListsAreReadAndEdited()
         Dim e As New Payroll.SettingsStore
-        e.CacheItem("DM1") = New j.TextValue(CacheLine("DM1", "0"))
-        e.CacheItem("VL01") = New j.TextValue(CacheLine("VL01", "12.5"))
+        e.CacheItem("DM1") = New Catalogue.TextValue(CacheLine("DM1", "0"))
+        e.CacheItem("VL01") = New Catalogue.TextValue(CacheLine("VL01", "12.5"))
         Assert.Equal(12.5, e.GetDouble("VL01"))
         Assert.True(e.TrySetValue("DM1", 3))
         Assert.Equal(3.0, e.GetDouble("DM1"))
@@ -181,7 +181,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub ConfigStoreRoundTripsAnyTextAndHidesTheSeparators()
-        Dim store As New v.ConfigStore("")
+        Dim store As New Catalogue.ConfigStore("")
         Dim awkward As String = "a=b&c%d " & Sep() & Separators.ItemSeparator & ChrW(166) & ChrW(185) & "Đơn giá"
         store.SetValue(awkward, "", True, awkward)
         store.AddValue("k", "")
@@ -189,14 +189,14 @@ Public Class SettingsTests
         Assert.DoesNotContain(Sep(), text)
         Assert.DoesNotContain(Separators.ItemSeparator, text)
         Assert.DoesNotContain(CStr(ChrW(166)), text)
-        Dim copy As New v.ConfigStore(text)
+        Dim copy As New Catalogue.ConfigStore(text)
         Assert.Equal(2, copy.bha())
         Assert.Equal(awkward, copy.GetValue(awkward, "", True))
         Assert.Equal(text, copy.bhj())
         ' Within a catalogue line the store survives the line's own split.
-        Dim line As New j.TextValue(CacheLine("VL01", "5"))
+        Dim line As New Catalogue.TextValue(CacheLine("VL01", "5"))
         line.SetConfig(copy)
-        Dim back As New j.TextValue(line.Serialize())
+        Dim back As New Catalogue.TextValue(line.Serialize())
         Assert.Equal("VL01", back.GetKey())
         Assert.Equal("5", back.GetValueText())
         Assert.Equal(awkward, back.GetConfig().GetValue(awkward, "", True))
@@ -204,15 +204,15 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub MissingAndEmptyKeysGiveTheDefault()
-        Dim store As New v.ConfigStore("")
+        Dim store As New Catalogue.ConfigStore("")
         store.SetValue("empty", "", True, "")
         Assert.Equal("d", store.GetValue("missing", "d", True))
         Assert.Equal("d", store.GetValue("empty", "d", True))
         Assert.True(store.HasKey("empty"))
         Assert.False(store.HasKey("missing"))
         Assert.True(New App.Model.ModelNode("").GetFlag(True))
-        Assert.NotNull(New j.TextValue("").GetConfig())
-        Assert.Equal("", New j.TextValue("a" & Sep() & "b").GetValueText())
+        Assert.NotNull(New Catalogue.TextValue("").GetConfig())
+        Assert.Equal("", New Catalogue.TextValue("a" & Sep() & "b").GetValueText())
         Assert.Equal("", New Records2.SegmentRecord("").GetSegment4())
         Assert.Equal("", New Records2.SegmentRecord("1" & Sep() & "2").GetSegment10())
     End Sub
@@ -253,7 +253,7 @@ Public Class SettingsTests
     <Fact>
     Public Sub OneUnknownCodeDropsOnlyItsOwnRecordFromAList()
         Dim e As New Payroll.SettingsStore
-        e.CacheItem("VL01") = New j.TextValue(CacheLine("VL01", "1"))
+        e.CacheItem("VL01") = New Catalogue.TextValue(CacheLine("VL01", "1"))
         Dim a As String = StringTable.GetString(7610)
         Dim b As String = StringTable.GetString(7616)
         e.Values("DM1") = "x" & a & "y" & b & "VL01" & b & "2" & Sep() & "x" & a & "y" & b & "NONE" & b & "1"

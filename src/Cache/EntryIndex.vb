@@ -185,9 +185,9 @@ Namespace Cache
         ''' Only a table never created gives the empty-string store; an empty table after Reset
         ''' takes the second branch.
         ''' </summary>
-        Public Function CreateWriter() As v.ConfigStore
-            If Me.mEntries Is Nothing Then Return New v.ConfigStore("")
-            Return New v.ConfigStore(Me.mEntries, True)
+        Public Function CreateWriter() As Catalogue.ConfigStore
+            If Me.mEntries Is Nothing Then Return New Catalogue.ConfigStore("")
+            Return New Catalogue.ConfigStore(Me.mEntries, True)
         End Function
     End Class
 End Namespace

@@ -8,7 +8,7 @@ Imports Logging
 Imports Reporting
 Imports Resources2
 Imports Security
-Imports v
+Imports Catalogue
 
 Namespace DataImport
 Module TableImport

@@ -16,7 +16,7 @@ Namespace Documents
             Dim extension As String
             Dim data As Byte()
             Try
-                Dim fileName As String = az.ValueConverter.ToText(source, "")
+                Dim fileName As String = Converters.ValueConverter.ToText(source, "")
                 ' A missing file returns Nothing right away and is not logged.
                 If Not File.Exists(fileName) Then
                     Return Nothing
@@ -32,13 +32,13 @@ Namespace Documents
                 End If
                 data = Nothing
                 If extension = Resources2.StringTable.GetString(31044) Then
-                    data = ak.ByteSource.bzm(fileName)
+                    data = FileReaders.ByteSource.bzm(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31056) Then
-                    data = aj.ResourceLoader.byl(fileName)
+                    data = FileReaders.ResourceLoader.byl(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31066) OrElse extension = Resources2.StringTable.GetString(31076) Then
                     data = Transfer.ByteHelpers.SerializeToBytes(fileName, key)
                 ElseIf extension = Resources2.StringTable.GetString(31088) Then
-                    data = am.ResourceReader.caj(fileName)
+                    data = FileReaders.ResourceReader.caj(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31098) Then
                     data = Records.RecordFileReader.ReadRecordBytes(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31108) Then

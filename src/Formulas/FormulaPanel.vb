@@ -12,7 +12,7 @@ Friend Class FormulaPanel
                 UFormulaBar1.SetFormulaText(formulaText)
                 Return
             End If
-            formulaText = az.ValueConverter.ToText(row.Item(sourceCell.Column()), "")
+            formulaText = Converters.ValueConverter.ToText(row.Item(sourceCell.Column()), "")
             cell.Load(1, 1, formulaText)
             formulaText = CStr(cell.Value())
             UFormulaBar1.SetFormulaText(formulaText)

@@ -118,13 +118,13 @@ Namespace Grid
 							Select Case Me._rawText
 								Case Resources2.StringTable.GetString(20174), Resources2.StringTable.GetString(20190)
 									If IsNumeric(parts(1)) Then
-										Me._value = az.ValueConverter.ToDouble(parts(1), 0)
+										Me._value = Converters.ValueConverter.ToDouble(parts(1), 0)
 									Else
 										Me._value = parts(1)
 									End If
 								Case Resources2.StringTable.GetString(20206)
 									If IsNumeric(parts(1)) Then
-										Me._value = az.ValueConverter.ToInteger(parts(1), 0)
+										Me._value = Converters.ValueConverter.ToInteger(parts(1), 0)
 									Else
 										Me._value = parts(1)
 									End If
@@ -134,9 +134,9 @@ Namespace Grid
 						End If
 
 						Me._note = parts(2)
-						Me._font = az.ValueConverter.ToFont(parts(3))
-						Me._foreColor = az.ValueConverter.ToColor(parts(4))
-						Me._backColor = az.ValueConverter.ToColor(parts(5))
+						Me._font = Converters.ValueConverter.ToFont(parts(3))
+						Me._foreColor = Converters.ValueConverter.ToColor(parts(4))
+						Me._backColor = Converters.ValueConverter.ToColor(parts(5))
 						' CInt throws on text that is not a number, so these two fields must hold
 						' the integer form of the StringAlignment values.
 						Me.Alignment = CType(CInt(parts(6)), StringAlignment)
@@ -155,7 +155,7 @@ Namespace Grid
 			' formatting goes back to defaults and the comment is cleared. Only the eight-field
 			' form restores formatting.
 			Me._comment = ""
-			Me._font = az.ValueConverter.ToFont("")
+			Me._font = Converters.ValueConverter.ToFont("")
 			Me._foreColor = System.Drawing.Color.Black
 			Me._backColor = System.Drawing.Color.White
 			Me.Alignment = StringAlignment.Near
@@ -723,7 +723,7 @@ Namespace Grid
 
 		Public Function Describe() As String
 			Try
-				Return Me._rawText & Reporting.Separators.Field & Me._value & Reporting.Separators.Field & Me._note & Reporting.Separators.Field & az.ValueConverter.FontToString(Me._font) & Reporting.Separators.Field & az.ValueConverter.ColorToString(Me._foreColor) & Reporting.Separators.Field & az.ValueConverter.ColorToString(Me._backColor) & Reporting.Separators.Field & Me.Alignment & Reporting.Separators.Field & Me.LineAlignment
+				Return Me._rawText & Reporting.Separators.Field & Me._value & Reporting.Separators.Field & Me._note & Reporting.Separators.Field & Converters.ValueConverter.FontToString(Me._font) & Reporting.Separators.Field & Converters.ValueConverter.ColorToString(Me._foreColor) & Reporting.Separators.Field & Converters.ValueConverter.ColorToString(Me._backColor) & Reporting.Separators.Field & Me.Alignment & Reporting.Separators.Field & Me.LineAlignment
 			Catch ex As Exception
 				Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(20260), "")
 				Return ""

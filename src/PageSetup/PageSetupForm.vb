@@ -139,32 +139,32 @@ Friend Class PageSetupForm
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             ' The result goes through CStr and then CSng, both using the current culture, so it is
             ' stored as a Single.
-            s = CStr(az.ValueConverter.ToDouble(s, 0))
+            s = CStr(Converters.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.LeftMarginFactor = CSng(s)
             s = txt_MarginRight.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-            s = CStr(az.ValueConverter.ToDouble(s, 0))
+            s = CStr(Converters.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.RightMarginFactor = CSng(s)
             s = txt_MarginTop.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-            s = CStr(az.ValueConverter.ToDouble(s, 0))
+            s = CStr(Converters.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.TopMarginFactor = CSng(s)
             s = txt_MarginBottom.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-            s = CStr(az.ValueConverter.ToDouble(s, 0))
+            s = CStr(Converters.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.BottomMarginFactor = CSng(s)
             s = txt_MarginHeader.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-            s = CStr(az.ValueConverter.ToDouble(s, 0))
+            s = CStr(Converters.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.HeaderFactor = CSng(s)
             s = txt_MarginFooter.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-            s = CStr(az.ValueConverter.ToDouble(s, 0))
+            s = CStr(Converters.ValueConverter.ToDouble(s, 0))
             bo.AppState.CurrentPrintOptions.SpacingFactor = CSng(s)
             ' This is reached only after all six fields have been stored.
             DialogResult = System.Windows.Forms.DialogResult.OK

@@ -1,17 +1,16 @@
 Imports System.IO
 Imports System.Text
 Imports App.Model
-Imports az
+Imports Converters
 Imports Cache
 Imports Zendaria.Enums
-Imports j
+Imports Catalogue
 Imports Logging
 Imports Pricing
 Imports Records2
 Imports Reporting
 Imports Resources2
 Imports Security
-Imports v
 
 Namespace Payroll
     ''' <summary>

@@ -85,7 +85,7 @@ Friend Class PriceListForm
                 ControlDieuKhienNgatKetNoi()
             Else
                 Dim strHtmlContent As String = e.Result
-                Dim dtmThoiGianMayTinh As DateTime = bc.DateFormatter.ChuyenChuoiThanhNgayThangNamGio(strHtmlContent)
+                Dim dtmThoiGianMayTinh As DateTime = Converters.DateFormatter.ChuyenChuoiThanhNgayThangNamGio(strHtmlContent)
                 ' A date from the page that is not after 1 Jan 2012 is treated the same as a lost
                 ' connection.
                 If dtmThoiGianMayTinh > New DateTime(2012, 1, 1) Then
@@ -122,7 +122,7 @@ Friend Class PriceListForm
                 Dim strProvinceName As String = CStr(Reporting.Separators.BangDonGia_ProvinceName.Item(arrKey(i)))
                 Dim strKey As String = arrKey(i)
                 oThanhPho.SetSourceUrl(My.Settings.PriceListDownloadUrl & strKey & ".rar")
-                oThanhPho.SetTargetFolder(bf.AppEnvironment.GetDataFolder() & "")
+                oThanhPho.SetTargetFolder(AppPaths.AppEnvironment.GetDataFolder() & "")
                 oThanhPho.SetTitleText(strProvinceName)
                 ' A missing folder named after the key marks that table as not yet on disk.
                 If Not System.IO.Directory.Exists(oThanhPho.GetTargetFolder() & IO.Path.DirectorySeparatorChar & strKey) Then oThanhPho.lb_DaCo.Text = ""

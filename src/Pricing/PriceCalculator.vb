@@ -344,7 +344,7 @@ Friend Class PriceCalculator
             If sMaCha = "" Then Return False
             ' The item lines are the value of the upper-cased code inside the parent's entry. An
             ' empty value returns False.
-            Dim sNoiDung As String = az.ValueConverter.ToText(oCauHinh.FindEntry(sMaCha).Values(sMa), "")
+            Dim sNoiDung As String = Converters.ValueConverter.ToText(oCauHinh.FindEntry(sMaCha).Values(sMa), "")
             If sNoiDung = "" Then Return False
             Dim vDong() As String = Split(sNoiDung, Separators.Separator)
             Dim nSX, nSC, nAn, nKS As Integer
@@ -374,7 +374,7 @@ Friend Class PriceCalculator
                                 Me.TSSuaChuaCot(nSC).SetText2(vCot(1))
                                 Me.TSSuaChuaCot(nSC).SetText4(StringTable.GetString(2526))
                             End If
-                            Me.TSSuaChuaCot(nSC).SetNumber1(az.ValueConverter.ToDouble(vCot(2), 0))
+                            Me.TSSuaChuaCot(nSC).SetNumber1(Converters.ValueConverter.ToDouble(vCot(2), 0))
                             Me.TSSuaChuaCot(nSC).SetText7(StringTable.GetString(2562))
                             If Me.TSSuaChuaCot(nSC).GetText3() <> "" Then
                                 ' Children are only built when the item has a Text3 reference.
@@ -389,7 +389,7 @@ Friend Class PriceCalculator
                                 Me.TSSanXuatCot(nSX).SetText2(vCot(1))
                                 Me.TSSanXuatCot(nSX).SetText4(StringTable.GetString(2568))
                             End If
-                            Me.TSSanXuatCot(nSX).SetNumber1(az.ValueConverter.ToDouble(vCot(2), 0))
+                            Me.TSSanXuatCot(nSX).SetNumber1(Converters.ValueConverter.ToDouble(vCot(2), 0))
                             Me.TSSanXuatCot(nSX).SetText7(StringTable.GetString(2604))
                             If Me.TSSanXuatCot(nSX).GetText3() <> "" Then
                                 Me.TSSanXuatCot(nSX).SetChildren(oCauHinh.BuildItems(Me.TSSanXuatCot(nSX).GetText3(), sMaCha))
@@ -398,11 +398,11 @@ Friend Class PriceCalculator
                         End If
                     ElseIf sNhom = StringTable.GetString(2610) Then
                         ReDim Preserve Me.TSAnCotBaoGia(nAn)
-                        Me.TSAnCotBaoGia(nAn) = oCauHinh.CreateItem(vCot(1), az.ValueConverter.ToDouble(vCot(2), 0), sMaCha)
+                        Me.TSAnCotBaoGia(nAn) = oCauHinh.CreateItem(vCot(1), Converters.ValueConverter.ToDouble(vCot(2), 0), sMaCha)
                         nAn += 1
                     ElseIf sNhom = StringTable.GetString(2618) Then
                         ReDim Preserve Me.TSKhongKhaoSat(nKS)
-                        Me.TSKhongKhaoSat(nKS) = oCauHinh.CreateItem(vCot(1), az.ValueConverter.ToDouble(vCot(2), 0), sMaCha)
+                        Me.TSKhongKhaoSat(nKS) = oCauHinh.CreateItem(vCot(1), Converters.ValueConverter.ToDouble(vCot(2), 0), sMaCha)
                         nKS += 1
                     End If
                 End If
@@ -531,7 +531,7 @@ Friend Class PriceCalculator
                                 ' keys are case-sensitive by default. Items without a key keep
                                 ' their Number3.
                                 If yGiaTri.ContainsKey(Me.TSSanXuatCot(i).GetText2()) Then
-                                    Me.TSSanXuatCot(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSanXuatCot(i).GetText2()), 0))
+                                    Me.TSSanXuatCot(i).SetNumber3(Converters.ValueConverter.ToDouble(yGiaTri(Me.TSSanXuatCot(i).GetText2()), 0))
                                 End If
                                 ' Only the primary and secondary groups also update their
                                 ' children.
@@ -539,7 +539,7 @@ Friend Class PriceCalculator
                                     If Me.TSSanXuatCot(i).GetChildren().Length > 0 Then
                                         For j As Integer = 0 To Me.TSSanXuatCot(i).GetChildren().Length - 1
                                             If yGiaTri.ContainsKey(Me.TSSanXuatCot(i).GetChildren()(j).GetText2()) Then
-                                                Me.TSSanXuatCot(i).GetChildren()(j).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSanXuatCot(i).GetChildren()(j).GetText2()), 0))
+                                                Me.TSSanXuatCot(i).GetChildren()(j).SetNumber3(Converters.ValueConverter.ToDouble(yGiaTri(Me.TSSanXuatCot(i).GetChildren()(j).GetText2()), 0))
                                             End If
                                         Next
                                     End If
@@ -556,13 +556,13 @@ Friend Class PriceCalculator
                         For i As Integer = 0 To Me.TSSuaChuaCot.Length - 1
                             If Not Me.TSSuaChuaCot(i) Is Nothing Then
                                 If yGiaTri.ContainsKey(Me.TSSuaChuaCot(i).GetText2()) Then
-                                    Me.TSSuaChuaCot(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSuaChuaCot(i).GetText2()), 0))
+                                    Me.TSSuaChuaCot(i).SetNumber3(Converters.ValueConverter.ToDouble(yGiaTri(Me.TSSuaChuaCot(i).GetText2()), 0))
                                 End If
                                 If Not Me.TSSuaChuaCot(i).GetChildren() Is Nothing Then
                                     If Me.TSSuaChuaCot(i).GetChildren().Length > 0 Then
                                         For j As Integer = 0 To Me.TSSuaChuaCot(i).GetChildren().Length - 1
                                             If yGiaTri.ContainsKey(Me.TSSuaChuaCot(i).GetChildren()(j).GetText2()) Then
-                                                Me.TSSuaChuaCot(i).GetChildren()(j).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSSuaChuaCot(i).GetChildren()(j).GetText2()), 0))
+                                                Me.TSSuaChuaCot(i).GetChildren()(j).SetNumber3(Converters.ValueConverter.ToDouble(yGiaTri(Me.TSSuaChuaCot(i).GetChildren()(j).GetText2()), 0))
                                             End If
                                         Next
                                     End If
@@ -579,7 +579,7 @@ Friend Class PriceCalculator
                         For i As Integer = 0 To Me.TSAnCotBaoGia.Length - 1
                             If Not Me.TSAnCotBaoGia(i) Is Nothing Then
                                 If yGiaTri.ContainsKey(Me.TSAnCotBaoGia(i).GetText2()) Then
-                                    Me.TSAnCotBaoGia(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSAnCotBaoGia(i).GetText2()), 0))
+                                    Me.TSAnCotBaoGia(i).SetNumber3(Converters.ValueConverter.ToDouble(yGiaTri(Me.TSAnCotBaoGia(i).GetText2()), 0))
                                 End If
                             End If
                         Next
@@ -593,7 +593,7 @@ Friend Class PriceCalculator
                         For i As Integer = 0 To Me.TSKhongKhaoSat.Length - 1
                             If Not Me.TSKhongKhaoSat(i) Is Nothing Then
                                 If yGiaTri.ContainsKey(Me.TSKhongKhaoSat(i).GetText2()) Then
-                                    Me.TSKhongKhaoSat(i).SetNumber3(az.ValueConverter.ToDouble(yGiaTri(Me.TSKhongKhaoSat(i).GetText2()), 0))
+                                    Me.TSKhongKhaoSat(i).SetNumber3(Converters.ValueConverter.ToDouble(yGiaTri(Me.TSKhongKhaoSat(i).GetText2()), 0))
                                 End If
                             End If
                         Next

@@ -269,7 +269,7 @@ Partial Friend Class PrintPreviewForm
                 str = "1"
                 txt_StartPageNum.Text = str
             Else
-                str = CStr(az.ValueConverter.ToDouble(str, 1))
+                str = CStr(Converters.ValueConverter.ToDouble(str, 1))
             End If
 
             ' The page number is stored and the image reloaded only when the value changes. A

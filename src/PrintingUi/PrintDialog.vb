@@ -148,10 +148,10 @@ Namespace PrintingUi
                 For Each printer As Object In printers
                     ' With no matching name the labels keep the previous printer's details.
                     If printer.Name = printerName Then
-                        lb_prStatus.Text = Zendaria.Zendaria.EtaPrint.prEnums.GetPrinterStatus(CByte(az.ValueConverter.ToInteger(printer.PrinterStatus, 0)))
-                        lb_prType.Text = az.ValueConverter.ToText(printer.DriverName, "")
-                        lb_prWhere.Text = az.ValueConverter.ToText(printer.PortName, "")
-                        lb_prComment.Text = az.ValueConverter.ToText(printer.Comment, "")
+                        lb_prStatus.Text = Zendaria.Zendaria.EtaPrint.prEnums.GetPrinterStatus(CByte(Converters.ValueConverter.ToInteger(printer.PrinterStatus, 0)))
+                        lb_prType.Text = Converters.ValueConverter.ToText(printer.DriverName, "")
+                        lb_prWhere.Text = Converters.ValueConverter.ToText(printer.PortName, "")
+                        lb_prComment.Text = Converters.ValueConverter.ToText(printer.Comment, "")
                         Exit For
                     End If
                 Next

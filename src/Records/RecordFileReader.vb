@@ -73,15 +73,15 @@ Namespace Records
                 For i = 0 To lines.Length - 1
                     If lines(i).Length = 286 Then
                         code = Trim(lines(i).Substring(0, 10))
-                        description = az.ValueConverter.dfc(Trim(lines(i).Substring(10, 200)))
-                        dateText = CStr(az.ValueConverter.dfc(Trim(lines(i).Substring(210, 5))))
-                        value1 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(220, 11)), 0))
-                        value2 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(231, 15)), 0))
-                        value3 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(246, 15)), 0))
-                        value4 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(261, 15)), 0))
+                        description = Converters.ValueConverter.dfc(Trim(lines(i).Substring(10, 200)))
+                        dateText = CStr(Converters.ValueConverter.dfc(Trim(lines(i).Substring(210, 5))))
+                        value1 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(220, 11)), 0))
+                        value2 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(231, 15)), 0))
+                        value3 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(246, 15)), 0))
+                        value4 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(261, 15)), 0))
                         quantity = CStr(1)
-                        value5 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(276, 5)), 0))
-                        value6 = CStr(az.ValueConverter.ToDouble(Trim(lines(i).Substring(281, 5)), 0))
+                        value5 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(276, 5)), 0))
+                        value6 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(281, 5)), 0))
 
                         ' Each row has 16 fields, and every field ends with a separator. Fields 4
                         ' to 8 are empty, field 11 is always 0, and the quantity is always 1.

@@ -153,10 +153,10 @@ Namespace Reporting
             Friend Shared ReadOnly DefaultFiles As New Hashtable
 
             ''' <summary>The catalogue item of that code, or Nothing.</summary>
-            Friend Shared Function FindItem(ByVal name As String) As j.TextValue
+            Friend Shared Function FindItem(ByVal name As String) As Catalogue.TextValue
                 Dim text As String = Convert.ToString(DefaultValues(name))
                 If text = "" Then Return Nothing
-                Dim item As New j.TextValue(text)
+                Dim item As New Catalogue.TextValue(text)
                 If item.GetKey() = "" Then Return Nothing
                 Return item
             End Function
@@ -167,7 +167,7 @@ Namespace Reporting
             ''' can be worked out from it, and the catalogue holds no templates.
             ''' </summary>
             Friend Shared Function CreateItem(ByVal code As String, ByVal flag As Boolean, ByVal amount As Double, ByVal parent As App.Model.ModelNode, ByVal section As String) As App.Model.ModelNode
-                Dim item As j.TextValue = FindItem(code)
+                Dim item As Catalogue.TextValue = FindItem(code)
                 If item Is Nothing Then Return Nothing
                 Dim node As App.Model.ModelNode = item.ToNode(amount)
                 node.SetParent(parent)

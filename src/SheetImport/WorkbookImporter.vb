@@ -2,9 +2,8 @@ Imports SpreadsheetGear
 Imports SheetUtils
 Imports Reporting
 Imports Security
-Imports az
+Imports Converters
 Imports Logging
-Imports be
 Imports Resources2
 Imports ab
 Imports y

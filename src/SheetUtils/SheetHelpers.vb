@@ -28,7 +28,7 @@ Namespace SheetUtils
                 startRow = 0
                 For col = 0 To lastCol
                     For row = startRow To lastRow
-                        flag = Not (az.ValueConverter.ToText(sheet.Cells(row, col).Value, "") = "")
+                        flag = Not (Converters.ValueConverter.ToText(sheet.Cells(row, col).Value, "") = "")
                         ' Keeps the lowest row with data in this column. Only rows from the
                         ' previous column's result downward are scanned, so the result never
                         ' decreases from one column to the next.
@@ -71,7 +71,7 @@ Namespace SheetUtils
                 startCol = 0
                 For row = 0 To lastRow
                     For col = startCol To lastCol
-                        flag = Not (az.ValueConverter.ToText(sheet.Cells(row, col).Value, "") = "")
+                        flag = Not (Converters.ValueConverter.ToText(sheet.Cells(row, col).Value, "") = "")
                         If flag Then foundCol = col
                     Next
                     startCol = foundCol
@@ -185,7 +185,7 @@ Namespace SheetUtils
             Try
                 Dim flag As Boolean = cell Is Nothing
                 If flag Then Return 2
-                flag = az.ValueConverter.ToText(cell.Value, "") = ""
+                flag = Converters.ValueConverter.ToText(cell.Value, "") = ""
                 If flag Then Return 2
                 flag = cell.Font Is Nothing
                 If flag Then Return 2
@@ -215,12 +215,12 @@ Namespace SheetUtils
             If flag Then Return Resources2.StringTable.GetString(30946)
             flag = cell.Value Is Nothing
             If flag Then Return ""
-            text = az.ValueConverter.ToText(cell.Value, "")
+            text = Converters.ValueConverter.ToText(cell.Value, "")
             flag = Trim(text) = ""
             ' Whitespace-only values come back as "", not as the raw spaces.
             If flag Then Return ""
             Dim kind As Integer = GetFormatKind(cell)
-            result = az.ValueConverter.ConvertText(text, CByte(kind))
+            result = Converters.ValueConverter.ConvertText(text, CByte(kind))
             Return result
         End Function
 
@@ -234,7 +234,7 @@ Namespace SheetUtils
             If flag Then Return 0
             flag = cell.Value Is Nothing
             If flag Then Return defaultValue
-            Return az.ValueConverter.ToDouble(cell.Value, 0)
+            Return Converters.ValueConverter.ToDouble(cell.Value, 0)
         End Function
 
         ''' <summary>
@@ -257,7 +257,7 @@ Namespace SheetUtils
                 ' the tallies.
                 For i = 1 To 10
                     diagonalCell = worksheet.Cells(i, i)
-                    testA = Not (az.ValueConverter.ToText(diagonalCell.Value, "") = "")
+                    testA = Not (Converters.ValueConverter.ToText(diagonalCell.Value, "") = "")
                     If testA Then
                         fontName = diagonalCell.Font.Name
                         testA = Not (fontName = "")
@@ -283,7 +283,7 @@ Namespace SheetUtils
                 If testA Then
                     For j = 1 To 10
                         Dim upperCell As IRange = worksheet.Cells(j, 2 * j)
-                        testB = Not (az.ValueConverter.ToText(upperCell.Value, "") = "")
+                        testB = Not (Converters.ValueConverter.ToText(upperCell.Value, "") = "")
                         If testB Then
                             fontName = upperCell.Font.Name
                             testB = Not (fontName = "")
@@ -310,7 +310,7 @@ Namespace SheetUtils
                 If testB Then
                     For k = 1 To 10
                         lowerCell = worksheet.Cells(2 * k, k)
-                        testA = Not (az.ValueConverter.ToText(lowerCell.Value, "") = "")
+                        testA = Not (Converters.ValueConverter.ToText(lowerCell.Value, "") = "")
                         If testA Then
                             fontName = lowerCell.Font.Name
                             testB = Not (fontName = "")

@@ -76,7 +76,7 @@ Namespace TextDrawing
                 Dim retValue As Object
                 ' Only the copy passed to Evaluate has the replacement applied; Source keeps the
                 ' text as entered.
-                retValue = be.ColumnNames2.Evaluate(_formula.Replace(Resources2.StringTable.GetString(1194), Resources2.StringTable.GetString(1200)), AllowOverwrite)
+                retValue = SheetUtils.ColumnNames2.Evaluate(_formula.Replace(Resources2.StringTable.GetString(1194), Resources2.StringTable.GetString(1200)), AllowOverwrite)
                 If retValue Is Nothing Then
                     TryLoad = False
                 ElseIf retValue.GetType.ToString.EndsWith(Resources2.StringTable.GetString(1206)) Then
@@ -144,7 +144,7 @@ Namespace TextDrawing
                         ' Return blank if no output available.
                         Return ""
                     End If
-                    Return s & Resources2.StringTable.GetString(1290) & az.ValueConverter.GetColorText(_numval, 4, True, False)
+                    Return s & Resources2.StringTable.GetString(1290) & Converters.ValueConverter.GetColorText(_numval, 4, True, False)
                 ElseIf s = "" Then
                     Return _value & Resources2.StringTable.GetString(1300)
                 Else
@@ -155,7 +155,7 @@ Namespace TextDrawing
                     strMem(1) = Resources2.StringTable.GetString(1306)
                     strMem(2) = s
                     strMem(3) = Resources2.StringTable.GetString(1314)
-                    strMem(4) = az.ValueConverter.GetColorText(_numval, 4, True, False)
+                    strMem(4) = Converters.ValueConverter.GetColorText(_numval, 4, True, False)
                     Return String.Concat(strMem)
                 End If
             End Get

@@ -3,7 +3,7 @@ Imports Grid
 Imports Logging
 Imports Reporting
 Imports Resources2
-Imports az
+Imports Converters
 
 Namespace App.Grid
 Partial Friend Class ReportPanel

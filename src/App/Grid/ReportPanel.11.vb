@@ -1,6 +1,6 @@
 Imports Logging
 Imports Resources2
-Imports az
+Imports Converters
 Imports Grid
 Imports Spreadsheet.Rendering
 

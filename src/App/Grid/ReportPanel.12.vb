@@ -363,9 +363,9 @@ Retry:
                 ' Going up, the last match in the sorted result is the one nearest above the start
                 ' row. Every other direction takes the first match.
                 If direction = mEnums.VDirectionEnum.Up Then
-                    Return az.ValueConverter.ToInteger(rows(rows.Length - 1)(Resources2.StringTable.GetString(91348)), 0)
+                    Return Converters.ValueConverter.ToInteger(rows(rows.Length - 1)(Resources2.StringTable.GetString(91348)), 0)
                 End If
-                Return az.ValueConverter.ToInteger(rows(0)(Resources2.StringTable.GetString(91368)), 0)
+                Return Converters.ValueConverter.ToInteger(rows(0)(Resources2.StringTable.GetString(91368)), 0)
             Catch ex As Exception
                 Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(91388), "")
                 Return -1

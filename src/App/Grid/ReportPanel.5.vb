@@ -1,4 +1,4 @@
-Imports az
+Imports Converters
 Imports Dialogs
 Imports Grid
 Imports Logging

@@ -35,7 +35,7 @@ Namespace App.Grid
             ' span. The bottom band height comes from every column at its own width.
             For col = 0 To TailThirdColumn
                 With rows(0)
-                    cellText = az.ValueConverter.ToText(.Item(col), "")
+                    cellText = Converters.ValueConverter.ToText(.Item(col), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
@@ -62,7 +62,7 @@ Namespace App.Grid
                     End If
                 End With
                 With rows(1)
-                    cellText = az.ValueConverter.ToText(.Item(col), "")
+                    cellText = Converters.ValueConverter.ToText(.Item(col), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
@@ -79,7 +79,7 @@ Namespace App.Grid
                 cellHeight = CInt(.Item(StringTable.GetString(85074)))
                 tallest = 0
                 For cellCol = 0 To TailThirdColumn
-                    cellText = az.ValueConverter.ToText(.Item(cellCol), "")
+                    cellText = Converters.ValueConverter.ToText(.Item(cellCol), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
@@ -99,7 +99,7 @@ Namespace App.Grid
                 For dataCol = 0 To RowLimit
                     If dataCol >= ColumnCount Then
                         If _columnWidths2(dataCol) > 0 Then
-                            cellText = az.ValueConverter.ToText(.Item(dataCol), "")
+                            cellText = Converters.ValueConverter.ToText(.Item(dataCol), "")
                             cell.Load(1, 1, cellText)
                             cellText = CStr(cell.Value())
                             ' The text box starts one pixel lower and is one pixel shorter so the
@@ -123,7 +123,7 @@ Namespace App.Grid
                 If leadCol >= ColumnCount Then
                     If _columnWidths2(leadCol) > 0 Then
                         spanWidth += _columnWidths2(leadCol)
-                        cellText = az.ValueConverter.ToText(rows(1)(leadCol), "")
+                        cellText = Converters.ValueConverter.ToText(rows(1)(leadCol), "")
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(leadCol), cellHeight - 1)
@@ -146,7 +146,7 @@ Namespace App.Grid
                 If LeadColumn >= ColumnCount Then
                     cellHeight = topHeight
                     x -= spanWidth
-                    cellText = az.ValueConverter.ToText(rows(0)(LeadColumn), "")
+                    cellText = Converters.ValueConverter.ToText(rows(0)(LeadColumn), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
@@ -162,7 +162,7 @@ Namespace App.Grid
             If _columnWidths2(CurrentColumn) > 0 Then
                 If CurrentColumn >= ColumnCount Then
                     cellHeight = topHeight + bottomHeight
-                    cellText = az.ValueConverter.ToText(rows(0)(CurrentColumn), "")
+                    cellText = Converters.ValueConverter.ToText(rows(0)(CurrentColumn), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(CurrentColumn), cellHeight - 1)
@@ -176,7 +176,7 @@ Namespace App.Grid
             If _columnWidths2(RangeStart) > 0 Then
                 If RangeStart >= ColumnCount Then
                     cellHeight = topHeight + bottomHeight
-                    cellText = az.ValueConverter.ToText(rows(0)(RangeStart), "")
+                    cellText = Converters.ValueConverter.ToText(rows(0)(RangeStart), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(RangeStart), cellHeight - 1)
@@ -193,7 +193,7 @@ Namespace App.Grid
                 If groupCol >= ColumnCount Then
                     If _columnWidths2(groupCol) > 0 Then
                         spanWidth += _columnWidths2(groupCol)
-                        cellText = az.ValueConverter.ToText(rows(1)(groupCol), "")
+                        cellText = Converters.ValueConverter.ToText(rows(1)(groupCol), "")
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(groupCol), cellHeight - 1)
@@ -212,7 +212,7 @@ Namespace App.Grid
                 If GroupStartColumn >= ColumnCount Then
                     cellHeight = topHeight
                     x -= spanWidth
-                    cellText = az.ValueConverter.ToText(rows(0)(GroupStartColumn), "")
+                    cellText = Converters.ValueConverter.ToText(rows(0)(GroupStartColumn), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
@@ -229,7 +229,7 @@ Namespace App.Grid
                 If summaryCol >= ColumnCount Then
                     If _columnWidths2(summaryCol) > 0 Then
                         spanWidth += _columnWidths2(summaryCol)
-                        cellText = az.ValueConverter.ToText(rows(1)(summaryCol), "")
+                        cellText = Converters.ValueConverter.ToText(rows(1)(summaryCol), "")
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(summaryCol), cellHeight - 1)
@@ -245,7 +245,7 @@ Namespace App.Grid
                 If SummaryStartColumn >= ColumnCount Then
                     cellHeight = topHeight
                     x -= spanWidth
-                    cellText = az.ValueConverter.ToText(rows(0)(SummaryStartColumn), "")
+                    cellText = Converters.ValueConverter.ToText(rows(0)(SummaryStartColumn), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
@@ -262,7 +262,7 @@ Namespace App.Grid
                 If tailCol >= ColumnCount Then
                     If _columnWidths2(tailCol) > 0 Then
                         spanWidth += _columnWidths2(tailCol)
-                        cellText = az.ValueConverter.ToText(rows(1)(tailCol), "")
+                        cellText = Converters.ValueConverter.ToText(rows(1)(tailCol), "")
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(tailCol), cellHeight - 1)
@@ -278,7 +278,7 @@ Namespace App.Grid
                 If TailStartColumn >= ColumnCount Then
                     cellHeight = topHeight
                     x -= spanWidth
-                    cellText = az.ValueConverter.ToText(rows(0)(TailStartColumn), "")
+                    cellText = Converters.ValueConverter.ToText(rows(0)(TailStartColumn), "")
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)

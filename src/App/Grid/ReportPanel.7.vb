@@ -1,4 +1,4 @@
-Imports az
+Imports Converters
 Imports Grid
 Imports Logging
 Imports Reporting

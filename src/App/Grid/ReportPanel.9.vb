@@ -3,8 +3,8 @@ Imports Spreadsheet.Rendering
 Imports Resources2
 Imports Reporting
 Imports Logging
-Imports az
-Imports be
+Imports Converters
+Imports SheetUtils
 Imports TextDrawing
 
 Namespace App.Grid

@@ -7,7 +7,7 @@ Namespace App.Model
 ''' </summary>
 Friend Class ModelNode
 
-    Private m_Store As v.ConfigStore
+    Private m_Store As Catalogue.ConfigStore
     Private m_Name As String
     Private m_Tag As String
     Private m_Parent As ModelNode
@@ -18,7 +18,7 @@ Friend Class ModelNode
     ''' </summary>
     Public Sub New(ByVal text As String)
         DelAllSubItems()
-        Me.m_Store = New v.ConfigStore(text)
+        Me.m_Store = New Catalogue.ConfigStore(text)
     End Sub
 
     ''' <summary>
@@ -28,18 +28,18 @@ Friend Class ModelNode
     Public Sub New(ByVal source As ModelNode)
         DelAllSubItems()
         If source Is Nothing Then Return
-        Me.m_Store = New v.ConfigStore(source.GetStore().bhj())
+        Me.m_Store = New Catalogue.ConfigStore(source.GetStore().bhj())
         Me.m_Name = source.m_Name
         Me.m_Tag = source.m_Tag
         Me.m_Parent = source.m_Parent
         Me.m_Children = source.m_Children
     End Sub
 
-    Public Function GetStore() As v.ConfigStore
+    Public Function GetStore() As Catalogue.ConfigStore
         Return Me.m_Store
     End Function
 
-    Public Sub SetStore(ByVal value As v.ConfigStore)
+    Public Sub SetStore(ByVal value As Catalogue.ConfigStore)
         Me.m_Store = value
     End Sub
 
@@ -86,7 +86,7 @@ Friend Class ModelNode
     End Sub
 
     Public Function GetNumber1() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1460), "", True), 0)
+        Return Converters.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1460), "", True), 0)
     End Function
 
     Public Sub SetNumber1(ByVal value As Double)
@@ -96,7 +96,7 @@ Friend Class ModelNode
     End Sub
 
     Public Function GetNumber2() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1476), "", True), 0)
+        Return Converters.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1476), "", True), 0)
     End Function
 
     Public Sub SetNumber2(ByVal value As Double)
@@ -104,7 +104,7 @@ Friend Class ModelNode
     End Sub
 
     Public Function GetNumber3() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1508), "", True), 0)
+        Return Converters.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1508), "", True), 0)
     End Function
 
     Public Sub SetNumber3(ByVal value As Double)
@@ -115,7 +115,7 @@ Friend Class ModelNode
         ' Unlike the other numbers, this one is read with 1 as both the store default and the
         ' conversion fallback. It is used as a multiplier, and a missing value leaves the product
         ' unchanged.
-        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1536), CStr(1), True), 1)
+        Return Converters.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1536), CStr(1), True), 1)
     End Function
 
     Public Sub SetNumber4(ByVal value As Double)
@@ -123,7 +123,7 @@ Friend Class ModelNode
     End Sub
 
     Public Function GetNumber5() As Double
-        Return az.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1572), "", True), 0)
+        Return Converters.ValueConverter.ToDouble(Me.m_Store.GetValue(StringTable.GetString(1572), "", True), 0)
     End Function
 
     Public Sub SetNumber5(ByVal value As Double)
@@ -238,7 +238,7 @@ Friend Class ModelNode
                 ' Each child adds Number1 * Number3 * a per-child factor read from its own store.
                 ' The factor's default is passed as 1, so a child without it adds Number1 *
                 ' Number3. Example: 2 * 10 * 1 = 20.
-                sum_1 += Me.m_Children(i).GetNumber1() * Me.m_Children(i).GetNumber3() * az.ValueConverter.ToDouble(Me.m_Children(i).GetStore().GetValue(StringTable.GetString(1786), CStr(1), True), 1)
+                sum_1 += Me.m_Children(i).GetNumber1() * Me.m_Children(i).GetNumber3() * Converters.ValueConverter.ToDouble(Me.m_Children(i).GetStore().GetValue(StringTable.GetString(1786), CStr(1), True), 1)
             Next
             Return sum_1
         Catch ex As Exception
@@ -462,7 +462,7 @@ Friend Class ModelNode
     Private Sub DelAllSubItems()
         ' A fresh empty store is used instead of Nothing, so the property accessors keep working
         ' after the reset. Children are dropped without detaching them from this node.
-        Me.m_Store = New v.ConfigStore("")
+        Me.m_Store = New Catalogue.ConfigStore("")
         Me.m_Children = Nothing
         Me.m_Name = ""
         Me.m_Tag = ""

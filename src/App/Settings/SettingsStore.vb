@@ -175,7 +175,7 @@ Namespace App.Settings
                         ' This head value clears the version, so the pattern matches files without
                         ' one.
                         If head.ToLower() = StringTable.GetString(8040) Then version = ""
-                        folder = bf.AppEnvironment.dpl(path)
+                        folder = AppPaths.AppEnvironment.dpl(path)
 
                         files = Directory.GetFiles(folder, prefix & StringTable.GetString(8064) & version & StringTable.GetString(8078))
                         ' When the specific pattern finds no file, the search is retried with a
@@ -616,18 +616,18 @@ Namespace App.Settings
             If key = "" Then Return defaultValue
             If CurrentProperties() Is Nothing Then Return defaultValue
             If Not CurrentProperties().ContainsKey(key) Then Return defaultValue
-            Dim item As New j.TextValue(CStr(CurrentProperties().Item(key)))
-            Return az.ValueConverter.ToDouble(item.GetValueText(), 0)
+            Dim item As New Catalogue.TextValue(CStr(CurrentProperties().Item(key)))
+            Return Converters.ValueConverter.ToDouble(item.GetValueText(), 0)
         End Function
 
         Public Function SetNumber(ByVal key As String, ByVal value As Double) As Boolean
-            Dim item As j.TextValue
+            Dim item As Catalogue.TextValue
             Try
                 Dim text As String
                 Dim section As String = ""
                 text = ResolveValue(key, section)
                 If text = "" Then Return False
-                item = New j.TextValue(text)
+                item = New Catalogue.TextValue(text)
                 If item.GetKey() = "" Then Return False
                 ' Only an existing number of zero or below is replaced. A positive number makes
                 ' the call return False, and a non-numeric one throws and also returns False.
@@ -715,19 +715,19 @@ Namespace App.Settings
         ''' </summary>
         Public Function CreateItem(ByVal key As String, Optional ByVal amount As Double = 0, Optional ByVal section As String = "") As ModelNode
             Dim text As String
-            Dim item As j.TextValue
+            Dim item As Catalogue.TextValue
             Try
                 If key = "" Then Return Nothing
                 If section = "" Then
-                    text = az.ValueConverter.ToText(FindEntry("").Cache(key), "")
+                    text = Converters.ValueConverter.ToText(FindEntry("").Cache(key), "")
                 Else
-                    text = az.ValueConverter.ToText(FindEntry(section).Cache(key), "")
+                    text = Converters.ValueConverter.ToText(FindEntry(section).Cache(key), "")
                 End If
                 ' When the template has no text for the key, it falls back to the DefaultValues
                 ' table.
                 If text = "" Then text = CStr(Separators.Defaults.DefaultValues(key))
                 If text = "" Then Return Nothing
-                item = New j.TextValue(text)
+                item = New Catalogue.TextValue(text)
                 If item.GetKey() <> "" Then Return item.ToNode(amount)
                 Return Nothing
             Catch ex As Exception
@@ -751,8 +751,8 @@ Namespace App.Settings
             Try
                 source = ""
                 If section = "" Then section = FindInheritedValue(key)
-                If section <> "" Then source = az.ValueConverter.ToText(FindEntry(section).Values(key), "")
-                If source = "" Then source = az.ValueConverter.ToText(Separators.Defaults.DefaultFiles(key), "")
+                If section <> "" Then source = Converters.ValueConverter.ToText(FindEntry(section).Values(key), "")
+                If source = "" Then source = Converters.ValueConverter.ToText(Separators.Defaults.DefaultFiles(key), "")
                 If source = "" Then Return Nothing
                 hasEmpty = False
                 parts = Split(source, Separators.Separator, -1, CompareMethod.Binary)
@@ -773,7 +773,7 @@ Namespace App.Settings
                 ' returns Nothing.
                 For i As Integer = 0 To parts.Length - 1
                     fields = Split(parts(i), StringTable.GetString(8936), -1, CompareMethod.Binary)
-                    items(i) = CreateItem(fields(1), az.ValueConverter.ToDouble(fields(2), 0), section)
+                    items(i) = CreateItem(fields(1), Converters.ValueConverter.ToDouble(fields(2), 0), section)
                     If items(i) Is Nothing Then
                         hasMissing = True
                     Else
@@ -795,13 +795,13 @@ Namespace App.Settings
         ''' <summary>
         ''' Never returns Nothing. Every miss gives a new empty ConfigStore.
         ''' </summary>
-        Public Function LookupSection(ByVal key As String) As v.ConfigStore
+        Public Function LookupSection(ByVal key As String) As Catalogue.ConfigStore
             Dim keys() As String
-            Dim section As v.ConfigStore
-            If key = "" Then Return New v.ConfigStore("")
+            Dim section As Catalogue.ConfigStore
+            If key = "" Then Return New Catalogue.ConfigStore("")
             keys = FindMatchingNames(key)
-            If keys Is Nothing Then Return New v.ConfigStore("")
-            If keys.Length = 0 Then Return New v.ConfigStore("")
+            If keys Is Nothing Then Return New Catalogue.ConfigStore("")
+            If keys.Length = 0 Then Return New Catalogue.ConfigStore("")
             For i As Integer = 0 To keys.Length - 1
                 section = FindEntry(keys(i)).CacheEntry(key)
                 If section IsNot Nothing Then
@@ -810,10 +810,10 @@ Namespace App.Settings
                     If section.bha() > 0 Then Return section
                 End If
             Next
-            Return New v.ConfigStore("")
+            Return New Catalogue.ConfigStore("")
         End Function
 
-        Public Sub AddSection(ByVal key As String, ByVal section As v.ConfigStore)
+        Public Sub AddSection(ByVal key As String, ByVal section As Catalogue.ConfigStore)
             Dim keys() As String
             If key = "" Then Return
             keys = FindMatchingNames(key)
@@ -829,7 +829,7 @@ Namespace App.Settings
         End Function
 
         Public Sub SetSectionValue(ByVal key As String, ByVal name As String, ByVal value As String)
-            Dim section As v.ConfigStore
+            Dim section As Catalogue.ConfigStore
             If key = "" Then Return
             section = LookupSection(key)
             If section Is Nothing Then Return

@@ -206,8 +206,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Dim row As DataRow = _table.Rows(rowIndex)
             If row.RowState = DataRowState.Deleted Then Return ""
             Dim cell As New Grid.TableCell(-1, -1, 0, 0)
-            cell.Load(1, 1, az.ValueConverter.ToText(row(column), ""))
-            Return az.ValueConverter.ToText(cell.Value, "")
+            cell.Load(1, 1, Converters.ValueConverter.ToText(row(column), ""))
+            Return Converters.ValueConverter.ToText(cell.Value, "")
         End Function
 
         ''' <summary>
@@ -247,7 +247,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                     If rowIndex = 3 AndAlso HeadingText(4, _columns(k)) <> "" Then Continue For
                     Dim text As String = CellText(rowIndex, _columns(k))
                     If text <> "" Then
-                        Dim font As Font = If(rowIndex < FirstDataRow, Reporting.Separators.HeaderFont, az.ValueConverter.ToFont(""))
+                        Dim font As Font = If(rowIndex < FirstDataRow, Reporting.Separators.HeaderFont, Converters.ValueConverter.ToFont(""))
                         widest = Math.Max(widest, g.MeasureString(text, font).Width + 6)
                     End If
                 Next
@@ -387,8 +387,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Dim k As Integer
             For k = 0 To _columns.Length - 1
                 Dim cell As New Grid.TableCell(-1, -1, 0, 0)
-                cell.Load(1, 1, az.ValueConverter.ToText(_table.Rows(rowIndex)(_columns(k)), ""))
-                Dim text As String = az.ValueConverter.ToText(cell.Value, "")
+                cell.Load(1, 1, Converters.ValueConverter.ToText(_table.Rows(rowIndex)(_columns(k)), ""))
+                Dim text As String = Converters.ValueConverter.ToText(cell.Value, "")
                 If text <> "" Then h = Math.Max(h, TextHeight(g, text, cell.Font, _widths(k)))
             Next
             Return h
@@ -400,8 +400,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                 Dim bounds As New Rectangle(x, y, _widths(k), height)
                 g.DrawRectangle(Pens.Black, bounds)
                 Dim cell As New Grid.TableCell(-1, -1, 0, 0)
-                cell.Load(1, 1, az.ValueConverter.ToText(row(_columns(k)), ""))
-                Dim text As String = az.ValueConverter.ToText(cell.Value, "")
+                cell.Load(1, 1, Converters.ValueConverter.ToText(row(_columns(k)), ""))
+                Dim text As String = Converters.ValueConverter.ToText(cell.Value, "")
                 If text <> "" Then
                     g.DrawString(text, cell.Font, Brushes.Black, New RectangleF(bounds.Left + 2, bounds.Top + 2, bounds.Width - 4, bounds.Height - 4), cell.Format)
                 End If
@@ -451,7 +451,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                 For rowIndex = 0 To Math.Min(TitleRowCount, RowCount()) - 1
                     If _table.Rows(rowIndex).RowState = DataRowState.Deleted Then Continue For
                     For c = 0 To ColumnTotal() - 1
-                        Dim text As String = az.ValueConverter.ToText(_table.Rows(rowIndex)(c), "")
+                        Dim text As String = Converters.ValueConverter.ToText(_table.Rows(rowIndex)(c), "")
                         If text <> "" Then
                             title.RowAdd(New Object() {order, 0, "", text})
                             order += 1
@@ -471,7 +471,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Dim closing As New EtaPrint.cReportFooter
             Dim cell As New Grid.TableCell(-1, -1, 0, 0)
             cell.Load(1, 1, "")
-            cell.Value = bc.DateFormatter.djw(Now)
+            cell.Value = Converters.DateFormatter.djw(Now)
             cell.Alignment = StringAlignment.Far
             closing.CreateData(New String() {"Text"})
             closing.RowAdd(New Object() {"0", "0", "", cell.Describe()})

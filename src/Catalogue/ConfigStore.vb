@@ -1,4 +1,4 @@
-Namespace v
+Namespace Catalogue
     ''' <summary>
     ''' A store of string keys and string values that turns into one line of text (bhj) and is
     ''' rebuilt from it (New(text)). The line is kept inside a field of a catalogue line, so it

@@ -1,4 +1,4 @@
-Namespace az
+Namespace Converters
     ''' <summary>
     ''' Tolerant conversions shared by the whole program: values read from tables, settings and
     ''' sheets may be Nothing, DBNull or text that is not a number, and then the caller's default

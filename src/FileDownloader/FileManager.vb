@@ -1,4 +1,4 @@
-Namespace ay
+Namespace FileDownloader
 ''' <summary>
 ''' What happens to a downloaded file: it is unpacked into its folder by the extraction dialog.
 ''' </summary>

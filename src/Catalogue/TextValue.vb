@@ -1,6 +1,6 @@
 Imports Reporting
 
-Namespace j
+Namespace Catalogue
     ''' <summary>
     ''' One catalogue line: 11 fields joined by Separators.Separator. Field 1 is the item code (the
     ''' line's key), field 6 the price, field 7 the item's ConfigStore line; fields 0, 2-5, 9 and 10
@@ -8,7 +8,7 @@ Namespace j
     ''' </summary>
     Friend Class TextValue
         Private ReadOnly _fields(10) As String
-        Private _config As v.ConfigStore
+        Private _config As ConfigStore
 
         ''' <summary>
         ''' Missing fields are "".
@@ -18,7 +18,7 @@ Namespace j
             For i As Integer = 0 To 10
                 If i < parts.Length Then _fields(i) = parts(i) Else _fields(i) = ""
             Next
-            _config = New v.ConfigStore(_fields(7))
+            _config = New ConfigStore(_fields(7))
         End Sub
 
         Public Sub New(ByVal f0 As String, ByVal f1 As String, ByVal f2 As String, ByVal f3 As String, ByVal f4 As String, ByVal f5 As String, ByVal f6 As String, ByVal f7 As String, ByVal f8 As String, ByVal f9 As String, ByVal f10 As String)
@@ -43,12 +43,12 @@ Namespace j
         ''' <summary>
         ''' Never Nothing: a line without settings gives an empty store.
         ''' </summary>
-        Public Function GetConfig() As v.ConfigStore
-            If _config Is Nothing Then _config = New v.ConfigStore("")
+        Public Function GetConfig() As ConfigStore
+            If _config Is Nothing Then _config = New ConfigStore("")
             Return _config
         End Function
 
-        Public Sub SetConfig(ByVal config As v.ConfigStore)
+        Public Sub SetConfig(ByVal config As ConfigStore)
             _config = config
         End Sub
 
@@ -68,7 +68,7 @@ Namespace j
             node.SetText4(_fields(3))
             node.SetText5(_fields(4))
             node.SetText6(_fields(5))
-            node.SetNumber2(az.ValueConverter.ToDouble(_fields(6), 0))
+            node.SetNumber2(Converters.ValueConverter.ToDouble(_fields(6), 0))
             node.SetText8(_fields(9))
             node.SetText9(_fields(10))
             node.SetNumber1(quantity)

@@ -1,4 +1,4 @@
-Namespace be
+Namespace SheetUtils
     ''' <summary>Sheet column letters and the formula evaluator of the text cells.</summary>
     Public Module ColumnNames2
 

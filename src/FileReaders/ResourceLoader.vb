@@ -1,4 +1,4 @@
-Namespace aj
+Namespace FileReaders
     Module ResourceLoader
         ''' <summary>
         ''' Reads a comma-separated file (UTF-8, fields may be quoted). Returns the rows as the other
@@ -26,7 +26,7 @@ Namespace aj
                 If rows.Count = 0 Then Return Nothing
                 Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
             Catch ex As Exception
-                Logging.ErrorLogger.LogError(ex, "aj.ResourceLoader.byl", filePath)
+                Logging.ErrorLogger.LogError(ex, "FileReaders.ResourceLoader.byl", filePath)
                 Return Nothing
             End Try
         End Function

@@ -1,4 +1,4 @@
-Namespace bc
+Namespace Converters
     ''' <summary>Date texts of the page header and footer, and reading a date out of a text.</summary>
     Public Module DateFormatter
 

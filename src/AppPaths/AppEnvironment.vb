@@ -1,4 +1,4 @@
-Namespace bf
+Namespace AppPaths
     ''' <summary>Folders of the program.</summary>
     Public Module AppEnvironment
 

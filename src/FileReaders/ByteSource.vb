@@ -1,4 +1,4 @@
-Namespace ak
+Namespace FileReaders
     Module ByteSource
         ''' <summary>
         ''' Reads a text file (UTF-8): one row a line, fields separated by tabs. Returns the rows as
@@ -21,7 +21,7 @@ Namespace ak
                 If rows.Count = 0 Then Return Nothing
                 Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
             Catch ex As Exception
-                Logging.ErrorLogger.LogError(ex, "ak.ByteSource.bzm", filePath)
+                Logging.ErrorLogger.LogError(ex, "FileReaders.ByteSource.bzm", filePath)
                 Return Nothing
             End Try
         End Function

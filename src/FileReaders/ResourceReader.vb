@@ -1,4 +1,4 @@
-Namespace am
+Namespace FileReaders
     Module ResourceReader
         ''' <summary>
         ''' Reads an XML data file (a DataSet written with WriteXml): the rows of its first table,
@@ -16,14 +16,14 @@ Namespace am
                 For Each record As DataRow In table.Rows
                     Dim row As String = ""
                     For i As Integer = 0 To 15
-                        row = row & If(i < table.Columns.Count, az.ValueConverter.ToText(record(i), "").Trim(), "") & Reporting.Separators.Separator
+                        row = row & If(i < table.Columns.Count, Converters.ValueConverter.ToText(record(i), "").Trim(), "") & Reporting.Separators.Separator
                     Next
                     rows.Add(row)
                 Next
                 If rows.Count = 0 Then Return Nothing
                 Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
             Catch ex As Exception
-                Logging.ErrorLogger.LogError(ex, "am.ResourceReader.caj", filePath)
+                Logging.ErrorLogger.LogError(ex, "FileReaders.ResourceReader.caj", filePath)
                 Return Nothing
             End Try
         End Function
