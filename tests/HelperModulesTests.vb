@@ -31,11 +31,11 @@ Public Class HelperModulesTests
         WithCulture("vi-VN", Sub()
                                  Assert.Equal(1.5, Converters.ValueConverter.ToDouble("1,5", 0))
                                  Assert.Equal(1.5, Converters.ValueConverter.ToDouble(CStr(1.5), 0))
-                                 Assert.Equal("1.234.567,89", Converters.ValueConverter.GetColorText(1234567.891, 2, False, True))
+                                 Assert.Equal("1.234.567,89", Converters.ValueConverter.NumberToString(1234567.891, 2, False, True))
                              End Sub)
         WithCulture("en-US", Sub()
                                  Assert.Equal(1.5, Converters.ValueConverter.ToDouble(" 1.5 ", 0))
-                                 Assert.Equal("1234.5", Converters.ValueConverter.GetColorText(1234.5, 2, False, False))
+                                 Assert.Equal("1234.5", Converters.ValueConverter.NumberToString(1234.5, 2, False, False))
                              End Sub)
         Assert.Equal(7.0, Converters.ValueConverter.ToDouble("abc", 7))
         Assert.Equal(3.0, Converters.ValueConverter.ToDouble(DBNull.Value, 3))
@@ -46,8 +46,8 @@ Public Class HelperModulesTests
         Assert.Equal("d", Converters.ValueConverter.ToText(DBNull.Value, "d"))
         Assert.Equal("5", Converters.ValueConverter.ToText(5, "d"))
         ' Zero is blank unless asked for.
-        Assert.Equal("", Converters.ValueConverter.GetColorText(0, 2, False, True))
-        Assert.Equal("0", Converters.ValueConverter.GetColorText(0, 4, True, False))
+        Assert.Equal("", Converters.ValueConverter.NumberToString(0, 2, False, True))
+        Assert.Equal("0", Converters.ValueConverter.NumberToString(0, 4, True, False))
     End Sub
 
     <Fact>
@@ -58,8 +58,8 @@ Public Class HelperModulesTests
         Assert.Equal("Việt Trường", Converters.ValueConverter.ConvertText("Vieät Tröôøng", 1))
         ' Painting the selection twice erases it.
         Dim c As Color = Color.FromArgb(200, 10, 120, 250)
-        Assert.NotEqual(c, Converters.ValueConverter.dff(c))
-        Assert.Equal(c, Converters.ValueConverter.dff(Converters.ValueConverter.dff(c)))
+        Assert.NotEqual(c, Converters.ValueConverter.InvertColor(c))
+        Assert.Equal(c, Converters.ValueConverter.InvertColor(Converters.ValueConverter.InvertColor(c)))
         Assert.Equal(c, Converters.ValueConverter.ToColor(Converters.ValueConverter.ColorToString(c)))
         Dim f As Font = Converters.ValueConverter.ToFont(Converters.ValueConverter.FontToString(New Font(FontFamily.GenericSerif, 12, FontStyle.Bold)))
         Assert.Equal(12.0F, f.Size)
@@ -99,9 +99,9 @@ Public Class HelperModulesTests
         Assert.Equal(New Date(2020, 12, 31, 23, 59, 0), Converters.DateFormatter.ChuyenChuoiThanhNgayThangNamGio("at 2020-12-31T23:59"))
         Assert.Equal(Date.MinValue, Converters.DateFormatter.ChuyenChuoiThanhNgayThangNamGio("no date here 123"))
         Dim d As New Date(2024, 12, 25, 14, 5, 0)
-        Assert.Equal("25/12/2024", Converters.DateFormatter.djw(d))
-        Assert.Equal("25/12/2024 14:05", Converters.DateFormatter.djy(d))
-        Assert.Equal(d.Date, Converters.DateFormatter.ChuyenChuoiThanhNgayThangNamGio(Converters.DateFormatter.djw(d)))
+        Assert.Equal("25/12/2024", Converters.DateFormatter.ToDateText(d))
+        Assert.Equal("25/12/2024 14:05", Converters.DateFormatter.ToDateTimeText(d))
+        Assert.Equal(d.Date, Converters.DateFormatter.ChuyenChuoiThanhNgayThangNamGio(Converters.DateFormatter.ToDateText(d)))
     End Sub
 
 End Class

@@ -204,7 +204,7 @@ Public Class ImportTests
     End Sub
 
     ' J4: fixed 286-character records after the marker become rows of 16 fields. The file is
-    ' single-byte: "Ã©" (C3 A9) stays two characters (then converted by dfc), so the fields after
+    ' single-byte: "Ã©" (C3 A9) stays two characters (then converted by ConvertRecordText), so the fields after
     ' it keep their places.
     <Fact>
     Public Sub RecordFileRowsKeepTheirFieldsInSingleByteText()
@@ -216,7 +216,7 @@ Public Class ImportTests
         IO.File.WriteAllBytes(file, Encoding.GetEncoding(1252).GetBytes(text))
         Dim rows As String() = Decoded(Records.RecordFileReader.ReadRecordBytes(file), Resources2.StringTable.GetString(31238))
         Assert.Equal(2, rows.Length)
-        Assert.Equal(New String() {"NV01", Converters.ValueConverter.dfc("Cafe Ã©"), "01/25", "", "", "", "", "", "1500", "2500", "0", "3500", "4500", "1", "3", "4", ""}, Fields(rows(0)))
+        Assert.Equal(New String() {"NV01", Converters.ValueConverter.ConvertRecordText("Cafe Ã©"), "01/25", "", "", "", "", "", "1500", "2500", "0", "3500", "4500", "1", "3", "4", ""}, Fields(rows(0)))
         Assert.Equal("NV02", Fields(rows(1))(0))
         IO.File.Delete(file)
     End Sub
@@ -228,7 +228,7 @@ Public Class ImportTests
         Dim key As String = Resources2.StringTable.GetString(22120)
         Dim txt As String = TempFile("txt")
         IO.File.WriteAllText(txt, "NV01" & vbTab & "Lê Thị B" & vbTab & "Kế toán" & vbCrLf & vbCrLf & "NV02" & vbTab & "Trần C" & vbCrLf, Encoding.UTF8)
-        Dim rows As String() = Decoded(FileReaders.ByteSource.bzm(txt), key)
+        Dim rows As String() = Decoded(FileReaders.ByteSource.ReadTextFile(txt), key)
         Assert.Equal(2, rows.Length)
         Assert.Equal(17, Fields(rows(0)).Length)
         Assert.Equal("Lê Thị B", Fields(rows(0))(1))
@@ -236,7 +236,7 @@ Public Class ImportTests
 
         Dim csv As String = TempFile("csv")
         IO.File.WriteAllText(csv, "NV01,""Lê, Thị B"",1500" & vbCrLf, Encoding.UTF8)
-        rows = Decoded(FileReaders.ResourceLoader.byl(csv), key)
+        rows = Decoded(FileReaders.ResourceLoader.ReadCsvFile(csv), key)
         Assert.Equal(New String() {"NV01", "Lê, Thị B", "1500"}, Fields(rows(0)).Take(3).ToArray())
 
         Dim table As New DataTable("NhanVien")
@@ -245,7 +245,7 @@ Public Class ImportTests
         table.Rows.Add("NV01", "Lê Thị B")
         Dim xml As String = TempFile("xml")
         table.WriteXml(xml)
-        rows = Decoded(FileReaders.ResourceReader.caj(xml), key)
+        rows = Decoded(FileReaders.ResourceReader.ReadXmlFile(xml), key)
         Assert.Equal(New String() {"NV01", "Lê Thị B", ""}, Fields(rows(0)).Take(3).ToArray())
         For Each f As String In {txt, csv, xml}
             IO.File.Delete(f)

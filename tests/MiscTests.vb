@@ -148,8 +148,8 @@ Public Class MiscTests
         Dim folder As String = NewFolder()
         Dim archive As String = IO.Path.Combine(folder, "HaNoi.rar")
         File.WriteAllBytes(archive, StoredRar(New Dictionary(Of String, String) From {{"HaNoi/a.txt", "don gia"}, {"HaNoi/sub/b.txt", "vat lieu"}}))
-        ' FileManager.def shows ExtractionForm modally; it closes itself with OK after the last file.
-        Assert.True(OnUi(Function() FileDownloader.FileManager.def(archive, folder)))
+        ' FileManager.ExtractArchive shows ExtractionForm modally; it closes itself with OK after the last file.
+        Assert.True(OnUi(Function() FileDownloader.FileManager.ExtractArchive(archive, folder)))
         Assert.Equal("don gia", File.ReadAllText(IO.Path.Combine(folder, "HaNoi", "a.txt")))
         Assert.Equal("vat lieu", File.ReadAllText(IO.Path.Combine(folder, "HaNoi", "sub", "b.txt")))
     End Sub
@@ -248,7 +248,7 @@ Public Class MiscTests
         Assert.True(calc.LoadItemsFromLine("dg1", store, New Hashtable From {{"VL02", 7}}))
         ' Lines go to the production, repair (by kind), third and fourth groups by their group column.
         Assert.Equal({2, 2, 1, 1}, {calc.GetPrimaryItems().Length, calc.GetSecondaryItems().Length, calc.GetTertiaryItems().Length, calc.GetQuaternaryItems().Length})
-        Assert.Contains("VL02", calc.GetTertiaryItems()(0).GetStore().bhj())
+        Assert.Contains("VL02", calc.GetTertiaryItems()(0).GetStore().Serialize())
         ' Merging keeps the production items first, then the repair items.
         Dim merged As App.Model.ModelNode() = calc.MergeItems()
         Assert.Equal(calc.GetPrimaryItems().Concat(calc.GetSecondaryItems()).ToArray(), merged)

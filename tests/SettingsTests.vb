@@ -160,7 +160,7 @@ Public Class SettingsTests
         parent.SetChildren(children)
         Dim parts As String() = Split(parent.BuildTreeText(), StringTable.GetString(2316))
         Assert.Equal(2, parts.Length)
-        Assert.Equal(children(0).GetStore().bhj(), New App.Model.ModelNode(parts(1)).GetStore().bhj())
+        Assert.Equal(children(0).GetStore().Serialize(), New App.Model.ModelNode(parts(1)).GetStore().Serialize())
     End Sub
 
     <Fact>
@@ -185,14 +185,14 @@ Public Class SettingsTests
         Dim awkward As String = "a=b&c%d " & Sep() & Separators.ItemSeparator & ChrW(166) & ChrW(185) & "Đơn giá"
         store.SetValue(awkward, "", True, awkward)
         store.AddValue("k", "")
-        Dim text As String = store.bhj()
+        Dim text As String = store.Serialize()
         Assert.DoesNotContain(Sep(), text)
         Assert.DoesNotContain(Separators.ItemSeparator, text)
         Assert.DoesNotContain(CStr(ChrW(166)), text)
         Dim copy As New Catalogue.ConfigStore(text)
-        Assert.Equal(2, copy.bha())
+        Assert.Equal(2, copy.Count())
         Assert.Equal(awkward, copy.GetValue(awkward, "", True))
-        Assert.Equal(text, copy.bhj())
+        Assert.Equal(text, copy.Serialize())
         ' Within a catalogue line the store survives the line's own split.
         Dim line As New Catalogue.TextValue(CacheLine("VL01", "5"))
         line.SetConfig(copy)
@@ -221,12 +221,12 @@ Public Class SettingsTests
     Public Sub NodeCopyIsIndependentOfItsSource()
         Dim source As New App.Model.ModelNode("")
         source.SetNumber1(3)
-        Dim before As String = source.GetStore().bhj()
+        Dim before As String = source.GetStore().Serialize()
         Dim copy As New App.Model.ModelNode(source)
         copy.SetNumber1(6)
         copy.SetText2("other")
-        Assert.Equal(before, source.GetStore().bhj())
-        Assert.NotEqual(before, copy.GetStore().bhj())
+        Assert.Equal(before, source.GetStore().Serialize())
+        Assert.NotEqual(before, copy.GetStore().Serialize())
     End Sub
 
     ' ---- Mended slips ----

@@ -6,7 +6,7 @@ Namespace AppPaths
         ''' The folder part of a path, without the last separator ("\" or "/"): "C:\Data\a.txt"
         ''' gives "C:\Data". A bare file name gives "".
         ''' </summary>
-        Public Function dpl(ByVal path As String) As String
+        Public Function GetFolderPart(ByVal path As String) As String
             If path Is Nothing Then Return ""
             Dim index As Integer = path.LastIndexOfAny(New Char() {"\"c, "/"c})
             If index < 0 Then Return ""

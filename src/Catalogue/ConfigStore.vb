@@ -1,6 +1,6 @@
 Namespace Catalogue
     ''' <summary>
-    ''' A store of string keys and string values that turns into one line of text (bhj) and is
+    ''' A store of string keys and string values that turns into one line of text (Serialize) and is
     ''' rebuilt from it (New(text)). The line is kept inside a field of a catalogue line, so it
     ''' holds only ASCII letters, digits, "%", "&amp;" and "=": pairs are joined by "&amp;", key and value
     ''' by "=", and every other character of a key or value is written as "%" and four hex digits.
@@ -9,7 +9,7 @@ Namespace Catalogue
         Private ReadOnly _values As New Hashtable
 
         ''' <summary>
-        ''' "" gives an empty store; any other text is a bhj() line.
+        ''' "" gives an empty store; any other text is a Serialize() line.
         ''' </summary>
         Public Sub New(ByVal text As String)
             If text = "" Then Return
@@ -61,14 +61,14 @@ Namespace Catalogue
         ''' <summary>
         ''' Number of keys.
         ''' </summary>
-        Public Function bha() As Integer
+        Public Function Count() As Integer
             Return _values.Count
         End Function
 
         ''' <summary>
-        ''' The store as one line, keys in sorted order; New(bhj()) gives an equal store.
+        ''' The store as one line, keys in sorted order; New(Serialize()) gives an equal store.
         ''' </summary>
-        Public Function bhj() As String
+        Public Function Serialize() As String
             Dim keys(_values.Count - 1) As String
             _values.Keys.CopyTo(keys, 0)
             Array.Sort(keys, StringComparer.Ordinal)

@@ -53,7 +53,7 @@ Namespace Catalogue
         End Sub
 
         Public Function Serialize() As String
-            _fields(7) = GetConfig().bhj()
+            _fields(7) = GetConfig().Serialize()
             Return String.Join(Separators.Separator, _fields)
         End Function
 
@@ -61,7 +61,7 @@ Namespace Catalogue
         ''' A node built from the item's settings, with the line's fields and Number1 = quantity.
         ''' </summary>
         Public Function ToNode(ByVal quantity As Double) As App.Model.ModelNode
-            Dim node As New App.Model.ModelNode(GetConfig().bhj())
+            Dim node As New App.Model.ModelNode(GetConfig().Serialize())
             node.SetText1(_fields(0))
             node.SetText2(_fields(1))
             node.SetText3(_fields(2))

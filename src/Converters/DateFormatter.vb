@@ -3,12 +3,12 @@ Namespace Converters
     Public Module DateFormatter
 
         ''' <summary>The date, day first: "25/12/2024" (the header/footer date code).</summary>
-        Public Function djw(ByVal value As Date) As String
+        Public Function ToDateText(ByVal value As Date) As String
             Return value.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
         End Function
 
         ''' <summary>The date and time: "25/12/2024 14:05" (the header/footer date-and-time code).</summary>
-        Public Function djy(ByVal value As Date) As String
+        Public Function ToDateTimeText(ByVal value As Date) As String
             Return value.ToString("dd/MM/yyyy HH:mm", Globalization.CultureInfo.InvariantCulture)
         End Function
 

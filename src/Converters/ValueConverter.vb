@@ -49,7 +49,7 @@ Namespace Converters
         ''' zeros dropped, in the current culture. A zero gives "" unless showZero is set;
         ''' groupDigits adds the thousands separators.
         ''' </summary>
-        Public Function GetColorText(ByVal value As Double, ByVal decimals As Integer, ByVal showZero As Boolean, ByVal groupDigits As Boolean) As String
+        Public Function NumberToString(ByVal value As Double, ByVal decimals As Integer, ByVal showZero As Boolean, ByVal groupDigits As Boolean) As String
             If value = 0 AndAlso Not showZero Then Return ""
             If decimals < 0 Then decimals = 0
             Dim pattern As String = If(groupDigits, "#,##0", "0")
@@ -61,7 +61,7 @@ Namespace Converters
         ''' Inverts the colour channels (alpha kept). Applying it twice gives the colour back,
         ''' which is how a painted selection is erased.
         ''' </summary>
-        Public Function dff(ByVal value As Color) As Color
+        Public Function InvertColor(ByVal value As Color) As Color
             Return Color.FromArgb(value.A, 255 - value.R, 255 - value.G, 255 - value.B)
         End Function
 
@@ -120,7 +120,7 @@ Namespace Converters
         ''' <summary>
         ''' Text of a fixed-width record file (one byte per character, so TCVN3), to Unicode.
         ''' </summary>
-        Public Function dfc(ByVal text As String) As String
+        Public Function ConvertRecordText(ByVal text As String) As String
             Return ConvertText(text, 0)
         End Function
 

@@ -32,13 +32,13 @@ Namespace Documents
                 End If
                 data = Nothing
                 If extension = Resources2.StringTable.GetString(31044) Then
-                    data = FileReaders.ByteSource.bzm(fileName)
+                    data = FileReaders.ByteSource.ReadTextFile(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31056) Then
-                    data = FileReaders.ResourceLoader.byl(fileName)
+                    data = FileReaders.ResourceLoader.ReadCsvFile(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31066) OrElse extension = Resources2.StringTable.GetString(31076) Then
                     data = Transfer.ByteHelpers.SerializeToBytes(fileName, key)
                 ElseIf extension = Resources2.StringTable.GetString(31088) Then
-                    data = FileReaders.ResourceReader.caj(fileName)
+                    data = FileReaders.ResourceReader.ReadXmlFile(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31098) Then
                     data = Records.RecordFileReader.ReadRecordBytes(fileName)
                 ElseIf extension = Resources2.StringTable.GetString(31108) Then

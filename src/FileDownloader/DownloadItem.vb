@@ -166,7 +166,7 @@ Partial Friend Class DownloadItem
         End If
         ' The file is deleted only after this processing step returns True; otherwise the row goes
         ' back to its download button.
-        If Not FileManager.def(_targetFolder & StringTable.GetString(42278) & GetFileName(), _targetFolder) Then
+        If Not FileManager.ExtractArchive(_targetFolder & StringTable.GetString(42278) & GetFileName(), _targetFolder) Then
             Cancel()
             Exit Sub
         End If

@@ -7,7 +7,7 @@ Friend Module FileManager
     ''' <summary>
     ''' Unpacks the archive filePath into folder; True once every file in it is unpacked.
     ''' </summary>
-    Friend Function def(ByVal filePath As String, ByVal folder As String) As Boolean
+    Friend Function ExtractArchive(ByVal filePath As String, ByVal folder As String) As Boolean
         Using form As New RarExtractor.ExtractionForm
             form.ArchivePath = filePath
             form.DestinationPath = folder

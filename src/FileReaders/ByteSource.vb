@@ -5,7 +5,7 @@ Namespace FileReaders
         ''' the other readers do: 16 fields a row, each ended by Separator, rows joined by
         ''' RecordSeparator, UTF-8, encoded. Nothing when no line has text or on an error.
         ''' </summary>
-        Friend Function bzm(filePath As String) As Byte()
+        Friend Function ReadTextFile(filePath As String) As Byte()
             Try
                 Dim rows As New List(Of String)
                 For Each line As String In System.IO.File.ReadAllLines(filePath, System.Text.Encoding.UTF8)
@@ -21,7 +21,7 @@ Namespace FileReaders
                 If rows.Count = 0 Then Return Nothing
                 Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
             Catch ex As Exception
-                Logging.ErrorLogger.LogError(ex, "FileReaders.ByteSource.bzm", filePath)
+                Logging.ErrorLogger.LogError(ex, "FileReaders.ByteSource.ReadTextFile", filePath)
                 Return Nothing
             End Try
         End Function

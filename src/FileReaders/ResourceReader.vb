@@ -6,7 +6,7 @@ Namespace FileReaders
         ''' each ended by Separator, rows joined by RecordSeparator, UTF-8, encoded. Nothing when
         ''' the file holds no table or row, or on an error.
         ''' </summary>
-        Friend Function caj(filePath As String) As Byte()
+        Friend Function ReadXmlFile(filePath As String) As Byte()
             Try
                 Dim data As New DataSet()
                 data.ReadXml(filePath)
@@ -23,7 +23,7 @@ Namespace FileReaders
                 If rows.Count = 0 Then Return Nothing
                 Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
             Catch ex As Exception
-                Logging.ErrorLogger.LogError(ex, "FileReaders.ResourceReader.caj", filePath)
+                Logging.ErrorLogger.LogError(ex, "FileReaders.ResourceReader.ReadXmlFile", filePath)
                 Return Nothing
             End Try
         End Function

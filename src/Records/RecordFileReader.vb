@@ -73,8 +73,8 @@ Namespace Records
                 For i = 0 To lines.Length - 1
                     If lines(i).Length = 286 Then
                         code = Trim(lines(i).Substring(0, 10))
-                        description = Converters.ValueConverter.dfc(Trim(lines(i).Substring(10, 200)))
-                        dateText = CStr(Converters.ValueConverter.dfc(Trim(lines(i).Substring(210, 5))))
+                        description = Converters.ValueConverter.ConvertRecordText(Trim(lines(i).Substring(10, 200)))
+                        dateText = CStr(Converters.ValueConverter.ConvertRecordText(Trim(lines(i).Substring(210, 5))))
                         value1 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(220, 11)), 0))
                         value2 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(231, 15)), 0))
                         value3 = CStr(Converters.ValueConverter.ToDouble(Trim(lines(i).Substring(246, 15)), 0))

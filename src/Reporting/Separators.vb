@@ -28,7 +28,7 @@ Namespace Reporting
         ''' <summary>Fixed first part of the saved-table file key.</summary>
         Public Const cvo As String = "TableKey"
 
-        ' Decimals of the grid's number columns (passed to ValueConverter.GetColorText).
+        ' Decimals of the grid's number columns (passed to ValueConverter.NumberToString).
         Public Const cwa As Integer = 2
         Public Const cwb As Integer = 2
         Public Const cwc As Integer = 0

@@ -144,7 +144,7 @@ Namespace TextDrawing
                         ' Return blank if no output available.
                         Return ""
                     End If
-                    Return s & Resources2.StringTable.GetString(1290) & Converters.ValueConverter.GetColorText(_numval, 4, True, False)
+                    Return s & Resources2.StringTable.GetString(1290) & Converters.ValueConverter.NumberToString(_numval, 4, True, False)
                 ElseIf s = "" Then
                     Return _value & Resources2.StringTable.GetString(1300)
                 Else
@@ -155,7 +155,7 @@ Namespace TextDrawing
                     strMem(1) = Resources2.StringTable.GetString(1306)
                     strMem(2) = s
                     strMem(3) = Resources2.StringTable.GetString(1314)
-                    strMem(4) = Converters.ValueConverter.GetColorText(_numval, 4, True, False)
+                    strMem(4) = Converters.ValueConverter.NumberToString(_numval, 4, True, False)
                     Return String.Concat(strMem)
                 End If
             End Get

@@ -393,7 +393,7 @@ Namespace App.Grid
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85572)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(CurrentColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -413,7 +413,7 @@ Namespace App.Grid
                         ds1 = ValueConverter.ToText(rec.Value, "")
                         s = Split(ds1, StringTable.GetString(85594))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, h - 1)
                             If ds1 <> "" Then
@@ -422,7 +422,7 @@ Namespace App.Grid
                         Else
                             ' The old value is formatted with the third argument True and the new
                             ' one with False; the Group columns pass True for both.
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwa, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwa, True, True)
                             x += rec1.Width
                             ' The first line is limited to MaxHeight - 1 so that the
                             ' struck-through value does not run into the line of the new value.
@@ -433,7 +433,7 @@ Namespace App.Grid
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwa, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwa, False, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
@@ -455,14 +455,14 @@ Namespace App.Grid
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85614))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
@@ -471,7 +471,7 @@ Namespace App.Grid
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
@@ -492,14 +492,14 @@ Namespace App.Grid
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85636))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
@@ -508,7 +508,7 @@ Namespace App.Grid
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
@@ -529,14 +529,14 @@ Namespace App.Grid
                         ds1 = ValueConverter.ToText(rec.Value, "")
                         s = Split(ds1, StringTable.GetString(85656))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
@@ -545,7 +545,7 @@ Namespace App.Grid
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
@@ -566,14 +566,14 @@ Namespace App.Grid
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85674))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, h - 1)
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
                             End If
                         Else
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
@@ -582,7 +582,7 @@ Namespace App.Grid
                             If ds1 <> "" Then
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
@@ -605,7 +605,7 @@ CotTongHop:
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' Summary amounts are never split and are formatted with Separators.cwc.
-                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryStartColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -621,7 +621,7 @@ CotTongHop:
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85694)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummarySecondColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -637,7 +637,7 @@ CotTongHop:
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85708)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryThirdColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -653,7 +653,7 @@ CotTongHop:
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85720)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryFourthColumn) - 3, h - 1)
                         If ds1 <> "" Then
@@ -674,7 +674,7 @@ CotTongHop:
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailStartColumn) - 3, h - 1)
@@ -694,7 +694,7 @@ CotTongHop:
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailSecondColumn) - 3, h - 1)
@@ -714,7 +714,7 @@ CotTongHop:
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailThirdColumn) - 3, h - 1)

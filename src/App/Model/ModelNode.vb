@@ -28,7 +28,7 @@ Friend Class ModelNode
     Public Sub New(ByVal source As ModelNode)
         DelAllSubItems()
         If source Is Nothing Then Return
-        Me.m_Store = New Catalogue.ConfigStore(source.GetStore().bhj())
+        Me.m_Store = New Catalogue.ConfigStore(source.GetStore().Serialize())
         Me.m_Name = source.m_Name
         Me.m_Tag = source.m_Tag
         Me.m_Parent = source.m_Parent
@@ -477,7 +477,7 @@ Friend Class ModelNode
     ''' end, and a Nothing element throws.
     ''' </summary>
     Public Function BuildTreeText() As String
-        Dim text As String = Me.m_Store.bhj()
+        Dim text As String = Me.m_Store.Serialize()
         If Me.m_Children IsNot Nothing Then
             For i As Integer = 0 To Me.m_Children.Length - 1
                 text = text & StringTable.GetString(2316) & Me.m_Children(i).BuildTreeText()

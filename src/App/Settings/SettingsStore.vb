@@ -175,7 +175,7 @@ Namespace App.Settings
                         ' This head value clears the version, so the pattern matches files without
                         ' one.
                         If head.ToLower() = StringTable.GetString(8040) Then version = ""
-                        folder = AppPaths.AppEnvironment.dpl(path)
+                        folder = AppPaths.AppEnvironment.GetFolderPart(path)
 
                         files = Directory.GetFiles(folder, prefix & StringTable.GetString(8064) & version & StringTable.GetString(8078))
                         ' When the specific pattern finds no file, the search is retried with a
@@ -805,9 +805,9 @@ Namespace App.Settings
             For i As Integer = 0 To keys.Length - 1
                 section = FindEntry(keys(i)).CacheEntry(key)
                 If section IsNot Nothing Then
-                    ' Returns the first section, in FindMatchingNames order, whose bha() is
+                    ' Returns the first section, in FindMatchingNames order, whose Count() is
                     ' positive.
-                    If section.bha() > 0 Then Return section
+                    If section.Count() > 0 Then Return section
                 End If
             Next
             Return New Catalogue.ConfigStore("")

@@ -325,7 +325,7 @@ Namespace Spreadsheet.Rendering
                     For x = rect.Left + 2 To rect.Right + 1
                         If x < GetImageWidth(canvas) Then
                             pixel = canvas.GetPixel(x, y)
-                            pixel = Converters.ValueConverter.dff(pixel)
+                            pixel = Converters.ValueConverter.InvertColor(pixel)
                             canvas.SetPixel(x, y, pixel)
                         Else
                             Exit For
@@ -362,7 +362,7 @@ Namespace Spreadsheet.Rendering
                         If y > _headerHeight Then
                             If y < canvas.Height Then
                                 pixel = canvas.GetPixel(x, y)
-                                pixel = Converters.ValueConverter.dff(pixel)
+                                pixel = Converters.ValueConverter.InvertColor(pixel)
                                 canvas.SetPixel(x, y, pixel)
                             Else
                                 Exit For
@@ -379,7 +379,7 @@ Namespace Spreadsheet.Rendering
                         If y > _headerHeight Then
                             If y < canvas.Height Then
                                 pixel = GetBitmapPixel(canvas, x, y)
-                                pixel = Converters.ValueConverter.dff(pixel)
+                                pixel = Converters.ValueConverter.InvertColor(pixel)
                                 canvas.SetPixel(x, y, pixel)
                             Else
                                 Exit For
@@ -398,7 +398,7 @@ Namespace Spreadsheet.Rendering
                     For x = rect.Right - 1 To rect.Right + 1
                         If x < canvas.Width Then
                             pixel = canvas.GetPixel(x, y)
-                            pixel = Converters.ValueConverter.dff(pixel)
+                            pixel = Converters.ValueConverter.InvertColor(pixel)
                             canvas.SetPixel(x, y, pixel)
                         End If
                     Next
@@ -411,7 +411,7 @@ Namespace Spreadsheet.Rendering
                     For y = rect.Bottom - 2 To rect.Bottom + 2
                         If y < GetImageHeight(canvas) Then
                             pixel = GetBitmapPixel(canvas, x, y)
-                            pixel = Converters.ValueConverter.dff(pixel)
+                            pixel = Converters.ValueConverter.InvertColor(pixel)
                             SetBitmapPixel(canvas, x, y, pixel)
                         Else
                             Exit For
@@ -426,7 +426,7 @@ Namespace Spreadsheet.Rendering
                     For y = rect.Bottom - 2 To rect.Bottom + 2
                         If y < canvas.Height Then
                             pixel = canvas.GetPixel(x, y)
-                            pixel = Converters.ValueConverter.dff(pixel)
+                            pixel = Converters.ValueConverter.InvertColor(pixel)
                             canvas.SetPixel(x, y, pixel)
                         Else
                             Exit For
@@ -775,7 +775,7 @@ Namespace Spreadsheet.Rendering
         End Function
 
         Friend Shared Function Darken(ByVal value As Color) As Color
-            Return Converters.ValueConverter.dff(value)
+            Return Converters.ValueConverter.InvertColor(value)
         End Function
 
         Friend Shared Function GetImageHeight(ByVal picture As Object) As Integer

@@ -142,8 +142,8 @@ Partial Public Class cPageFooter
         ' The printed row is dvz offset by the caller's row, not the raw ArgRow.
         fm = fm.Replace("#Row#", CStr(bo.AppState.CurrentPrintOptions.dvz + ArgRow))
         fm = fm.Replace("#Page#", CStr(bo.AppState.CurrentPrintOptions.dvw))
-        fm = fm.Replace("#Date#", Converters.DateFormatter.djw(Now))
-        fm = fm.Replace(Resources2.StringTable.GetString(75068), Converters.DateFormatter.djy(Now))
+        fm = fm.Replace("#Date#", Converters.DateFormatter.ToDateText(Now))
+        fm = fm.Replace(Resources2.StringTable.GetString(75068), Converters.DateFormatter.ToDateTimeText(Now))
         middleLine = Reporting.Separators.cwe
         ' Two empty slots let the two Replace calls below index safely when no path is set. A
         ' null replacement removes the placeholder.

@@ -198,8 +198,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                 ' prints 12.
                 result = result.Replace("&P", CStr(bo.AppState.CurrentPrintOptions.dvz + page))
                 result = result.Replace("&GTP", CStr(bo.AppState.CurrentPrintOptions.dvw))
-                result = result.Replace("&D", Converters.DateFormatter.djw(Now))
-                result = result.Replace("&N", Converters.DateFormatter.djy(Now))
+                result = result.Replace("&D", Converters.DateFormatter.ToDateText(Now))
+                result = result.Replace("&N", Converters.DateFormatter.ToDateTimeText(Now))
                 path = Reporting.Separators.cwe
                 ' Both entries start as Nothing. When the path is empty, String.Replace with a
                 ' null replacement deletes the folder and file codes from the text.

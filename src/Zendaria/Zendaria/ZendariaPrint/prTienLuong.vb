@@ -471,7 +471,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Dim closing As New EtaPrint.cReportFooter
             Dim cell As New Grid.TableCell(-1, -1, 0, 0)
             cell.Load(1, 1, "")
-            cell.Value = Converters.DateFormatter.djw(Now)
+            cell.Value = Converters.DateFormatter.ToDateText(Now)
             cell.Alignment = StringAlignment.Far
             closing.CreateData(New String() {"Text"})
             closing.RowAdd(New Object() {"0", "0", "", cell.Describe()})
