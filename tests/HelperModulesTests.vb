@@ -70,8 +70,8 @@ Public Class HelperModulesTests
     <Fact>
     Public Sub Separators_AreDistinctUntypedCharacters()
         Dim all As String() = {Reporting.Separators.Separator, Reporting.Separators.RecordSeparator, Reporting.Separators.Field,
-                               Reporting.Separators.ItemSeparator, Reporting.Separators.eCR, Reporting.Separators.cxr,
-                               Reporting.Separators.cxt, Reporting.Separators.cxu, Reporting.Separators.cyj, Reporting.Separators.cyi}
+                               Reporting.Separators.ItemSeparator, Reporting.Separators.EntrySeparator, Reporting.Separators.TableHeaderSeparator,
+                               Reporting.Separators.TableSettingsSeparator, Reporting.Separators.TableSectionSeparator, Reporting.Separators.TablePairSeparator, Reporting.Separators.TableKeyValueSeparator}
         Assert.Equal(all.Length, all.Distinct().Count())
         For Each s As String In all
             Assert.True(s.Length > 0 AndAlso s.All(Function(ch) Char.IsControl(ch) AndAlso ch <> vbTab AndAlso ch <> vbCr AndAlso ch <> vbLf), "separator " & AscW(s(0)))

@@ -97,10 +97,10 @@ Public Class ImportTests
     Public Sub LoadTableDecodesTheFileAndStopsAtHiddenColumnTypes()
         Dim form As MainForm = StartTests.StartProgram()
         Dim line As String = String.Join(Reporting.Separators.Separator, Enumerable.Repeat("x", 37))
-        Dim section As String = "10326" & Reporting.Separators.cyi & line & Reporting.Separators.cyj & "10364" & Reporting.Separators.cyi & "Tháng 1"
-        Dim text As String = "BangLuong" & Reporting.Separators.cxr & "" & Reporting.Separators.cxt & section
+        Dim section As String = "10326" & Reporting.Separators.TableKeyValueSeparator & line & Reporting.Separators.TablePairSeparator & "10364" & Reporting.Separators.TableKeyValueSeparator & "Tháng 1"
+        Dim text As String = "BangLuong" & Reporting.Separators.TableHeaderSeparator & "" & Reporting.Separators.TableSettingsSeparator & section
         Dim file As String = TempFile("dat")
-        IO.File.WriteAllBytes(file, Security.BlobCodec.Encode(Encoding.UTF8.GetBytes(text), Reporting.Separators.cvo & "2025"))
+        IO.File.WriteAllBytes(file, Security.BlobCodec.Encode(Encoding.UTF8.GetBytes(text), Reporting.Separators.TableKeyPrefix & "2025"))
         Dim before As Long = LogLength()
         Dim table As Object = form.Invoke(Function() DataImport.TableImport.LoadTable(file, "2025"))
         Assert.Null(table)

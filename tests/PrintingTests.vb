@@ -19,7 +19,7 @@ Public Class PrintingTests
         AppCore.AppState.CurrentPrintOptions = New Printing.PageLayout
         AppCore.AppState.CurrentPaperSize = AppCore.AppState.PaperSize_Default
         Reporting.Separators.ShowMarginGrids = False
-        Reporting.Separators.cwe = ""
+        Reporting.Separators.DocumentPath = ""
     End Sub
 
     ''' <summary>
@@ -189,7 +189,7 @@ Public Class PrintingTests
         ResetOptions()
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
         options.PageSpacing = 7
-        Reporting.Separators.cwe = "/data/luong/thang12.xls"
+        Reporting.Separators.DocumentPath = "/data/luong/thang12.xls"
         Dim doc As New prTienLuong(SalaryTable(80))
         doc.txt_Month.Text = "&FP&FN|Trang &P / &GTP|"
         doc.txt_Year.Text = "So #Row# cua #Page#^^Tep " & Resources2.StringTable.GetString(75106)

@@ -138,19 +138,19 @@ Namespace Cache
 
 
         ''' <summary>
-        ''' Root "R" with answers "A" and "B" gives R, an empty field, A, B, because eCR follows the
+        ''' Root "R" with answers "A" and "B" gives R, an empty field, A, B, because EntrySeparator follows the
         ''' root and also precedes each answer. Answer order follows the Hashtable and is not fixed.
         ''' </summary>
         Public Function BuildPath() As String
             Dim arr As String()
-            Dim re As String = Me.mRootName & Reporting.Separators.eCR
+            Dim re As String = Me.mRootName & Reporting.Separators.EntrySeparator
 
             arr = Me.GetValues()
             If arr Is Nothing Then Return re
             If arr.Length = 0 Then Return re
 
             For i As Integer = 0 To arr.Length - 1
-                re &= Reporting.Separators.eCR & arr(i)
+                re &= Reporting.Separators.EntrySeparator & arr(i)
             Next
             Return re
         End Function
@@ -166,7 +166,7 @@ Namespace Cache
             Dim arr As String()
             Dim cc As SegmentRecord
             If Info = "" Then Return False
-            arr = Split(Info, Reporting.Separators.eCR)
+            arr = Split(Info, Reporting.Separators.EntrySeparator)
             Me.mRootName = arr(0)
             If arr.Length > 1 Then
                 For i As Integer = 1 To arr.Length - 1

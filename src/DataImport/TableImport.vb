@@ -58,16 +58,16 @@ Module TableImport
             If M1.Length = 0 Then Return Nothing
             ' The decryption key is the fixed key with BG appended, so the same BG must be given
             ' that was used when the file was written.
-            M1 = BlobCodec.Decode(M1, Separators.cvo & BG, Nothing)
+            M1 = BlobCodec.Decode(M1, Separators.TableKeyPrefix & BG, Nothing)
             If M1 Is Nothing Then Return Nothing
             If M1.Length = 0 Then Return Nothing
             Dim GetStr As String = Encoding.UTF8.GetString(M1)
-            Dim M2 As String() = Split(GetStr, Separators.cxr, -1, CompareMethod.Binary)
-            ' The decrypted text must contain the cxr separator. The part after it holds the
-            ' settings and the sections, and any further cxr-separated parts are ignored.
+            Dim M2 As String() = Split(GetStr, Separators.TableHeaderSeparator, -1, CompareMethod.Binary)
+            ' The decrypted text must contain TableHeaderSeparator. The part after it holds the
+            ' settings and the sections, and any further TableHeaderSeparator-separated parts are ignored.
             If M2.Length = 1 Then Return Nothing
             If M2(1) = "" Then Return Nothing
-            M2 = Split(M2(1), Separators.cxt, -1, CompareMethod.Binary)
+            M2 = Split(M2(1), Separators.TableSettingsSeparator, -1, CompareMethod.Binary)
             ' M2(0) is the settings block. Its value is read later for the second title line.
             Dim cauHinh As New ConfigStore(M2(0))
             If M2.Length = 1 Then Return Nothing
@@ -114,15 +114,15 @@ Module TableImport
             S.Rows.Add(dong)
             RowID = RowID + 1
 
-            Dim M3 As String() = CType(SplitText(M2(1), Separators.cxu, -1, CompareMethod.Binary), String())
+            Dim M3 As String() = CType(SplitText(M2(1), Separators.TableSectionSeparator, -1, CompareMethod.Binary), String())
             For i As Integer = 0 To M3.Length - 1
                 Dim noiDung As String = ""
                 Dim tieuDe As String = ""
                 If M3(i) <> "" Then
-                    Dim M4 As String() = CType(SplitText(M3(i), Separators.cyj, -1, CompareMethod.Binary), String())
+                    Dim M4 As String() = CType(SplitText(M3(i), Separators.TablePairSeparator, -1, CompareMethod.Binary), String())
                     Dim dem As Integer = 0
                     For j As Integer = 0 To M4.Length - 1
-                        Dim M5 As String() = CType(SplitText(M4(j), Separators.cyi, -1, CompareMethod.Binary), String())
+                        Dim M5 As String() = CType(SplitText(M4(j), Separators.TableKeyValueSeparator, -1, CompareMethod.Binary), String())
                         If M5.Length >= 2 Then
                             If M5(0) = StringTable.GetString(10326) Then
                                 noiDung = M5(1)

@@ -59,7 +59,7 @@ Namespace ImageViewer
 
 #Region "Phuong Thuc lay gia tri cua Field-name 'PICNAME' "
         ''' <summary>
-        ''' Returns the key of the first print field whose rectangle passes Separators.dal for the
+        ''' Returns the key of the first print field whose rectangle passes Separators.HitTest for the
         ''' point. Missing values use an empty Rectangle. Hashtable order is unspecified, so with
         ''' overlapping fields the winner is not fixed. An empty table or any error gives "".
         ''' </summary>
@@ -82,7 +82,7 @@ Namespace ImageViewer
                 For fi_Counter = 0 To fs_ArrayValue.Length - 1
                     Dim ob_Value As Object = ht_(fs_ArrayValue(fi_Counter))
                     Dim rect_ As Rectangle = If(ob_Value Is Nothing, rect_Return, CType(ob_Value, Rectangle))
-                    If Separators.dal(pt_Point, rect_) Then
+                    If Separators.HitTest(pt_Point, rect_) Then
                         Return fs_ArrayValue(fi_Counter)
                     End If
                 Next
@@ -157,7 +157,7 @@ Namespace ImageViewer
             ' exists only to hold focus so wheel events reach txt_Focus_MouseWheel.
             Me.txt_Focus.Location = New Point(Me.pic_Main.Left + 1, Me.pic_Main.Top + 1)
             If Me.DesignMode Then Exit Sub
-            Me.pic_Main.Cursor = Separators.czh
+            Me.pic_Main.Cursor = Separators.PreviewCursor
             fi_IsLoaded = True
         End Sub
 
@@ -323,7 +323,7 @@ Namespace ImageViewer
         Private Sub pic_Main_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pic_Main.MouseMove
             ' While no button is held, the guide under the pointer (in page units) is remembered, so
             ' a press on it keeps the press point and the release moves that guide.
-            If Separators.daa AndAlso e.Button = MouseButtons.None Then
+            If Separators.CanDragGuides AndAlso e.Button = MouseButtons.None Then
                 fi_PicSave = GetPicName(New Point(CInt(e.X * fi_ImageWidth / pic_Main.Width), CInt(e.Y * fi_ImageHeight / pic_Main.Height)))
             End If
         End Sub
@@ -332,7 +332,7 @@ Namespace ImageViewer
 #Region "pic_Main.MouseUp"
         Private Sub pic_Main_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pic_Main.MouseUp
             Dim fi_Value As Integer
-            If Not Separators.daa Then Exit Sub
+            If Not Separators.CanDragGuides Then Exit Sub
             If fi_PicSave = "" Then Exit Sub
 
             Try

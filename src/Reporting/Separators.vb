@@ -17,36 +17,36 @@ Namespace Reporting
         ''' <summary>Between the lines inside a section of a settings file.</summary>
         Public Const ItemSeparator As String = ChrW(4)
         ''' <summary>Between the records of an entry index.</summary>
-        Public Const eCR As String = ChrW(5)
+        Public Const EntrySeparator As String = ChrW(5)
         ' The saved-table format: header | payload, settings | sections, section, key-value pair,
         ' key | value.
-        Public Const cxr As String = ChrW(6)
-        Public Const cxt As String = ChrW(7)
-        Public Const cxu As String = ChrW(14)
-        Public Const cyj As String = ChrW(15)
-        Public Const cyi As String = ChrW(16)
+        Public Const TableHeaderSeparator As String = ChrW(6)
+        Public Const TableSettingsSeparator As String = ChrW(7)
+        Public Const TableSectionSeparator As String = ChrW(14)
+        Public Const TablePairSeparator As String = ChrW(15)
+        Public Const TableKeyValueSeparator As String = ChrW(16)
         ''' <summary>Fixed first part of the saved-table file key.</summary>
-        Public Const cvo As String = "TableKey"
+        Public Const TableKeyPrefix As String = "TableKey"
 
         ' Decimals of the grid's number columns (passed to ValueConverter.NumberToString).
-        Public Const cwa As Integer = 2
-        Public Const cwb As Integer = 2
-        Public Const cwc As Integer = 0
-        Public Const cwd As Integer = 2
+        Public Const RangeDecimals As Integer = 2
+        Public Const GroupDecimals As Integer = 2
+        Public Const SummaryDecimals As Integer = 0
+        Public Const TailDecimals As Integer = 2
 
         ' Ids of the searchable grid columns, by their letter.
-        Public Const cwf As Integer = 0
-        Public Const cwg As Integer = 1
-        Public Const cwh As Integer = 2
-        Public Const cwi As Integer = 3
-        Public Const cwj As Integer = 4
-        Public Const cws As Integer = 13
-        Public Const cwt As Integer = 14
-        Public Const cwu As Integer = 15
-        Public Const cwv As Integer = 16
+        Public Const ColumnA As Integer = 0
+        Public Const ColumnB As Integer = 1
+        Public Const ColumnC As Integer = 2
+        Public Const ColumnD As Integer = 3
+        Public Const ColumnE As Integer = 4
+        Public Const ColumnN As Integer = 13
+        Public Const ColumnO As Integer = 14
+        Public Const ColumnP As Integer = 15
+        Public Const ColumnQ As Integer = 16
 
         ''' <summary>Path of the current document, printed by the header and footer codes.</summary>
-        Public cwe As String = ""
+        Public DocumentPath As String = ""
         ''' <summary>When False the grid builds no key map and does not scroll.</summary>
         Public IsActive As Boolean = True
         ''' <summary>Whether the print preview shows the margin guides.</summary>
@@ -54,7 +54,7 @@ Namespace Reporting
         ''' <summary>Whether the printer's hard-margin offsets are added to the margins.</summary>
         Public ApplyOffset As Boolean = False
         ''' <summary>Whether the guides of the print preview can be dragged.</summary>
-        Public daa As Boolean = True
+        Public CanDragGuides As Boolean = True
 
         ''' <summary>Culture for reading workbooks.</summary>
         Public ReadOnly Property Culture As Globalization.CultureInfo
@@ -67,25 +67,25 @@ Namespace Reporting
         Public ReadOnly TitleFont As New Font("Times New Roman", 14, FontStyle.Bold)
         Public ReadOnly SubtitleFont As New Font("Times New Roman", 12, FontStyle.Bold Or FontStyle.Italic)
         ''' <summary>Label font of the grid's typed rows.</summary>
-        Public ReadOnly czs As New Font("Microsoft Sans Serif", 8.25F, FontStyle.Italic)
+        Public ReadOnly LabelFont As New Font("Microsoft Sans Serif", 8.25F, FontStyle.Italic)
         ''' <summary>Page header and footer font.</summary>
-        Public ReadOnly czt As New Font("Times New Roman", 10)
+        Public ReadOnly HeaderFooterFont As New Font("Times New Roman", 10)
         ''' <summary>Group heading font.</summary>
         Public ReadOnly HeaderFont As New Font("Times New Roman", 10, FontStyle.Bold)
 
         ' Text formats.
         ''' <summary>Grid text: left, top.</summary>
-        Public ReadOnly cyv As StringFormat = MakeFormat(StringAlignment.Near, StringAlignment.Near)
+        Public ReadOnly TopLeftFormat As StringFormat = MakeFormat(StringAlignment.Near, StringAlignment.Near)
         ''' <summary>Grid numbers: right, top.</summary>
-        Public ReadOnly cyw As StringFormat = MakeFormat(StringAlignment.Far, StringAlignment.Near)
+        Public ReadOnly TopRightFormat As StringFormat = MakeFormat(StringAlignment.Far, StringAlignment.Near)
         ''' <summary>Left, middle.</summary>
-        Public ReadOnly cyx As StringFormat = MakeFormat(StringAlignment.Near, StringAlignment.Center)
+        Public ReadOnly MiddleLeftFormat As StringFormat = MakeFormat(StringAlignment.Near, StringAlignment.Center)
         ''' <summary>Centre, middle.</summary>
-        Public ReadOnly cyy As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center)
+        Public ReadOnly MiddleCenterFormat As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center)
         ''' <summary>Right, middle.</summary>
-        Public ReadOnly cyz As StringFormat = MakeFormat(StringAlignment.Far, StringAlignment.Center)
+        Public ReadOnly MiddleRightFormat As StringFormat = MakeFormat(StringAlignment.Far, StringAlignment.Center)
         ''' <summary>Row numbers: centre, middle, one line.</summary>
-        Public ReadOnly czb As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center, StringFormatFlags.NoWrap)
+        Public ReadOnly RowNumberFormat As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center, StringFormatFlags.NoWrap)
         Public ReadOnly CENTER_ALIGNED As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center)
         ''' <summary>Group heading text: centre, middle.</summary>
         Public ReadOnly TextFormat As StringFormat = MakeFormat(StringAlignment.Center, StringAlignment.Center)
@@ -117,14 +117,14 @@ Namespace Reporting
             End Get
         End Property
         ''' <summary>Over the print preview picture.</summary>
-        Public ReadOnly Property czh As Cursor
+        Public ReadOnly Property PreviewCursor As Cursor
             Get
                 Return Cursors.Default
             End Get
         End Property
 
         ''' <summary>Whether the point lies in the rectangle (hit test of a print guide).</summary>
-        Public Function dal(ByVal pt As Point, ByVal rect As Rectangle) As Boolean
+        Public Function HitTest(ByVal pt As Point, ByVal rect As Rectangle) As Boolean
             Return rect.Contains(pt)
         End Function
 

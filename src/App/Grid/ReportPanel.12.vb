@@ -299,24 +299,24 @@ Retry:
                 columnName = ""
                 isText = False
                 Select Case column
-                    Case Reporting.Separators.cwf
+                    Case Reporting.Separators.ColumnA
                         columnName = Resources2.StringTable.GetString(91142)
-                    Case Reporting.Separators.cwg
+                    Case Reporting.Separators.ColumnB
                         columnName = Resources2.StringTable.GetString(91156)
                         isText = True
-                    Case Reporting.Separators.cwh
+                    Case Reporting.Separators.ColumnC
                         columnName = Resources2.StringTable.GetString(91166)
-                    Case Reporting.Separators.cwi
+                    Case Reporting.Separators.ColumnD
                         columnName = Resources2.StringTable.GetString(91178)
-                    Case Reporting.Separators.cwj
+                    Case Reporting.Separators.ColumnE
                         columnName = Resources2.StringTable.GetString(91192)
-                    Case Reporting.Separators.cws
+                    Case Reporting.Separators.ColumnN
                         columnName = Resources2.StringTable.GetString(91208)
-                    Case Reporting.Separators.cwt
+                    Case Reporting.Separators.ColumnO
                         columnName = Resources2.StringTable.GetString(91220)
-                    Case Reporting.Separators.cwu
+                    Case Reporting.Separators.ColumnP
                         columnName = Resources2.StringTable.GetString(91234)
-                    Case Reporting.Separators.cwv
+                    Case Reporting.Separators.ColumnQ
                         columnName = Resources2.StringTable.GetString(91246)
                 End Select
                 If columnName = "" Then Return -1

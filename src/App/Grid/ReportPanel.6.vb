@@ -55,7 +55,7 @@ Namespace App.Grid
                         ' Any other column leaves spanWidth at 0, so its top row text has no
                         ' effect on topHeight.
                         If spanWidth > 0 Then
-                            textSize = e.MeasureString(cellText, GridFont, New SizeF(spanWidth, 100), Separators.cyy)
+                            textSize = e.MeasureString(cellText, GridFont, New SizeF(spanWidth, 100), Separators.MiddleCenterFormat)
                             cellHeight = CInt(textSize.Height)
                             If cellHeight > topHeight Then topHeight = cellHeight
                         End If
@@ -66,7 +66,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
-                        cellHeight = CInt(e.MeasureString(cellText, GridFont, New SizeF(_columnWidths2(col), 100), Separators.cyy).Height)
+                        cellHeight = CInt(e.MeasureString(cellText, GridFont, New SizeF(_columnWidths2(col), 100), Separators.MiddleCenterFormat).Height)
                         If cellHeight > bottomHeight Then bottomHeight = cellHeight
                     End If
                 End With
@@ -83,7 +83,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     If cellText <> "" Then
-                        textSize = e.MeasureString(cellText, GridFont, New SizeF(_columnWidths2(cellCol), 100), Separators.cyy)
+                        textSize = e.MeasureString(cellText, GridFont, New SizeF(_columnWidths2(cellCol), 100), Separators.MiddleCenterFormat)
                         cellHeight = CInt(textSize.Height)
                         If cellHeight > tallest Then tallest = cellHeight
                     End If
@@ -106,7 +106,7 @@ Namespace App.Grid
                             ' text stays clear of the top border. The full rectangle below only
                             ' supplies the right edge line.
                             rect = New Rectangle(x, rowTop + 1, _columnWidths2(dataCol), cellHeight - 1)
-                            e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                            e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                             rect = New Rectangle(x, rowTop, _columnWidths2(dataCol), cellHeight)
                             e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                             x += rect.Width
@@ -127,7 +127,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(leadCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(leadCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -150,7 +150,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth
@@ -166,7 +166,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(CurrentColumn), cellHeight - 1)
-                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                     rect = New Rectangle(x, rowTop, _columnWidths2(CurrentColumn), cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += _columnWidths2(CurrentColumn)
@@ -180,7 +180,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, _columnWidths2(RangeStart), cellHeight - 1)
-                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                     rect = New Rectangle(x, rowTop, _columnWidths2(RangeStart), cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += _columnWidths2(RangeStart)
@@ -197,7 +197,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(groupCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(groupCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -216,7 +216,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth
@@ -233,7 +233,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(summaryCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(summaryCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -249,7 +249,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth
@@ -266,7 +266,7 @@ Namespace App.Grid
                         cell.Load(1, 1, cellText)
                         cellText = CStr(cell.Value())
                         rect = New Rectangle(x, rowTop + topHeight + 1, _columnWidths2(tailCol), cellHeight - 1)
-                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                        e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                         rect = New Rectangle(x, rowTop + topHeight, _columnWidths2(tailCol), cellHeight)
                         e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                         x += rect.Width
@@ -282,7 +282,7 @@ Namespace App.Grid
                     cell.Load(1, 1, cellText)
                     cellText = CStr(cell.Value())
                     rect = New Rectangle(x, rowTop + 1, spanWidth, cellHeight - 1)
-                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.cyy)
+                    e.DrawString(cellText, GridFont, Brushes.Black, rect, Separators.MiddleCenterFormat)
                     rect = New Rectangle(x, rowTop, spanWidth, cellHeight)
                     e.DrawLine(Pens.Black, rect.Right, rect.Top, rect.Right, rect.Bottom)
                     x += spanWidth

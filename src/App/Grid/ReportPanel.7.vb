@@ -144,7 +144,7 @@ Namespace App.Grid
                 ' edges.
                 add = CInt(c(StringTable.GetString(85226)))
                 rec1 = New Rectangle(-2, y, TotalWidth + 4, h)
-                e.DrawString(CStr(add + 1), _headerFont, Brushes.Black, rec1, Separators.czb)
+                e.DrawString(CStr(add + 1), _headerFont, Brushes.Black, rec1, Separators.RowNumberFormat)
                 _painter.AddRow(add, New Rectangle(0, y, TotalWidth, h))
                 ' From here on, rec1 always holds the last drawn cell, and each column first does
                 ' x += rec1.Width to step past it. Starting with an empty rectangle makes the
@@ -194,7 +194,7 @@ Namespace App.Grid
                         rec1 = New Rectangle(x, y + 1, _columnWidths2(_minWidth), h - 1)
                         ' A value equal to this marker is left blank rather than printed.
                         If ds1 <> StringTable.GetString(85386) Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyv)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopLeftFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(_minWidth), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -210,10 +210,10 @@ Namespace App.Grid
                         ' right-hand grid line.
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(_rightMargin) - 3, h - 1)
                         If ds1 <> "" Then
-                            ' These types show their label in blue in the Separators.czs font; any
+                            ' These types show their label in blue in Separators.LabelFont; any
                             ' other non-empty type uses the cell font in black.
                             If loai = StringTable.GetString(85392) Or loai = StringTable.GetString(85400) Or loai = StringTable.GetString(85410) Or loai = StringTable.GetString(85416) Then
-                                e.DrawString(ds1, Separators.czs, Brushes.Blue, rec1, rec.Format)
+                                e.DrawString(ds1, Separators.LabelFont, Brushes.Blue, rec1, rec.Format)
                             Else
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, rec.Format)
                             End If
@@ -241,7 +241,7 @@ Namespace App.Grid
                                 End If
                             ElseIf loai = StringTable.GetString(85444) Or loai = StringTable.GetString(85452) Or loai = StringTable.GetString(85462) Or loai = StringTable.GetString(85468) Then
                                 rec1 = New Rectangle(x + 3, y + 1, w - 3, h - 1)
-                                e.DrawString(ds1, Separators.czs, Brushes.Blue, rec1, rec.Format)
+                                e.DrawString(ds1, Separators.LabelFont, Brushes.Blue, rec1, rec.Format)
                                 rec1 = New Rectangle(x, y, w, h)
                                 e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                                 GoTo CotTongHop
@@ -268,7 +268,7 @@ Namespace App.Grid
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RowLimit) - 3, h - 1)
                         If s.Length = 1 Then
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyv)
+                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopLeftFormat)
                             End If
                         Else
                             ds1 = s(0)
@@ -276,7 +276,7 @@ Namespace App.Grid
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyv)
+                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopLeftFormat)
                             End If
                             ds1 = s(1)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RowLimit) - 3, MaxHeight - 1)
@@ -286,7 +286,7 @@ Namespace App.Grid
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyv)
+                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.TopLeftFormat)
                             End If
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(RowLimit), h)
@@ -315,11 +315,11 @@ Namespace App.Grid
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
-                        ' These columns use the Separators.cyw layout instead of the cell's own
+                        ' These columns use the Separators.TopRightFormat layout instead of the cell's own
                         ' Format.
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SecondColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(SecondColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -334,7 +334,7 @@ Namespace App.Grid
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(ThirdColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(ThirdColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -349,7 +349,7 @@ Namespace App.Grid
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(FourthColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(FourthColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -364,7 +364,7 @@ Namespace App.Grid
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(FifthColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(FifthColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -379,7 +379,7 @@ Namespace App.Grid
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SixthColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(SixthColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -387,17 +387,17 @@ Namespace App.Grid
                 End If
 
                 ' The cell value is converted to a number with 0.0 as the fallback and then
-                ' formatted with Separators.cwa.
+                ' formatted with Separators.RangeDecimals.
                 If _columnWidths2(CurrentColumn) > 0 Then
                     If CurrentColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85572)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.RangeDecimals, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(CurrentColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(CurrentColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -413,16 +413,16 @@ Namespace App.Grid
                         ds1 = ValueConverter.ToText(rec.Value, "")
                         s = Split(ds1, StringTable.GetString(85594))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwa, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.RangeDecimals, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, h - 1)
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.TopRightFormat)
                             End If
                         Else
                             ' The old value is formatted with the third argument True and the new
                             ' one with False; the Group columns pass True for both.
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwa, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.RangeDecimals, True, True)
                             x += rec1.Width
                             ' The first line is limited to MaxHeight - 1 so that the
                             ' struck-through value does not run into the line of the new value.
@@ -431,15 +431,15 @@ Namespace App.Grid
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwa, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.RangeDecimals, False, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.TopRightFormat)
                             End If
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(RangeStart), h)
@@ -447,7 +447,7 @@ Namespace App.Grid
                     End If
                 End If
 
-                ' The Group columns repeat the old and new pattern, formatted with Separators.cwb.
+                ' The Group columns repeat the old and new pattern, formatted with Separators.GroupDecimals.
                 If _columnWidths2(GroupStartColumn) > 0 Then
                     If GroupStartColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85602)), "")
@@ -455,29 +455,29 @@ Namespace App.Grid
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85614))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.GroupDecimals, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, h - 1)
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                             End If
                         Else
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.TopRightFormat)
                             End If
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(GroupStartColumn), h)
@@ -492,29 +492,29 @@ Namespace App.Grid
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85636))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.GroupDecimals, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, h - 1)
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                             End If
                         Else
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.TopRightFormat)
                             End If
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(GroupSecondColumn), h)
@@ -529,29 +529,29 @@ Namespace App.Grid
                         ds1 = ValueConverter.ToText(rec.Value, "")
                         s = Split(ds1, StringTable.GetString(85656))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.GroupDecimals, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, h - 1)
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                             End If
                         Else
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.TopRightFormat)
                             End If
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(GroupThirdColumn), h)
@@ -566,29 +566,29 @@ Namespace App.Grid
                         ds1 = CStr(rec.Value)
                         s = Split(ds1, StringTable.GetString(85674))
                         If s.Length = 1 Then
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwb, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.GroupDecimals, False, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, h - 1)
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                             End If
                         Else
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
                             rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
                             rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
                             If ds1 <> "" Then
-                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.cyw)
+                                e.DrawString(ds1, rec.Font, Brushes.Blue, rec1, Separators.TopRightFormat)
                             End If
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(GroupFourthColumn), h)
@@ -604,12 +604,12 @@ CotTongHop:
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85682)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ' Summary amounts are never split and are formatted with Separators.cwc.
-                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ' Summary amounts are never split and are formatted with Separators.SummaryDecimals.
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.SummaryDecimals, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryStartColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(SummaryStartColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -621,11 +621,11 @@ CotTongHop:
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85694)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.SummaryDecimals, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummarySecondColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(SummarySecondColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -637,11 +637,11 @@ CotTongHop:
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85708)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.SummaryDecimals, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryThirdColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(SummaryThirdColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -653,11 +653,11 @@ CotTongHop:
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85720)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
-                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwc, False, True)
+                        ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.SummaryDecimals, False, True)
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(SummaryFourthColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(SummaryFourthColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -670,16 +670,16 @@ CotTongHop:
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         ' A value of exactly 1 is left blank; any other value is formatted with
-                        ' Separators.cwd, so 1 and 1.0 show nothing while 2 is printed.
+                        ' Separators.TailDecimals, so 1 and 1.0 show nothing while 2 is printed.
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.TailDecimals, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailStartColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(TailStartColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -694,12 +694,12 @@ CotTongHop:
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.TailDecimals, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailSecondColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(TailSecondColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
@@ -714,12 +714,12 @@ CotTongHop:
                         If ValueConverter.ToDouble(ds1, 0.0) = 1 Then
                             ds1 = ""
                         Else
-                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.cwd, False, True)
+                            ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(ds1, 0.0), Separators.TailDecimals, False, True)
                         End If
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TailThirdColumn) - 3, h - 1)
                         If ds1 <> "" Then
-                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyw)
+                            e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopRightFormat)
                         End If
                         rec1 = New Rectangle(x, y, _columnWidths2(TailThirdColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)

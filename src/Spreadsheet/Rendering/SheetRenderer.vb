@@ -490,7 +490,7 @@ Namespace Spreadsheet.Rendering
                                     bounds = New Rectangle(-2, y, _marginWidth + 4, GetRowHeight(row, -1))
                                     ' Labels are one-based: row 0 shows "1". The text rectangle
                                     ' reaches 2 px past each side of the margin.
-                                    g.DrawString(CStr(row + 1), _headerFont, CType(GetTextBrush(), Brush), CType(bounds, RectangleF), Reporting.Separators.czb)
+                                    g.DrawString(CStr(row + 1), _headerFont, CType(GetTextBrush(), Brush), CType(bounds, RectangleF), Reporting.Separators.RowNumberFormat)
                                     y += GetRowHeight(row, -1)
                                     g.DrawLine(linePen, 1, y, _marginWidth - 1, y)
                                 End If
@@ -547,9 +547,9 @@ Namespace Spreadsheet.Rendering
                             ' With no custom labels, the text comes from FormatLabel. Otherwise
                             ' _columnLabels must have an entry for every column up to endColumn.
                             If _columnLabels Is Nothing Then
-                                g.DrawString(DirectCast(FormatLabel(column), String), _headerFont, Brushes.Black, CType(bounds, RectangleF), Reporting.Separators.cyy)
+                                g.DrawString(DirectCast(FormatLabel(column), String), _headerFont, Brushes.Black, CType(bounds, RectangleF), Reporting.Separators.MiddleCenterFormat)
                             Else
-                                g.DrawString(_columnLabels(column), _headerFont, CType(GetTextBrush(), Brush), ToRectangleF(bounds), Reporting.Separators.cyy)
+                                g.DrawString(_columnLabels(column), _headerFont, CType(GetTextBrush(), Brush), ToRectangleF(bounds), Reporting.Separators.MiddleCenterFormat)
                             End If
                             x += GetColumnWidth(column, -1)
                             g.DrawLine(linePen, x, 1, x, _headerHeight - 1)
@@ -613,7 +613,7 @@ Namespace Spreadsheet.Rendering
                 g.DrawRectangle(border, bounds)
             End Using
             bounds = New Rectangle(-2, top, width + 4, height)
-            g.DrawString(DirectCast(FormatNumber(row + 1), String), _headerFont, Brushes.Black, CType(bounds, RectangleF), Reporting.Separators.czb)
+            g.DrawString(DirectCast(FormatNumber(row + 1), String), _headerFont, Brushes.Black, CType(bounds, RectangleF), Reporting.Separators.RowNumberFormat)
         End Sub
 
         ''' <summary>

@@ -144,7 +144,7 @@ Partial Public Class cPageFooter
         fm = fm.Replace("#Page#", CStr(bo.AppState.CurrentPrintOptions.dvw))
         fm = fm.Replace("#Date#", Converters.DateFormatter.ToDateText(Now))
         fm = fm.Replace(Resources2.StringTable.GetString(75068), Converters.DateFormatter.ToDateTimeText(Now))
-        middleLine = Reporting.Separators.cwe
+        middleLine = Reporting.Separators.DocumentPath
         ' Two empty slots let the two Replace calls below index safely when no path is set. A
         ' null replacement removes the placeholder.
         strArr = New String(1) {}
@@ -173,17 +173,17 @@ Partial Public Class cPageFooter
         CenterSection_ = ForPrint(Me.LeftSection, ArgRow)
         is_run = (CenterSection_ <> "")
         If is_run Then
-            g.DrawString(CenterSection_, Reporting.Separators.czt, Brushes.Black, CType(rect, RectangleF), Reporting.Separators.cyx)
+            g.DrawString(CenterSection_, Reporting.Separators.HeaderFooterFont, Brushes.Black, CType(rect, RectangleF), Reporting.Separators.MiddleLeftFormat)
         End If
         CenterSection_ = ForPrint(Me.CenterSection, ArgRow)
         is_run = (CenterSection_ <> "")
         If is_run Then
-            g.DrawString(CenterSection_, Reporting.Separators.czt, Brushes.Black, CType(rect, RectangleF), Reporting.Separators.cyy)
+            g.DrawString(CenterSection_, Reporting.Separators.HeaderFooterFont, Brushes.Black, CType(rect, RectangleF), Reporting.Separators.MiddleCenterFormat)
         End If
         CenterSection_ = ForPrint(Me.RightSection, ArgRow)
         is_run = (CenterSection_ <> "")
         If is_run Then
-            g.DrawString(CenterSection_, Reporting.Separators.czt, Brushes.Black, CType(rect, RectangleF), Reporting.Separators.cyz)
+            g.DrawString(CenterSection_, Reporting.Separators.HeaderFooterFont, Brushes.Black, CType(rect, RectangleF), Reporting.Separators.MiddleRightFormat)
         End If
     End Sub
     Friend Shared Sub Refresh()

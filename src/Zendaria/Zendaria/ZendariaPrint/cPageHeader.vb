@@ -200,7 +200,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                 result = result.Replace("&GTP", CStr(bo.AppState.CurrentPrintOptions.dvw))
                 result = result.Replace("&D", Converters.DateFormatter.ToDateText(Now))
                 result = result.Replace("&N", Converters.DateFormatter.ToDateTimeText(Now))
-                path = Reporting.Separators.cwe
+                path = Reporting.Separators.DocumentPath
                 ' Both entries start as Nothing. When the path is empty, String.Replace with a
                 ' null replacement deletes the folder and file codes from the text.
                 parts = New String(1) {}
@@ -225,17 +225,17 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             caption = ReplaceCodes(Me.LeftSection, page)
             hasText = caption <> ""
             If hasText Then
-                e.DrawString(caption, Reporting.Separators.czt, Brushes.Black, bounds, Reporting.Separators.cyx)
+                e.DrawString(caption, Reporting.Separators.HeaderFooterFont, Brushes.Black, bounds, Reporting.Separators.MiddleLeftFormat)
             End If
             caption = ReplaceCodes(Me.CenterSection, page)
             hasText = caption <> ""
             If hasText Then
-                e.DrawString(caption, Reporting.Separators.czt, Brushes.Black, bounds, Reporting.Separators.cyy)
+                e.DrawString(caption, Reporting.Separators.HeaderFooterFont, Brushes.Black, bounds, Reporting.Separators.MiddleCenterFormat)
             End If
             caption = ReplaceCodes(Me.RightSection, page)
             hasText = caption <> ""
             If hasText Then
-                e.DrawString(caption, Reporting.Separators.czt, Brushes.Black, bounds, Reporting.Separators.cyz)
+                e.DrawString(caption, Reporting.Separators.HeaderFooterFont, Brushes.Black, bounds, Reporting.Separators.MiddleRightFormat)
             End If
         End Sub
     End Class
