@@ -11,8 +11,7 @@ Namespace SpreadsheetGear
 
         ''' <summary>Reads the whole file and closes it; Text is formatted in the given culture.</summary>
         Public Shared Function GetWorkbook(fileName As String, culture As Globalization.CultureInfo) As IWorkbook
-            Dim bytes As Byte() = System.IO.File.ReadAllBytes(fileName)
-            Using stream As New System.IO.MemoryStream(bytes)
+            Using stream As New System.IO.MemoryStream(System.IO.File.ReadAllBytes(fileName))
                 Return New NpoiWorkbook(NpoiModel.WorkbookFactory.Create(stream), culture)
             End Using
         End Function
@@ -144,7 +143,7 @@ Namespace SpreadsheetGear
                     If rowItem IsNot Nothing AndAlso rowItem.FirstCellNum >= 0 Then
                         If firstRow < 0 Then firstRow = r
                         lastRow = r
-                        firstCol = Math.Min(firstCol, CInt(rowItem.FirstCellNum))
+                        firstCol = Math.Min(firstCol, rowItem.FirstCellNum)
                         lastCol = Math.Max(lastCol, rowItem.LastCellNum - 1)
                     End If
                 Next
