@@ -316,7 +316,7 @@ Public Class GridTests
         Assert.Equal(StringAlignment.Far, cell.LineAlignment)
         Assert.Equal(3, cell.Row)
         Assert.Equal(1, cell.RowSpan)
-        cell.Load(1, 1, "12" & Reporting.Separators.Field & "note")
+        cell.Load(1, 1, "12" & Reporting.Separators.CellPartSeparator & "note")
         Assert.Equal("12", cell.Value)
         Assert.Equal("note", cell.Note)
         Assert.Equal(StringAlignment.Near, cell.Alignment)

@@ -69,7 +69,7 @@ Public Class HelperModulesTests
 
     <Fact>
     Public Sub Separators_AreDistinctUntypedCharacters()
-        Dim all As String() = {Reporting.Separators.Separator, Reporting.Separators.RecordSeparator, Reporting.Separators.Field,
+        Dim all As String() = {Reporting.Separators.Separator, Reporting.Separators.RecordSeparator, Reporting.Separators.CellPartSeparator,
                                Reporting.Separators.ItemSeparator, Reporting.Separators.EntrySeparator, Reporting.Separators.TableHeaderSeparator,
                                Reporting.Separators.TableSettingsSeparator, Reporting.Separators.TableSectionSeparator, Reporting.Separators.TablePairSeparator, Reporting.Separators.TableKeyValueSeparator}
         Assert.Equal(all.Length, all.Distinct().Count())

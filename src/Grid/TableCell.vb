@@ -99,7 +99,7 @@ Namespace Grid
 			Me._value = ""
 
 			If data <> "" Then
-				Dim parts As String() = Split(data, Reporting.Separators.Field)
+				Dim parts As String() = Split(data, Reporting.Separators.CellPartSeparator)
 
 				Select Case parts.Length
 					Case 2
@@ -723,7 +723,7 @@ Namespace Grid
 
 		Public Function Describe() As String
 			Try
-				Return Me._rawText & Reporting.Separators.Field & Me._value & Reporting.Separators.Field & Me._note & Reporting.Separators.Field & Converters.ValueConverter.FontToString(Me._font) & Reporting.Separators.Field & Converters.ValueConverter.ColorToString(Me._foreColor) & Reporting.Separators.Field & Converters.ValueConverter.ColorToString(Me._backColor) & Reporting.Separators.Field & Me.Alignment & Reporting.Separators.Field & Me.LineAlignment
+				Return Me._rawText & Reporting.Separators.CellPartSeparator & Me._value & Reporting.Separators.CellPartSeparator & Me._note & Reporting.Separators.CellPartSeparator & Converters.ValueConverter.FontToString(Me._font) & Reporting.Separators.CellPartSeparator & Converters.ValueConverter.ColorToString(Me._foreColor) & Reporting.Separators.CellPartSeparator & Converters.ValueConverter.ColorToString(Me._backColor) & Reporting.Separators.CellPartSeparator & Me.Alignment & Reporting.Separators.CellPartSeparator & Me.LineAlignment
 			Catch ex As Exception
 				Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(20260), "")
 				Return ""

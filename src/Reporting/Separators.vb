@@ -13,7 +13,7 @@ Namespace Reporting
         ''' <summary>Between the rows of an imported table.</summary>
         Public Const RecordSeparator As String = ChrW(2)
         ''' <summary>Between the parts of a described table cell (stored inside Separator lines).</summary>
-        Public Const Field As String = ChrW(3)
+        Public Const CellPartSeparator As String = ChrW(3)
         ''' <summary>Between the lines inside a section of a settings file.</summary>
         Public Const ItemSeparator As String = ChrW(4)
         ''' <summary>Between the records of an entry index.</summary>

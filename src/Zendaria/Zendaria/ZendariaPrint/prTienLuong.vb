@@ -265,7 +265,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         End Sub
 
         ''' <summary>
-        ''' Builds the heading cells as cGroupHeader takes them ("text" Field "rowSpan;colSpan"). A
+        ''' Builds the heading cells as cGroupHeader takes them ("text" CellPartSeparator "rowSpan;colSpan"). A
         ''' row-3 text with nothing under it spans both rows; a row-3 text with row-4 texts under it
         ''' spans its column and the following columns that have only a row-4 text.
         ''' </summary>
@@ -322,16 +322,16 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         End Sub
 
         Private Sub SetHeading(ByVal headingRow As Integer, ByVal k As Integer, ByVal text As String, ByVal rowSpan As Integer, ByVal colSpan As Integer, ByVal spans As Integer(,))
-            _headings(headingRow, k) = text & Reporting.Separators.Field & rowSpan & ";" & colSpan
+            _headings(headingRow, k) = text & Reporting.Separators.CellPartSeparator & rowSpan & ";" & colSpan
             spans(headingRow, k) = rowSpan
         End Sub
 
         Private Function HeadingCaption(ByVal headingRow As Integer, ByVal k As Integer) As String
-            Return Split(_headings(headingRow, k), Reporting.Separators.Field)(0)
+            Return Split(_headings(headingRow, k), Reporting.Separators.CellPartSeparator)(0)
         End Function
 
         Private Function HeadingColSpan(ByVal headingRow As Integer, ByVal k As Integer) As Integer
-            Return CInt(Split(Split(_headings(headingRow, k), Reporting.Separators.Field)(1), ";")(1))
+            Return CInt(Split(Split(_headings(headingRow, k), Reporting.Separators.CellPartSeparator)(1), ";")(1))
         End Function
 
         Private Function SpanWidth(ByVal k As Integer, ByVal colSpan As Integer) As Integer
