@@ -8,11 +8,11 @@ Friend Class MainForm
     End Sub
 
     Private Sub mnuPrintPreview_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuPrintPreview.Click
-        bo.AppState.IN_XU_LY_XEM_TRUOC()
+        AppCore.AppState.IN_XU_LY_XEM_TRUOC()
     End Sub
 
     Private Sub mnuPrint_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuPrint.Click
-        bo.AppState.INN2Paper_Use_Excel()
+        AppCore.AppState.INN2Paper_Use_Excel()
     End Sub
 
     Private Sub mnuNguonNganSach_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuNguonNganSach.Click

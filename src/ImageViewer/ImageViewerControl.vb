@@ -48,8 +48,8 @@ Namespace ImageViewer
         Public Sub SetDataSource(ByVal value As Object)
             oPicData = value
             If value IsNot Nothing Then
-                fi_ImageWidth = bo.AppState.CurrentPrintOptions.GetPageHeight()
-                fi_ImageHeight = bo.AppState.CurrentPrintOptions.GetPageWidth()
+                fi_ImageWidth = AppCore.AppState.CurrentPrintOptions.GetPageHeight()
+                fi_ImageHeight = AppCore.AppState.CurrentPrintOptions.GetPageWidth()
             Else
                 fi_ImageWidth = 0
                 fi_ImageHeight = 0
@@ -69,7 +69,7 @@ Namespace ImageViewer
             Dim rect_Return As Rectangle
             Dim ht_ As Hashtable
             Try
-                ht_ = bo.AppState.CurrentPrintOptions.PrintFields
+                ht_ = AppCore.AppState.CurrentPrintOptions.PrintFields
                 If ht_ Is Nothing Then
                     Return ""
                 End If
@@ -336,7 +336,7 @@ Namespace ImageViewer
             If fi_PicSave = "" Then Exit Sub
 
             Try
-                With bo.AppState.CurrentPrintOptions
+                With AppCore.AppState.CurrentPrintOptions
                     Select Case fi_PicSave
                         Case StringTable.GetString(65792)
                             ' New header edge is the old edge plus the vertical drag, minus the
@@ -454,7 +454,7 @@ Namespace ImageViewer
         Private Sub pn_Main_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pn_Main.MouseDown
             ' fi_ImageWidth comes from GetPageHeight, so this matches full-size mode. A click on
             ' the grey area then returns to fit.
-            If Me.pic_Main.Width = bo.AppState.CurrentPrintOptions.GetPageHeight() Then
+            If Me.pic_Main.Width = AppCore.AppState.CurrentPrintOptions.GetPageHeight() Then
                 UpdateLayout(True, 0, 0)
             End If
         End Sub

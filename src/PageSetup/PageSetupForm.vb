@@ -20,14 +20,14 @@ Friend Class PageSetupForm
         Try
             ' The bitmap takes the value of GetPageHeight as its width, and its height keeps the
             ' preview box's 408:56 ratio. For example, 1000 gives CInt(1000 * 56 / 408) = 137.
-            Dim w As Integer = bo.AppState.CurrentPrintOptions.GetPageHeight()
+            Dim w As Integer = AppCore.AppState.CurrentPrintOptions.GetPageHeight()
             Dim h As Integer = CInt(w * pic_Header.Height / pic_Header.Width)
             Dim b As New Bitmap(w, h)
             Dim ph As New Zendaria.Zendaria.ZendariaPrint.cPageHeader
             ph.Sections = _headerText
             ' The header is drawn in a 20 pixel band starting 17 pixels below the top, with the
             ' same left edge and width as the print rectangle.
-            ph.Rectangle = New System.Drawing.Rectangle(bo.AppState.CurrentPrintOptions.GetPrintRectangle().Left, 17, bo.AppState.CurrentPrintOptions.GetPrintRectangle().Width, 20)
+            ph.Rectangle = New System.Drawing.Rectangle(AppCore.AppState.CurrentPrintOptions.GetPrintRectangle().Left, 17, AppCore.AppState.CurrentPrintOptions.GetPrintRectangle().Width, 20)
             Dim g As Graphics = System.Drawing.Graphics.FromImage(b)
             g.Clear(System.Drawing.Color.White)
             ph.DrawSections(g, 1)
@@ -45,14 +45,14 @@ Friend Class PageSetupForm
 
     Private Function DrawFooter() As Boolean
         Try
-            Dim w As Integer = bo.AppState.CurrentPrintOptions.GetPageHeight()
+            Dim w As Integer = AppCore.AppState.CurrentPrintOptions.GetPageHeight()
             Dim h As Integer = CInt(w * pic_Footer.Height / pic_Footer.Width)
             Dim b As New Bitmap(w, h)
             Dim pf As New Zendaria.Zendaria.EtaPrint.cPageFooter
             pf.Sections = _footerText
             ' The band ends 17 pixels above the bottom. With h = 137 it starts at 137 - 17 - 20 =
             ' 100.
-            pf.Rectangle = New System.Drawing.Rectangle(bo.AppState.CurrentPrintOptions.GetPrintRectangle().Left, h - 17 - 20, bo.AppState.CurrentPrintOptions.GetPrintRectangle().Width, 20)
+            pf.Rectangle = New System.Drawing.Rectangle(AppCore.AppState.CurrentPrintOptions.GetPrintRectangle().Left, h - 17 - 20, AppCore.AppState.CurrentPrintOptions.GetPrintRectangle().Width, 20)
             Dim g As Graphics = System.Drawing.Graphics.FromImage(b)
             g.Clear(System.Drawing.Color.White)
             pf.DrawFooter(g, 1)
@@ -79,7 +79,7 @@ Friend Class PageSetupForm
 
     Private Sub frmPrint_Load(ByVal Sender As Object, ByVal MyArgs As EventArgs) Handles MyBase.Load
         Try
-            With bo.AppState.CurrentPrintOptions
+            With AppCore.AppState.CurrentPrintOptions
                 ' Commas are shown as dots. The OK handler turns them back into the culture's
                 ' decimal mark before parsing.
                 txt_MarginLeft.Text = .LeftMarginFactor.ToString.Replace(",", ".")
@@ -119,8 +119,8 @@ Friend Class PageSetupForm
             End With
             ' RowIndex holds the last open tab, which is stored by
             ' TabControl1_SelectedPageChanged.
-            If TabControl1.SelectedIndex <> bo.AppState.CurrentPrintOptions.RowIndex Then
-                TabControl1.SelectedIndex = bo.AppState.CurrentPrintOptions.RowIndex
+            If TabControl1.SelectedIndex <> AppCore.AppState.CurrentPrintOptions.RowIndex Then
+                TabControl1.SelectedIndex = AppCore.AppState.CurrentPrintOptions.RowIndex
             End If
         Catch ex As Exception
         End Try
@@ -140,32 +140,32 @@ Friend Class PageSetupForm
             ' The result goes through CStr and then CSng, both using the current culture, so it is
             ' stored as a Single.
             s = CStr(az.ValueConverter.ToDouble(s, 0))
-            bo.AppState.CurrentPrintOptions.LeftMarginFactor = CSng(s)
+            AppCore.AppState.CurrentPrintOptions.LeftMarginFactor = CSng(s)
             s = txt_MarginRight.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
-            bo.AppState.CurrentPrintOptions.RightMarginFactor = CSng(s)
+            AppCore.AppState.CurrentPrintOptions.RightMarginFactor = CSng(s)
             s = txt_MarginTop.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
-            bo.AppState.CurrentPrintOptions.TopMarginFactor = CSng(s)
+            AppCore.AppState.CurrentPrintOptions.TopMarginFactor = CSng(s)
             s = txt_MarginBottom.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
-            bo.AppState.CurrentPrintOptions.BottomMarginFactor = CSng(s)
+            AppCore.AppState.CurrentPrintOptions.BottomMarginFactor = CSng(s)
             s = txt_MarginHeader.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
-            bo.AppState.CurrentPrintOptions.HeaderFactor = CSng(s)
+            AppCore.AppState.CurrentPrintOptions.HeaderFactor = CSng(s)
             s = txt_MarginFooter.Text
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
-            bo.AppState.CurrentPrintOptions.SpacingFactor = CSng(s)
+            AppCore.AppState.CurrentPrintOptions.SpacingFactor = CSng(s)
             ' This is reached only after all six fields have been stored.
             DialogResult = System.Windows.Forms.DialogResult.OK
         Catch ex As Exception
@@ -234,7 +234,7 @@ Friend Class PageSetupForm
                     End If
                     ' This is saved right away, so the new entry stays in the list even if the
                     ' dialog is cancelled afterwards.
-                    bo.AppState.CurrentPrintOptions.Caption = s
+                    AppCore.AppState.CurrentPrintOptions.Caption = s
                 End If
                 cb_Header.Text = _headerText
                 DrawHeader()
@@ -268,7 +268,7 @@ Friend Class PageSetupForm
                     Next i
                 End If
                 ' This is saved right away, just like the header list in Caption.
-                bo.AppState.CurrentPrintOptions.Subtitle = s
+                AppCore.AppState.CurrentPrintOptions.Subtitle = s
             End If
             cb_Footer.Text = _footerText
             DrawFooter()
@@ -314,7 +314,7 @@ Friend Class PageSetupForm
 
     Private Sub TabControl1_SelectedPageChanged(ByVal Sender As Object, ByVal MyArgs As EventArgs) Handles TabControl1.SelectedIndexChanged
         ' The selected tab is kept in RowIndex so the dialog reopens on the same tab.
-        bo.AppState.CurrentPrintOptions.RowIndex = TabControl1.SelectedIndex
+        AppCore.AppState.CurrentPrintOptions.RowIndex = TabControl1.SelectedIndex
     End Sub
 End Class
 End Namespace

@@ -58,7 +58,7 @@ Partial Friend Class PrintPreviewForm
         Try
 
             _document.pt = _document.pn
-            bo.AppState.CurrentPrintOptions.ColumnCount = CInt(_document.ColumnCount)
+            AppCore.AppState.CurrentPrintOptions.ColumnCount = CInt(_document.ColumnCount)
 
             obj = EtaPrintPreview1
             obj._isUpdatingScroll = True
@@ -78,7 +78,7 @@ Partial Friend Class PrintPreviewForm
             lb_Status.Text = "Trang " & _document.pn + 1 & " / " & _document.pk
 
             EtaPrintPreview1.pic_Main.Image = _document.oo
-            bo.AppState.CurrentPrintOptions.BuildPrintFields()
+            AppCore.AppState.CurrentPrintOptions.BuildPrintFields()
 
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi: Cài đặt ban đầu của bản xem trước bản in", "")
@@ -95,13 +95,13 @@ Partial Friend Class PrintPreviewForm
             ' The A4 search runs once per application state. If no printer size is A4, the flag
             ' stays False and the search repeats on every load. Printer query errors are logged
             ' and do not stop the load.
-            If bo.AppState.IsPaperSizeLoaded = False Then
+            If AppCore.AppState.IsPaperSizeLoaded = False Then
                 Try
                     With New PrinterSettings
                         For Each Pg In .PaperSizes
                             If Pg.Kind = PaperKind.A4 Then
-                                bo.AppState.CurrentPaperSize = Pg
-                                bo.AppState.IsPaperSizeLoaded = True
+                                AppCore.AppState.CurrentPaperSize = Pg
+                                AppCore.AppState.IsPaperSizeLoaded = True
                                 Exit For
                             End If
                         Next
@@ -166,7 +166,7 @@ Partial Friend Class PrintPreviewForm
             objEtaPrintPreview.pic_Main.Image = _document.oo
             objEtaPrintPreview = Nothing
 
-            bo.AppState.CurrentPrintOptions.BuildPrintFields()
+            AppCore.AppState.CurrentPrintOptions.BuildPrintFields()
 
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi thay đổi các thiết lập trước khi in, zoom, ngày", "")
@@ -177,7 +177,7 @@ Partial Friend Class PrintPreviewForm
     Private Sub cmd_Landscape_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmd_Landscape.Click
         Try
 
-            bo.AppState.CurrentPrintOptions.SetPrinting(Not bo.AppState.CurrentPrintOptions.IsPrinting())
+            AppCore.AppState.CurrentPrintOptions.SetPrinting(Not AppCore.AppState.CurrentPrintOptions.IsPrinting())
             RefreshPreview()
 
         Catch ex As Exception
@@ -198,14 +198,14 @@ Partial Friend Class PrintPreviewForm
             PS = New PrintingUi.PrintDialog
 
 
-            PS.SetPrinterSettings(bo.AppState.CurrentPrintOptions.BuildPrinterSettings())
+            PS.SetPrinterSettings(AppCore.AppState.CurrentPrintOptions.BuildPrinterSettings())
 
             ' On cancel the print options are left untouched.
             blRes = PS.ShowDialog = Windows.Forms.DialogResult.OK
 
             If blRes = False Then Exit Sub
 
-            oPS = bo.AppState.CurrentPrintOptions
+            oPS = AppCore.AppState.CurrentPrintOptions
 
             ' The chosen printer settings are copied into the shared options before the document
             ' applies them.
@@ -229,7 +229,7 @@ Partial Friend Class PrintPreviewForm
 
     Private Sub chk_InNhomKieuCu_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chk_InNhomKieuCu.CheckedChanged
         Try
-            bo.AppState.PrintGroupOldStyle = chk_InNhomKieuCu.Checked
+            AppCore.AppState.PrintGroupOldStyle = chk_InNhomKieuCu.Checked
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi check", "")
         End Try
@@ -274,10 +274,10 @@ Partial Friend Class PrintPreviewForm
 
             ' The page number is stored and the image reloaded only when the value changes. A
             ' digit string beyond Integer range makes CInt throw, and the Catch logs it.
-            tmp1 = bo.AppState.CurrentPrintOptions.PageSpacing <> CDbl(str)
+            tmp1 = AppCore.AppState.CurrentPrintOptions.PageSpacing <> CDbl(str)
 
             If tmp1 = True Then
-                bo.AppState.CurrentPrintOptions.PageSpacing = CInt(str)
+                AppCore.AppState.CurrentPrintOptions.PageSpacing = CInt(str)
 
                 EtaPrintPreview1.pic_Main.Image = _document.oo
             End If
@@ -308,10 +308,10 @@ Partial Friend Class PrintPreviewForm
         Try
 
             With New PageSetup.PageSetupForm
-                ._isLoaded = bo.AppState.CurrentPrintOptions.IsPrinting()
+                ._isLoaded = AppCore.AppState.CurrentPrintOptions.IsPrinting()
                 If .ShowDialog <> Windows.Forms.DialogResult.OK Then .Dispose() : Exit Sub
-                bo.AppState.CurrentPrintOptions.HeaderText = ._headerText
-                bo.AppState.CurrentPrintOptions.FooterText = ._footerText
+                AppCore.AppState.CurrentPrintOptions.HeaderText = ._headerText
+                AppCore.AppState.CurrentPrintOptions.FooterText = ._footerText
                 ' The document's text boxes get the new header and footer too, before the preview
                 ' is rebuilt.
                 _document.txt_Month.Text = ._headerText

@@ -156,17 +156,17 @@ Partial Friend Class PageLayout
     ''' </summary>
     Public Function GetPageHeight() As Integer
         If IsPrinting() Then
-            Return bo.AppState.CurrentPaperSize.Height
+            Return AppCore.AppState.CurrentPaperSize.Height
         Else
-            Return bo.AppState.CurrentPaperSize.Width
+            Return AppCore.AppState.CurrentPaperSize.Width
         End If
     End Function
 
     Public Function GetPageWidth() As Integer
         If IsPrinting() Then
-            Return bo.AppState.CurrentPaperSize.Width
+            Return AppCore.AppState.CurrentPaperSize.Width
         Else
-            Return bo.AppState.CurrentPaperSize.Height
+            Return AppCore.AppState.CurrentPaperSize.Height
         End If
     End Function
 
@@ -176,9 +176,9 @@ Partial Friend Class PageLayout
     ''' </summary>
     Public Function GetPageSize() As Size
         If IsPrinting() Then
-            Return New Size(bo.AppState.CurrentPaperSize.Height, bo.AppState.CurrentPaperSize.Width)
+            Return New Size(AppCore.AppState.CurrentPaperSize.Height, AppCore.AppState.CurrentPaperSize.Width)
         Else
-            Return New Size(bo.AppState.CurrentPaperSize.Width, bo.AppState.CurrentPaperSize.Height)
+            Return New Size(AppCore.AppState.CurrentPaperSize.Width, AppCore.AppState.CurrentPaperSize.Height)
         End If
     End Function
 
@@ -196,10 +196,10 @@ Partial Friend Class PageLayout
             Dim pageHeight As Integer
             Dim pageWidth As Integer
             Dim position As Integer
-            With bo.AppState.CurrentPrintOptions
+            With AppCore.AppState.CurrentPrintOptions
                 area = .GetPrintArea()
                 ' An empty print area (no printer chosen yet) stands for the whole sheet, as in the edges.
-                If area.IsEmpty Then area = New RectangleF(0, 0, bo.AppState.CurrentPaperSize.Width, bo.AppState.CurrentPaperSize.Height)
+                If area.IsEmpty Then area = New RectangleF(0, 0, AppCore.AppState.CurrentPaperSize.Width, AppCore.AppState.CurrentPaperSize.Height)
                 pageHeight = .GetPageHeight()
                 pageWidth = .GetPageWidth()
                 ' This reads the shared CurrentPrintOptions, not this instance. Each guide is a
@@ -222,7 +222,7 @@ Partial Friend Class PageLayout
             ' The hashtable is replaced only after all six guides have been added. If a duplicate
             ' key makes Add throw, the error is logged and the previous PrintFields stays in
             ' place.
-            bo.AppState.CurrentPrintOptions.PrintFields = fields
+            AppCore.AppState.CurrentPrintOptions.PrintFields = fields
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(64422), "")
         End Try

@@ -48,7 +48,7 @@ Namespace PrintingUi
                     ' The printer list is filled only once, so calling this again does not add
                     ' duplicates.
                     If cb_Printers.Items.Count = 0 Then
-                        cb_Printers.Items.AddRange(bo.AppState.Get_ListPrinter_SystemInstall())
+                        cb_Printers.Items.AddRange(AppCore.AppState.Get_ListPrinter_SystemInstall())
                     End If
                     ' In a DropDownList this selects the matching item. An unknown name leaves
                     ' SelectedIndex at -1.
@@ -84,7 +84,7 @@ Namespace PrintingUi
                     pic_Collate.Image = ImageList1.Images.Item("Collate.bmp")
                 End If
                 If cb_Printers.Items.Count = 0 Then
-                    cb_Printers.Items.AddRange(bo.AppState.Get_ListPrinter_SystemInstall())
+                    cb_Printers.Items.AddRange(AppCore.AppState.Get_ListPrinter_SystemInstall())
                 End If
             Catch ex As Exception
                 Logging.ErrorLogger.LogError(ex, "Lỗi tại Collate_CheckedChanged", "")
@@ -116,8 +116,8 @@ Namespace PrintingUi
         Private Sub Do_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Printers.SelectedIndexChanged
             Try
                 _printerSettings.PrinterName = CStr(cb_Printers.Items(cb_Printers.SelectedIndex))
-                _printerSettings.DefaultPageSettings.PaperSize = bo.AppState.CurrentPaperSize
-                bo.AppState.CurrentPrintOptions.SetPrintArea(_printerSettings.DefaultPageSettings.PrintableArea)
+                _printerSettings.DefaultPageSettings.PaperSize = AppCore.AppState.CurrentPaperSize
+                AppCore.AppState.CurrentPrintOptions.SetPrintArea(_printerSettings.DefaultPageSettings.PrintableArea)
                 ' The WMI lookup runs on the next timer tick, not inside this handler.
                 Timer_GetPrinterInfo.Enabled = True
             Catch ex As Exception

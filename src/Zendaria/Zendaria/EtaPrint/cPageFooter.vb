@@ -140,8 +140,8 @@ Partial Public Class cPageFooter
         If Is_Run Then Return ""
         fm = ln
         ' The printed row is dvz offset by the caller's row, not the raw ArgRow.
-        fm = fm.Replace("#Row#", CStr(bo.AppState.CurrentPrintOptions.dvz + ArgRow))
-        fm = fm.Replace("#Page#", CStr(bo.AppState.CurrentPrintOptions.dvw))
+        fm = fm.Replace("#Row#", CStr(AppCore.AppState.CurrentPrintOptions.dvz + ArgRow))
+        fm = fm.Replace("#Page#", CStr(AppCore.AppState.CurrentPrintOptions.dvw))
         fm = fm.Replace("#Date#", bc.DateFormatter.djw(Now))
         fm = fm.Replace(Resources2.StringTable.GetString(75068), bc.DateFormatter.djy(Now))
         middleLine = Reporting.Separators.cwe
@@ -162,7 +162,7 @@ Partial Public Class cPageFooter
     Friend Sub DrawFooter(ByVal g As Graphics, ByVal ArgRow As Integer)
         Dim rect As Rectangle, CenterSection_ As String, is_run As Boolean
         rect = Me.Rectangle
-        is_run = (bo.AppState.CurrentPrintOptions.SpacingFactor = 0.0F)
+        is_run = (AppCore.AppState.CurrentPrintOptions.SpacingFactor = 0.0F)
         If is_run Then
             ' This lifts the footer about 2.85 units, only when SpacingFactor is 0. CInt rounds, so Top 100
             ' becomes 97.

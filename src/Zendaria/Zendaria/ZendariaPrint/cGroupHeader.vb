@@ -87,7 +87,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
     ''' margin left 50, widths {100, 80, 120}, Column 4, ColumnSpan 2 gives Left 150 and Width 200.
     ''' </summary>
     Private Function CalculateCellBounds(ByRef cell As TableCell, ByVal rows() As DataRow, ByVal headerRowIndexStart As Int32, ByVal cellTop As Int32) As Boolean
-      Dim bounds As Rectangle = bo.AppState.CurrentPrintOptions.GetPrintRectangle()
+      Dim bounds As Rectangle = AppCore.AppState.CurrentPrintOptions.GetPrintRectangle()
       Dim leftHeader As Int32 = bounds.Left
       cell.Width = 0
       Dim ColIndex As Int32

@@ -196,8 +196,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                 result = value
                 ' The printed number is page plus CurrentPrintOptions.dvz, so page 2 with dvz 10
                 ' prints 12.
-                result = result.Replace("&P", CStr(bo.AppState.CurrentPrintOptions.dvz + page))
-                result = result.Replace("&GTP", CStr(bo.AppState.CurrentPrintOptions.dvw))
+                result = result.Replace("&P", CStr(AppCore.AppState.CurrentPrintOptions.dvz + page))
+                result = result.Replace("&GTP", CStr(AppCore.AppState.CurrentPrintOptions.dvw))
                 result = result.Replace("&D", bc.DateFormatter.djw(Now))
                 result = result.Replace("&N", bc.DateFormatter.djy(Now))
                 path = Reporting.Separators.cwe

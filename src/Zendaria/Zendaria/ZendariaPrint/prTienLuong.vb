@@ -36,8 +36,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' </summary>
         Public Sub New(ByVal table As DataTable)
             _table = table
-            txt_Month.Text = bo.AppState.CurrentPrintOptions.HeaderText
-            txt_Year.Text = bo.AppState.CurrentPrintOptions.FooterText
+            txt_Month.Text = AppCore.AppState.CurrentPrintOptions.HeaderText
+            txt_Year.Text = AppCore.AppState.CurrentPrintOptions.FooterText
         End Sub
 
         ''' <summary>Page count.</summary>
@@ -62,7 +62,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' </summary>
         Public Function oo(Optional ByVal page As Integer = -1) As Image
             If page < 0 Then page = pn
-            Dim size As Size = bo.AppState.CurrentPrintOptions.GetPageSize()
+            Dim size As Size = AppCore.AppState.CurrentPrintOptions.GetPageSize()
             Dim bmp As New Bitmap(size.Width, size.Height)
             bmp.SetResolution(100, 100)
             Using g As Graphics = Graphics.FromImage(bmp)
@@ -78,7 +78,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' as Selection), all pages, or FromPage to ToPage (0-based).
         ''' </summary>
         Public Sub ApplySettings()
-            Dim options As Printing.PageLayout = bo.AppState.CurrentPrintOptions
+            Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Dim first As Integer = 0
             Dim last As Integer = pk - 1
             Select Case options.PrintRange
@@ -94,7 +94,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Using doc As New System.Drawing.Printing.PrintDocument
                 doc.PrinterSettings = options.BuildPrinterSettings()
                 doc.DefaultPageSettings.Landscape = options.IsPrinting()
-                doc.DefaultPageSettings.PaperSize = bo.AppState.CurrentPaperSize
+                doc.DefaultPageSettings.PaperSize = AppCore.AppState.CurrentPaperSize
                 AddHandler doc.PrintPage, Sub(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
                                               ' Hundredths of an inch, as points scaled by 0.72: Mono's printer
                                               ' places text in points whatever the page unit, so this is the
@@ -115,7 +115,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' margin guides.
         ''' </summary>
         Private Sub DrawPage(ByVal g As Graphics, ByVal page As Integer)
-            Dim options As Printing.PageLayout = bo.AppState.CurrentPrintOptions
+            Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Layout()
             If page < 0 OrElse page >= _pages.Count Then Exit Sub
             Dim r As Rectangle = options.GetPrintRectangle()
@@ -174,7 +174,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' page geometry and the table are as they were at the last call.
         ''' </summary>
         Private Sub Layout()
-            Dim options As Printing.PageLayout = bo.AppState.CurrentPrintOptions
+            Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Dim r As Rectangle = options.GetPrintRectangle()
             Dim key As String = r.ToString() & options.IsPrinting() & RowCount() & ColumnTotal()
             If key = _layoutKey Then Exit Sub
