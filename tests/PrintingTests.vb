@@ -87,7 +87,7 @@ Public Class PrintingTests
                                         f.txt_StartPageNum.Focus()
                                         f.cmd_Zoom.Focus()
                                         Application.DoEvents()
-                                        Dim offset As Integer = AppCore.AppState.CurrentPrintOptions.dvz
+                                        Dim offset As Integer = AppCore.AppState.CurrentPrintOptions.PageNumberOffset
                                         f.chk_ShowMarginGrids.Checked = True
                                         Dim img As Bitmap = CType(f.EtaPrintPreview1.pic_Main.Image, Bitmap)
                                         ' The left-margin guide runs down the page at 2 cm (79 units), the

@@ -32,7 +32,7 @@ Partial Friend Class PageLayout
     ''' The total page count that the header and footer codes print. The report sets it before it
     ''' draws a page.
     ''' </summary>
-    Friend dvw As Integer
+    Friend TotalPages As Integer
 
     Public Sub New()
         Bootstrap.AppBootstrap.RegisterInstance(Me)
@@ -124,7 +124,7 @@ Partial Friend Class PageLayout
     ''' What the header and footer codes add to a 1-based page number: with the start number
     ''' (PageSpacing) at 5, page 1 prints as 5.
     ''' </summary>
-    Friend ReadOnly Property dvz() As Integer
+    Friend ReadOnly Property PageNumberOffset() As Integer
         Get
             Return PageSpacing - 1
         End Get

@@ -139,9 +139,9 @@ Partial Public Class cPageFooter
         Is_Run = (ln = "")
         If Is_Run Then Return ""
         fm = ln
-        ' The printed row is dvz offset by the caller's row, not the raw ArgRow.
-        fm = fm.Replace("#Row#", CStr(AppCore.AppState.CurrentPrintOptions.dvz + ArgRow))
-        fm = fm.Replace("#Page#", CStr(AppCore.AppState.CurrentPrintOptions.dvw))
+        ' The printed row is the caller's row plus PageNumberOffset, not the raw ArgRow.
+        fm = fm.Replace("#Row#", CStr(AppCore.AppState.CurrentPrintOptions.PageNumberOffset + ArgRow))
+        fm = fm.Replace("#Page#", CStr(AppCore.AppState.CurrentPrintOptions.TotalPages))
         fm = fm.Replace("#Date#", bc.DateFormatter.djw(Now))
         fm = fm.Replace(Resources2.StringTable.GetString(75068), bc.DateFormatter.djy(Now))
         middleLine = Reporting.Separators.cwe

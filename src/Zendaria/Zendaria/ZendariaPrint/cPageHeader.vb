@@ -194,10 +194,10 @@ Namespace Zendaria.Zendaria.ZendariaPrint
                 result = ""
             Else
                 result = value
-                ' The printed number is page plus CurrentPrintOptions.dvz, so page 2 with dvz 10
+                ' The printed number is page plus PageNumberOffset, so page 2 with an offset of 10
                 ' prints 12.
-                result = result.Replace("&P", CStr(AppCore.AppState.CurrentPrintOptions.dvz + page))
-                result = result.Replace("&GTP", CStr(AppCore.AppState.CurrentPrintOptions.dvw))
+                result = result.Replace("&P", CStr(AppCore.AppState.CurrentPrintOptions.PageNumberOffset + page))
+                result = result.Replace("&GTP", CStr(AppCore.AppState.CurrentPrintOptions.TotalPages))
                 result = result.Replace("&D", bc.DateFormatter.djw(Now))
                 result = result.Replace("&N", bc.DateFormatter.djy(Now))
                 path = Reporting.Separators.cwe

@@ -120,7 +120,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             If page < 0 OrElse page >= _pages.Count Then Exit Sub
             Dim r As Rectangle = options.GetPrintRectangle()
             Dim pageSize As Size = options.GetPageSize()
-            options.dvw = _pages.Count
+            options.TotalPages = _pages.Count
 
             Dim header As New cPageHeader
             header.Sections = txt_Month.Text
