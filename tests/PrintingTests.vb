@@ -193,7 +193,7 @@ Public Class PrintingTests
         Dim doc As New prTienLuong(SalaryTable(80))
         doc.txt_Month.Text = "&FP&FN|Trang &P / &GTP|"
         doc.txt_Year.Text = "So #Row# cua #Page#^^Tep " & Resources2.StringTable.GetString(75106)
-        Dim pages As Integer = doc.pk
+        Dim pages As Integer = doc.PageCount
         ' The preview's print button: the dialog picks the PDF printer and all pages.
         Dim text As String = PrintAndRead(Sub() OnUi(Function()
                                                           Dim f As New PrintPreviewUi.PrintPreviewForm
@@ -231,7 +231,7 @@ Public Class PrintingTests
         options.PrinterName = "PDF"
         Dim doc As New prTienLuong(SalaryTable(80))
         doc.txt_Month.Text = "Trang &P"
-        doc.pt = 1
+        doc.PageToPrint = 1
         Dim text As String = PrintAndRead(Sub() doc.ApplySettings())
         Assert.Equal(1, text.Split(ChrW(12)).Count(Function(p) p.Trim() <> ""))
         Assert.Contains("Trang 2", text)
@@ -260,8 +260,8 @@ Public Class PrintingTests
         ResetOptions()
         For Each table As DataTable In New DataTable() {Nothing, New DataTable, SalaryTable(0)}
             Dim doc As New prTienLuong(table)
-            Assert.Equal(1, doc.pk)
-            Assert.Equal(New Size(827, 1169), doc.oo().Size)
+            Assert.Equal(1, doc.PageCount)
+            Assert.Equal(New Size(827, 1169), doc.PageImage().Size)
         Next
         Assert.Equal(4, New prTienLuong(SalaryTable(1)).ColumnCount)
         ' Without heading rows every column is printed.
@@ -270,7 +270,7 @@ Public Class PrintingTests
         plain.Columns.Add("b")
         plain.Rows.Add("x", "y")
         Assert.Equal(2, New prTienLuong(plain).ColumnCount)
-        Assert.True(New prTienLuong(SalaryTable(200)).pk > New prTienLuong(SalaryTable(20)).pk)
+        Assert.True(New prTienLuong(SalaryTable(200)).PageCount > New prTienLuong(SalaryTable(20)).PageCount)
     End Sub
 
     <Fact>

@@ -4,8 +4,8 @@ Namespace PrintPreviewUi
 Partial Friend Class PrintPreviewForm
 
     ''' <summary>
-    ''' Members such as pt, pn, pk and oo are resolved by late binding at run time. A missing member
-    ''' raises an exception, which each handler's Catch logs.
+    ''' Members such as PageToPrint, CurrentPage, PageCount and PageImage are resolved by late
+    ''' binding at run time. A missing member raises an exception, which each handler's Catch logs.
     ''' </summary>
     Private _document As Object = New Object
     Private _isInitializing As Boolean = False
@@ -39,7 +39,7 @@ Partial Friend Class PrintPreviewForm
             ' pageIndex is zero-based, so index 0 of 5 pages shows "Trang 1 / 5".
             lb_Status.Text = "Trang " & pageIndex + 1 & " / " & pageCount
 
-            EtaPrintPreview1.pic_Main.Image = _document.oo(pageIndex)
+            EtaPrintPreview1.pic_Main.Image = _document.PageImage(pageIndex)
             ' With 5 pages, index 4 disables Next and index 0 disables Previous.
             cmd_NextPage.Enabled = pageIndex < pageCount - 1
             cmd_PrevPage.Enabled = pageIndex > 0
@@ -57,27 +57,27 @@ Partial Friend Class PrintPreviewForm
 
         Try
 
-            _document.pt = _document.pn
+            _document.PageToPrint = _document.CurrentPage
             AppCore.AppState.CurrentPrintOptions.ColumnCount = CInt(_document.ColumnCount)
 
             obj = EtaPrintPreview1
             obj._isUpdatingScroll = True
             obj.VScrollBar1.Value = 0
 
-            If _document.pk <= 1 Then
+            If _document.PageCount <= 1 Then
                 obj.VScrollBar1.Maximum = 1
                 cmd_NextPage.Enabled = False
                 cmd_PrevPage.Enabled = False
             Else
-                obj.VScrollBar1.Maximum = CInt(_document.pk - 1)
+                obj.VScrollBar1.Maximum = CInt(_document.PageCount - 1)
             End If
 
             obj._isUpdatingScroll = False
             obj = Nothing
 
-            lb_Status.Text = "Trang " & _document.pn + 1 & " / " & _document.pk
+            lb_Status.Text = "Trang " & _document.CurrentPage + 1 & " / " & _document.PageCount
 
-            EtaPrintPreview1.pic_Main.Image = _document.oo
+            EtaPrintPreview1.pic_Main.Image = _document.PageImage
             AppCore.AppState.CurrentPrintOptions.BuildPrintFields()
 
         Catch ex As Exception
@@ -138,15 +138,15 @@ Partial Friend Class PrintPreviewForm
         Dim objEtaPrintPreview As ImageViewer.ImageViewerControl
         Dim totalPages As Boolean
         Try
-            _document.pt = _document.pn
+            _document.PageToPrint = _document.CurrentPage
 
-            lb_Status.Text = "Trang " & _document.pn + 1 & " / " & _document.pk
+            lb_Status.Text = "Trang " & _document.CurrentPage + 1 & " / " & _document.PageCount
 
             objEtaPrintPreview = EtaPrintPreview1
             objEtaPrintPreview._isUpdatingScroll = True
-            objEtaPrintPreview.VScrollBar1.Value = CInt(_document.pn)
+            objEtaPrintPreview.VScrollBar1.Value = CInt(_document.CurrentPage)
 
-            totalPages = _document.pk <= 1
+            totalPages = _document.PageCount <= 1
 
             ' With one page or none, the scroll bar keeps a maximum of 1 and both navigation
             ' buttons stay disabled.
@@ -155,7 +155,7 @@ Partial Friend Class PrintPreviewForm
                 cmd_NextPage.Enabled = False
                 cmd_PrevPage.Enabled = False
             Else
-                objEtaPrintPreview.VScrollBar1.Maximum = CInt(_document.pk - 1)
+                objEtaPrintPreview.VScrollBar1.Maximum = CInt(_document.PageCount - 1)
             End If
 
             objEtaPrintPreview._isUpdatingScroll = False
@@ -163,7 +163,7 @@ Partial Friend Class PrintPreviewForm
             ' The current layout flag is passed unchanged, so a refresh keeps the zoom the user
             ' picked.
             objEtaPrintPreview.UpdateLayout(EtaPrintPreview1._isLayoutCurrent, 0, 0)
-            objEtaPrintPreview.pic_Main.Image = _document.oo
+            objEtaPrintPreview.pic_Main.Image = _document.PageImage
             objEtaPrintPreview = Nothing
 
             AppCore.AppState.CurrentPrintOptions.BuildPrintFields()
@@ -279,7 +279,7 @@ Partial Friend Class PrintPreviewForm
             If tmp1 = True Then
                 AppCore.AppState.CurrentPrintOptions.PageSpacing = CInt(str)
 
-                EtaPrintPreview1.pic_Main.Image = _document.oo
+                EtaPrintPreview1.pic_Main.Image = _document.PageImage
             End If
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi nhảy trang", "")

@@ -3,8 +3,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
     ''' The salary report: the grid's table laid out on pages of CurrentPrintOptions. Rows 0 to 2 of
     ''' the table are the title, rows 3 and 4 the column headings and rows from 5 on the data; cells
     ''' are read by ordinal and through TableCell.Load, as the grid reads them. One page routine
-    ''' draws into any Graphics in hundredths of an inch: a Bitmap for the preview (oo), the printer
-    ''' for ApplySettings. The preview and its viewer bind to the members below by name.
+    ''' draws into any Graphics in hundredths of an inch: a Bitmap for the preview (PageImage), the
+    ''' printer for ApplySettings. The preview and its viewer bind to the members below by name.
     ''' </summary>
     Public Class prTienLuong
         Private Const TitleRowCount As Integer = 3
@@ -14,9 +14,9 @@ Namespace Zendaria.Zendaria.ZendariaPrint
 
         Private ReadOnly _table As DataTable
         ''' <summary>Current page, 0-based.</summary>
-        Public pn As Integer = 0
+        Public CurrentPage As Integer = 0
         ''' <summary>The page "print this page" prints, 0-based.</summary>
-        Public pt As Integer = 0
+        Public PageToPrint As Integer = 0
         ''' <summary>Page header text (starts as CurrentPrintOptions.HeaderText; page setup sets both).</summary>
         Public txt_Month As New TextBox
         ''' <summary>Page footer text (starts as CurrentPrintOptions.FooterText; page setup sets both).</summary>
@@ -41,7 +41,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         End Sub
 
         ''' <summary>Page count.</summary>
-        Public ReadOnly Property pk() As Integer
+        Public ReadOnly Property PageCount() As Integer
             Get
                 Layout()
                 Return _pages.Count
@@ -57,11 +57,11 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         End Property
 
         ''' <summary>
-        ''' The page (the current page pn when none is given) as an image of
+        ''' The page (CurrentPage when none is given) as an image of
         ''' CurrentPrintOptions.GetPageSize(), one pixel per hundredth of an inch.
         ''' </summary>
-        Public Function oo(Optional ByVal page As Integer = -1) As Image
-            If page < 0 Then page = pn
+        Public Function PageImage(Optional ByVal page As Integer = -1) As Image
+            If page < 0 Then page = CurrentPage
             Dim size As Size = AppCore.AppState.CurrentPrintOptions.GetPageSize()
             Dim bmp As New Bitmap(size.Width, size.Height)
             bmp.SetResolution(100, 100)
@@ -74,20 +74,20 @@ Namespace Zendaria.Zendaria.ZendariaPrint
 
         ''' <summary>
         ''' Prints through the printer, copies and collation of CurrentPrintOptions, on its paper and
-        ''' orientation, the pages its PrintRange names: the page pt (current page, which Mono carries
-        ''' as Selection), all pages, or FromPage to ToPage (0-based).
+        ''' orientation, the pages its PrintRange names: the page PageToPrint (current page, which Mono
+        ''' carries as Selection), all pages, or FromPage to ToPage (0-based).
         ''' </summary>
         Public Sub ApplySettings()
             Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Dim first As Integer = 0
-            Dim last As Integer = pk - 1
+            Dim last As Integer = PageCount - 1
             Select Case options.PrintRange
                 Case System.Drawing.Printing.PrintRange.CurrentPage, System.Drawing.Printing.PrintRange.Selection
-                    first = pt
-                    last = pt
+                    first = PageToPrint
+                    last = PageToPrint
                 Case System.Drawing.Printing.PrintRange.SomePages
                     first = Math.Max(options.FromPage, 0)
-                    last = Math.Min(options.ToPage, pk - 1)
+                    last = Math.Min(options.ToPage, PageCount - 1)
             End Select
             If first > last Then Exit Sub
             Dim nextPage As Integer = first
