@@ -243,7 +243,7 @@ Public Class PrintingTests
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
         ' No printer chosen: the print area is empty and adds no strip.
         Assert.Equal(New Rectangle(79, 20, 709, 1110), options.GetPrintRectangle())
-        options.SetPrinting(True)
+        options.SetLandscape(True)
         Assert.Equal(New Rectangle(79, 20, 1051, 768), options.GetPrintRectangle())
         ' A printer whose printable area leaves 16 units on each side narrows it by that strip.
         options.SetPrintArea(New RectangleF(16, 16, 795, 1137))

@@ -46,7 +46,7 @@ Friend Module AppState
             'Tạm thời nên in trực tiếp mỗi màn hình. Cần chú ý một chút.
             Dim fo_BaoCaoTuDo_View As New PrintPreviewUi.PrintPreviewForm
 
-            CurrentPrintOptions.SetPrinting(True)
+            CurrentPrintOptions.SetLandscape(True)
             fo_BaoCaoTuDo_View.SetDocument(New Zendaria.Zendaria.ZendariaPrint.prTienLuong(My.Forms.MainForm.UTienLuong1.GridTL1.GetTable()))
             ' The window is shown minimized and closed straight away, so it never stays on screen.
             fo_BaoCaoTuDo_View.WindowState = FormWindowState.Minimized
@@ -67,7 +67,7 @@ Friend Module AppState
 
             Dim fo_BaoCaoTuDo_View As New PrintPreviewUi.PrintPreviewForm
 
-            CurrentPrintOptions.SetPrinting(True)
+            CurrentPrintOptions.SetLandscape(True)
             fo_BaoCaoTuDo_View.SetDocument(New Zendaria.Zendaria.ZendariaPrint.prTienLuong(My.Forms.MainForm.UTienLuong1.GridTL1.GetTable()))
 
             If fo_BaoCaoTuDo_View.GetDocument() IsNot Nothing Then

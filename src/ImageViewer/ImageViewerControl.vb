@@ -343,7 +343,7 @@ Namespace ImageViewer
                             ' printing or preview offset, in print units. For edge 100, drag 20,
                             ' offset 10, UnitScale 2: (100+20-10)/2 = 55.
                             fi_Value = CInt(.HeaderEdge() + e.Y - pt_Mousedown.Y)
-                            If .IsPrinting() Then
+                            If .IsLandscape() Then
                                 fi_Value = CInt(fi_Value - .XOffset)
                             Else
                                 fi_Value = CInt(fi_Value - .YOffset)

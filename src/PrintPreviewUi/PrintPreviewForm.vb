@@ -177,7 +177,7 @@ Partial Friend Class PrintPreviewForm
     Private Sub cmd_Landscape_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmd_Landscape.Click
         Try
 
-            AppCore.AppState.CurrentPrintOptions.SetPrinting(Not AppCore.AppState.CurrentPrintOptions.IsPrinting())
+            AppCore.AppState.CurrentPrintOptions.SetLandscape(Not AppCore.AppState.CurrentPrintOptions.IsLandscape())
             RefreshPreview()
 
         Catch ex As Exception
@@ -308,7 +308,7 @@ Partial Friend Class PrintPreviewForm
         Try
 
             With New PageSetup.PageSetupForm
-                ._isLoaded = AppCore.AppState.CurrentPrintOptions.IsPrinting()
+                ._isLoaded = AppCore.AppState.CurrentPrintOptions.IsLandscape()
                 If .ShowDialog <> Windows.Forms.DialogResult.OK Then .Dispose() : Exit Sub
                 AppCore.AppState.CurrentPrintOptions.HeaderText = ._headerText
                 AppCore.AppState.CurrentPrintOptions.FooterText = ._footerText

@@ -7,7 +7,7 @@ Partial Friend Class PageLayout
     Friend BottomMarginFactor As Single
     Friend HeaderFactor As Single
     Friend SpacingFactor As Single
-    Private m_Printing As Boolean
+    Private m_Landscape As Boolean
     Friend HeaderText As String
     Friend FooterText As String
     Friend Caption As String
@@ -45,7 +45,7 @@ Partial Friend Class PageLayout
         BottomMarginFactor = 1.0F
         HeaderFactor = 0.0F
         SpacingFactor = 0.0F
-        m_Printing = False
+        m_Landscape = False
         HeaderText = Resources2.StringTable.GetString(64206)
         FooterText = Resources2.StringTable.GetString(64226)
         Caption = ""
@@ -68,21 +68,21 @@ Partial Friend Class PageLayout
     End Sub
 
     Friend Function LeftEdge() As Single
-        ' Which offset is added depends on IsPrinting, because the axes swap between the two
+        ' Which offset is added depends on IsLandscape, because the axes swap between the two
         ' orientations. IIf evaluates both branches, which is harmless here because they are plain
         ' fields.
-        Return CSng(LeftMarginFactor * UnitScale + IIf(Reporting.Separators.ApplyOffset, IIf(IsPrinting(), YOffset, XOffset), 0))
+        Return CSng(LeftMarginFactor * UnitScale + IIf(Reporting.Separators.ApplyOffset, IIf(IsLandscape(), YOffset, XOffset), 0))
     End Function
 
     Friend Function TopEdge() As Single
-        Return CSng(TopMarginFactor * UnitScale + IIf(Reporting.Separators.ApplyOffset, IIf(IsPrinting(), XOffset, YOffset), 0))
+        Return CSng(TopMarginFactor * UnitScale + IIf(Reporting.Separators.ApplyOffset, IIf(IsLandscape(), XOffset, YOffset), 0))
     End Function
 
     Friend Function BottomEdge() As Single
         ' The edge is an Integer, so any fraction of the margin is lost to CInt rounding before
         ' the result is returned as Single.
         Dim edge As Integer = CInt(RightMarginFactor * UnitScale)
-        If IsPrinting() Then
+        If IsLandscape() Then
             ' The strip of page beyond the print area is added only when it is positive. An empty
             ' or oversized print area adds nothing.
             If Not GetPrintArea().IsEmpty AndAlso GetPageHeight() - GetPrintArea().Bottom > 0 Then
@@ -98,7 +98,7 @@ Partial Friend Class PageLayout
 
     Friend Function RightEdge() As Single
         Dim edge As Integer = CInt(BottomMarginFactor * UnitScale)
-        If IsPrinting() Then
+        If IsLandscape() Then
             If Not GetPrintArea().IsEmpty AndAlso GetPageWidth() - GetPrintArea().Right > 0 Then
                 edge = CInt(edge + (GetPageWidth() - GetPrintArea().Right))
             End If
@@ -112,7 +112,7 @@ Partial Friend Class PageLayout
 
     Friend Function HeaderEdge() As Single
         Dim edge As Integer = CInt(HeaderFactor * UnitScale)
-        If IsPrinting() Then
+        If IsLandscape() Then
             edge = CInt(edge + XOffset)
         Else
             edge = CInt(edge + YOffset)
@@ -142,20 +142,20 @@ Partial Friend Class PageLayout
         Return LeftEdge() + BottomEdge()
     End Function
 
-    Public Function IsPrinting() As Boolean
-        Return m_Printing
+    Public Function IsLandscape() As Boolean
+        Return m_Landscape
     End Function
 
-    Public Sub SetPrinting(ByVal value As Boolean)
-        m_Printing = value
+    Public Sub SetLandscape(ByVal value As Boolean)
+        m_Landscape = value
     End Sub
 
     ''' <summary>
-    ''' Height and width come from the opposite paper dimensions depending on IsPrinting. Every edge
+    ''' Height and width come from the opposite paper dimensions depending on IsLandscape. Every edge
     ''' and guide calculation below depends on this swap.
     ''' </summary>
     Public Function GetPageHeight() As Integer
-        If IsPrinting() Then
+        If IsLandscape() Then
             Return AppCore.AppState.CurrentPaperSize.Height
         Else
             Return AppCore.AppState.CurrentPaperSize.Width
@@ -163,7 +163,7 @@ Partial Friend Class PageLayout
     End Function
 
     Public Function GetPageWidth() As Integer
-        If IsPrinting() Then
+        If IsLandscape() Then
             Return AppCore.AppState.CurrentPaperSize.Width
         Else
             Return AppCore.AppState.CurrentPaperSize.Height
@@ -175,7 +175,7 @@ Partial Friend Class PageLayout
     ''' GetPageWidth and GetPageHeight use.
     ''' </summary>
     Public Function GetPageSize() As Size
-        If IsPrinting() Then
+        If IsLandscape() Then
             Return New Size(AppCore.AppState.CurrentPaperSize.Height, AppCore.AppState.CurrentPaperSize.Width)
         Else
             Return New Size(AppCore.AppState.CurrentPaperSize.Width, AppCore.AppState.CurrentPaperSize.Height)
@@ -204,19 +204,19 @@ Partial Friend Class PageLayout
                 pageWidth = .GetPageWidth()
                 ' This reads the shared CurrentPrintOptions, not this instance. Each guide is a
                 ' band 4 units thick that starts 1 unit before its position.
-                position = CInt(.HeaderFactor * .UnitScale + IIf(.IsPrinting(), area.Left, area.Top))
+                position = CInt(.HeaderFactor * .UnitScale + IIf(.IsLandscape(), area.Left, area.Top))
                 fields.Add(Resources2.StringTable.GetString(64290), New Rectangle(0, position - 1, pageHeight, 4))
                 ' This guide sits 20 units further down than the bottom-margin guide built from
                 ' the same margin.
-                position = CInt(-.BottomMarginFactor * .UnitScale + 20 + IIf(.IsPrinting(), area.Right, area.Bottom))
+                position = CInt(-.BottomMarginFactor * .UnitScale + 20 + IIf(.IsLandscape(), area.Right, area.Bottom))
                 fields.Add(Resources2.StringTable.GetString(64306), New Rectangle(0, position - 1, pageHeight, 4))
-                position = CInt(.LeftMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Top, area.Left))
+                position = CInt(.LeftMarginFactor * .UnitScale + IIf(.IsLandscape(), area.Top, area.Left))
                 fields.Add(Resources2.StringTable.GetString(64322), New Rectangle(position - 1, 0, 4, pageWidth))
-                position = CInt(-.RightMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Bottom, area.Right))
+                position = CInt(-.RightMarginFactor * .UnitScale + IIf(.IsLandscape(), area.Bottom, area.Right))
                 fields.Add(Resources2.StringTable.GetString(64346), New Rectangle(position - 1, 0, 4, pageWidth))
-                position = CInt(.TopMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Left, area.Top))
+                position = CInt(.TopMarginFactor * .UnitScale + IIf(.IsLandscape(), area.Left, area.Top))
                 fields.Add(Resources2.StringTable.GetString(64372), New Rectangle(0, position - 1, pageHeight, 4))
-                position = CInt(-.BottomMarginFactor * .UnitScale + IIf(.IsPrinting(), area.Right, area.Bottom))
+                position = CInt(-.BottomMarginFactor * .UnitScale + IIf(.IsLandscape(), area.Right, area.Bottom))
                 fields.Add(Resources2.StringTable.GetString(64394), New Rectangle(0, position - 1, pageHeight, 4))
             End With
             ' The hashtable is replaced only after all six guides have been added. If a duplicate

@@ -93,7 +93,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
             Dim nextPage As Integer = first
             Using doc As New System.Drawing.Printing.PrintDocument
                 doc.PrinterSettings = options.BuildPrinterSettings()
-                doc.DefaultPageSettings.Landscape = options.IsPrinting()
+                doc.DefaultPageSettings.Landscape = options.IsLandscape()
                 doc.DefaultPageSettings.PaperSize = AppCore.AppState.CurrentPaperSize
                 AddHandler doc.PrintPage, Sub(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
                                               ' Hundredths of an inch, as points scaled by 0.72: Mono's printer
@@ -176,7 +176,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         Private Sub Layout()
             Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Dim r As Rectangle = options.GetPrintRectangle()
-            Dim key As String = r.ToString() & options.IsPrinting() & RowCount() & ColumnTotal()
+            Dim key As String = r.ToString() & options.IsLandscape() & RowCount() & ColumnTotal()
             If key = _layoutKey Then Exit Sub
 
             Using bmp As New Bitmap(1, 1)
