@@ -8,7 +8,7 @@ Friend Class PageSetupForm
     '=============================================================================
     '≡ Drucken ◦ Variablen
     '-----------------------------------------------------------------------------
-    Friend _isLoaded As Boolean
+    Friend _isLandscape As Boolean
     ''' <summary>
     ''' Format string of the selected header, drawn by DrawHeader into the preview.
     ''' </summary>

@@ -308,7 +308,7 @@ Partial Friend Class PrintPreviewForm
         Try
 
             With New PageSetup.PageSetupForm
-                ._isLoaded = AppCore.AppState.CurrentPrintOptions.IsLandscape()
+                ._isLandscape = AppCore.AppState.CurrentPrintOptions.IsLandscape()
                 If .ShowDialog <> Windows.Forms.DialogResult.OK Then .Dispose() : Exit Sub
                 AppCore.AppState.CurrentPrintOptions.HeaderText = ._headerText
                 AppCore.AppState.CurrentPrintOptions.FooterText = ._footerText
