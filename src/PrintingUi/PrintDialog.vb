@@ -65,7 +65,7 @@ Namespace PrintingUi
 #End Region
 
 #Region " -> Form_Events "
-        Private Sub Do_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+        Private Sub PrintDialog_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
             If e.KeyCode = Keys.Escape Then
                 ' KeyPreview is on, so Escape reaches the form even when a child control has
                 ' focus.
@@ -75,7 +75,7 @@ Namespace PrintingUi
 #End Region
 
 #Region " -> Control_Events "
-        Private Sub Do_CheckChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub Collate_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
             Try
                 Dim isChecked As Boolean = chk_Collate.Checked
                 If isChecked Then
@@ -91,7 +91,7 @@ Namespace PrintingUi
             End Try
         End Sub
 
-        Private Sub Do_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_Collate.CheckedChanged
+        Private Sub chk_Collate_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chk_Collate.CheckedChanged
             Try
                 Dim isChecked As Boolean = chk_Collate.Checked
                 If isChecked Then
@@ -105,7 +105,7 @@ Namespace PrintingUi
             End Try
         End Sub
 
-        Private Sub Do_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles nud_Copies.ValueChanged
+        Private Sub nud_Copies_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles nud_Copies.ValueChanged
             Try
                 _printerSettings.Copies = Convert.ToInt16(nud_Copies.Value)
             Catch ex As Exception
@@ -113,7 +113,7 @@ Namespace PrintingUi
             End Try
         End Sub
 
-        Private Sub Do_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Printers.SelectedIndexChanged
+        Private Sub cb_Printers_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cb_Printers.SelectedIndexChanged
             Try
                 _printerSettings.PrinterName = CStr(cb_Printers.Items(cb_Printers.SelectedIndex))
                 _printerSettings.DefaultPageSettings.PaperSize = AppCore.AppState.CurrentPaperSize
@@ -126,7 +126,7 @@ Namespace PrintingUi
         End Sub
 
 #Region " -> Timer_GetPrinterInfo_Tick "
-        Private Sub Do_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer_GetPrinterInfo.Tick
+        Private Sub Timer_GetPrinterInfo_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer_GetPrinterInfo.Tick
             Dim printers As Object
             Dim wmiPath As String
             Dim printerName As String
@@ -162,11 +162,11 @@ Namespace PrintingUi
         End Sub
 #End Region
 
-        Private Sub Do_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_Cancel.Click
+        Private Sub cmd_Cancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_Cancel.Click
             Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         End Sub
 
-        Private Sub Do_Click_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_OK.Click
+        Private Sub cmd_OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmd_OK.Click
             Try
                 With _printerSettings
                     If opt_PrintCurrentPage.Checked Then
@@ -187,7 +187,7 @@ Namespace PrintingUi
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         End Sub
 
-        Private Sub Do_Click_2(ByVal sender As Object, ByVal e As System.EventArgs) Handles opt_PrintFromTo.CheckedChanged
+        Private Sub opt_PrintFromTo_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles opt_PrintFromTo.CheckedChanged
             ' The from and to boxes can be edited only while the range option is chosen.
             pn_FromTo.Enabled = opt_PrintFromTo.Checked
             If opt_PrintFromTo.Checked Then
@@ -199,7 +199,7 @@ Namespace PrintingUi
             End If
         End Sub
 
-        Private Sub Do_CheckedChanged_2(ByVal sender As Object, ByVal e As System.EventArgs) Handles opt_PrintCurrentPage.CheckedChanged
+        Private Sub opt_PrintCurrentPage_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles opt_PrintCurrentPage.CheckedChanged
             Dim isChecked As Boolean = opt_PrintCurrentPage.Checked
             If isChecked Then
                 ' Mono's PrinterSettings takes no CurrentPage; Selection, which SetPrinterSettings reads as
@@ -208,18 +208,18 @@ Namespace PrintingUi
             End If
         End Sub
 
-        Private Sub Do_CheckedChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles opt_PrintAllPage.CheckedChanged
+        Private Sub opt_PrintAllPage_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles opt_PrintAllPage.CheckedChanged
             Dim isChecked As Boolean = opt_PrintAllPage.Checked
             If isChecked Then
                 _printerSettings.PrintRange = PrintRange.AllPages
             End If
         End Sub
 
-        Private Sub Do_ValueChanged_1(ByVal sender As Object, ByVal e As System.EventArgs) Handles nud_FromPage.ValueChanged
+        Private Sub nud_FromPage_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles nud_FromPage.ValueChanged
             _printerSettings.FromPage = Convert.ToInt32(nud_FromPage.Value - 1)
         End Sub
 
-        Private Sub Do_ValueChanged_2(ByVal sender As Object, ByVal e As System.EventArgs) Handles nud_ToPage.ValueChanged
+        Private Sub nud_ToPage_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles nud_ToPage.ValueChanged
             _printerSettings.ToPage = Convert.ToInt32(nud_ToPage.Value - 1)
         End Sub
 #End Region
