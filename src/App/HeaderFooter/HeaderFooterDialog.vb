@@ -60,14 +60,12 @@ Partial Class HeaderFooterDialog
         Return ""
     End Function
     Private Sub cmdX_CRLF_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdX_Page.Click, cmdX_Pages.Click, cmdX_Date.Click, cmdX_File.Click, cmdX_Path.Click, cmdX_Time.Click
-        Dim tB As TextBox
         Try
             Dim FldVariable As String = CStr(sender.Name)
             FldVariable = FldVariable.Substring(5)
             Dim insertAt As Integer = _TBX.SelectionStart
             _TBX.SelectedText = FieldCode(FldVariable)
-            tB = _TBX
-            tB.SelectionStart = insertAt + FieldCode(FldVariable).Length()
+            _TBX.SelectionStart = insertAt + FieldCode(FldVariable).Length()
             _TBX.SelectionLength = 0
             _TBX.Focus()
         Catch ex As Exception
