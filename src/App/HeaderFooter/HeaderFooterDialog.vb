@@ -2,19 +2,19 @@ Imports System.Windows.Forms
 Namespace App.HeaderFooter
 Partial Class HeaderFooterDialog
 
-    Dim _Return As String
+    Dim _format As String
     Public Property Format() As String
         Get
-            Return _Return
+            Return _format
         End Get
         Set(ByVal value As String)
-            _Return = value
+            _format = value
             Dim a() As String
             ' An empty value leaves all three boxes as they are. Parts past the third are dropped,
             ' and missing parts leave their box unchanged, so "A|B" sets Left to A and Center to B
             ' only.
-            If _Return <> "" Then
-                a = Split(_Return, "|")
+            If _format <> "" Then
+                a = Split(_format, "|")
                 txt_Left.Text = a(0)
                 If a.Length() >= 2 Then
                     txt_Center.Text = a(1)
@@ -28,7 +28,7 @@ Partial Class HeaderFooterDialog
     ''' <summary>
     ''' Until a box gets focus, inserts go to this TextBox, which is not on the form.
     ''' </summary>
-    Private _TBX As TextBox = New TextBox()
+    Private _targetBox As TextBox = New TextBox()
     ''' <summary>
     ''' Set when the dialog edits a page footer, whose codes differ from the header's.
     ''' </summary>
@@ -63,11 +63,11 @@ Partial Class HeaderFooterDialog
         Try
             Dim FldVariable As String = CStr(sender.Name)
             FldVariable = FldVariable.Substring(5)
-            Dim insertAt As Integer = _TBX.SelectionStart
-            _TBX.SelectedText = FieldCode(FldVariable)
-            _TBX.SelectionStart = insertAt + FieldCode(FldVariable).Length()
-            _TBX.SelectionLength = 0
-            _TBX.Focus()
+            Dim insertAt As Integer = _targetBox.SelectionStart
+            _targetBox.SelectedText = FieldCode(FldVariable)
+            _targetBox.SelectionStart = insertAt + FieldCode(FldVariable).Length()
+            _targetBox.SelectionLength = 0
+            _targetBox.Focus()
         Catch ex As Exception
         End Try
     End Sub
@@ -78,12 +78,12 @@ Partial Class HeaderFooterDialog
     Private Sub cmd_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmd_OK.Click
         ' A "|" typed inside a box moves later text into the next part when this value is loaded
         ' again.
-        _Return = (txt_Left.Text & "|" & txt_Center.Text & "|" & txt_Right.Text)
+        _format = (txt_Left.Text & "|" & txt_Center.Text & "|" & txt_Right.Text)
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
     Private Sub txt_Left_GotFocus(ByVal sender As Object, ByVal e As EventArgs) Handles txt_Left.GotFocus, txt_Center.GotFocus, txt_Right.GotFocus
         ' Keeps the last focused box, since clicking an insert button takes focus away from it.
-        _TBX = CType(sender, TextBox)
+        _targetBox = CType(sender, TextBox)
     End Sub
     Private Sub Txt_Tr_Le_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txt_Left.TextChanged
 
