@@ -209,8 +209,8 @@ Partial Friend Class PrintPreviewForm
 
             ' The chosen printer settings are copied into the shared options before the document
             ' applies them.
-            oPS.PrinterName = CType(PS.GetPrinterSettings.PrinterName, String)
-            oPS.Collate = CType(PS.GetPrinterSettings.Collate, Boolean)
+            oPS.PrinterName = PS.GetPrinterSettings.PrinterName
+            oPS.Collate = PS.GetPrinterSettings.Collate
 
             oPS.Copies = PS.GetPrinterSettings.Copies
             oPS.PrintRange = PS.GetPrinterSettings.PrintRange
