@@ -297,7 +297,7 @@ Public Class PrintingTests
                                         f.ShowDialog()
                                         Dim footer As New Zendaria.Zendaria.EtaPrint.cPageFooter
                                         footer.Sections = f._footerText
-                                        Return footer.LeftSection & footer.CenterSection & footer.RightSection & " " & AppCore.AppState.CurrentPrintOptions.Subtitle.EndsWith("A^B^C")
+                                        Return footer.LeftSection & footer.CenterSection & footer.RightSection & " " & AppCore.AppState.CurrentPrintOptions.FooterList.EndsWith("A^B^C")
                                     End Function)
         Assert.Equal("ABC True", result)
     End Sub

@@ -91,11 +91,11 @@ Friend Class PageSetupForm
                 _headerText = .HeaderText
                 Dim sa() As String
                 Dim c As Boolean
-                c = Not (.Caption = "")
+                c = Not (.HeaderList = "")
                 If c Then
-                    ' Caption holds the whole header list joined by the separator. When it is
+                    ' HeaderList holds the whole header list joined by the separator. When it is
                     ' empty, the designer's default items stay.
-                    sa = Split(.Caption, Reporting.Separators.Separator)
+                    sa = Split(.HeaderList, Reporting.Separators.Separator)
                     cb_Header.Items.Clear()
                     Dim sd As Integer
                     For sd = 0 To sa.Length - 1
@@ -106,9 +106,9 @@ Friend Class PageSetupForm
                 ' SelectedIndexChanged draws the preview.
                 cb_Header.Text = _headerText
                 _footerText = .FooterText
-                c = Not (.Subtitle = "")
+                c = Not (.FooterList = "")
                 If c Then
-                    sa = Split(.Subtitle, Reporting.Separators.Separator)
+                    sa = Split(.FooterList, Reporting.Separators.Separator)
                     cb_Footer.Items.Clear()
                     Dim sd As Integer
                     For sd = 0 To sa.Length - 1
@@ -234,7 +234,7 @@ Friend Class PageSetupForm
                     End If
                     ' This is saved right away, so the new entry stays in the list even if the
                     ' dialog is cancelled afterwards.
-                    AppCore.AppState.CurrentPrintOptions.Caption = s
+                    AppCore.AppState.CurrentPrintOptions.HeaderList = s
                 End If
                 cb_Header.Text = _headerText
                 DrawHeader()
@@ -267,8 +267,8 @@ Friend Class PageSetupForm
                         s = CStr(s + (Reporting.Separators.Separator & cb_Footer.Items(i)))
                     Next i
                 End If
-                ' This is saved right away, just like the header list in Caption.
-                AppCore.AppState.CurrentPrintOptions.Subtitle = s
+                ' This is saved right away, just like HeaderList.
+                AppCore.AppState.CurrentPrintOptions.FooterList = s
             End If
             cb_Footer.Text = _footerText
             DrawFooter()

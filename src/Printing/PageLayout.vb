@@ -10,8 +10,8 @@ Partial Friend Class PageLayout
     Private m_Landscape As Boolean
     Friend HeaderText As String
     Friend FooterText As String
-    Friend Caption As String
-    Friend Subtitle As String
+    Friend HeaderList As String
+    Friend FooterList As String
     
     Friend ColumnCount As Integer
     Friend RowIndex As Integer
@@ -48,8 +48,8 @@ Partial Friend Class PageLayout
         m_Landscape = False
         HeaderText = Resources2.StringTable.GetString(64206)
         FooterText = Resources2.StringTable.GetString(64226)
-        Caption = ""
-        Subtitle = ""
+        HeaderList = ""
+        FooterList = ""
         ColumnCount = 1
         RowIndex = 0
         PrintFields = New Hashtable
