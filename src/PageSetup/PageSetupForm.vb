@@ -117,10 +117,10 @@ Friend Class PageSetupForm
                 End If
                 cb_Footer.Text = _footerText
             End With
-            ' RowIndex holds the last open tab, which is stored by
+            ' SetupTabIndex holds the last open tab, which is stored by
             ' TabControl1_SelectedPageChanged.
-            If TabControl1.SelectedIndex <> AppCore.AppState.CurrentPrintOptions.RowIndex Then
-                TabControl1.SelectedIndex = AppCore.AppState.CurrentPrintOptions.RowIndex
+            If TabControl1.SelectedIndex <> AppCore.AppState.CurrentPrintOptions.SetupTabIndex Then
+                TabControl1.SelectedIndex = AppCore.AppState.CurrentPrintOptions.SetupTabIndex
             End If
         Catch ex As Exception
         End Try
@@ -313,8 +313,8 @@ Friend Class PageSetupForm
     End Sub
 
     Private Sub TabControl1_SelectedPageChanged(ByVal Sender As Object, ByVal MyArgs As EventArgs) Handles TabControl1.SelectedIndexChanged
-        ' The selected tab is kept in RowIndex so the dialog reopens on the same tab.
-        AppCore.AppState.CurrentPrintOptions.RowIndex = TabControl1.SelectedIndex
+        ' The selected tab is kept in SetupTabIndex so the dialog reopens on the same tab.
+        AppCore.AppState.CurrentPrintOptions.SetupTabIndex = TabControl1.SelectedIndex
     End Sub
 End Class
 End Namespace

@@ -14,7 +14,7 @@ Partial Friend Class PageLayout
     Friend FooterList As String
     
     Friend ColumnCount As Integer
-    Friend RowIndex As Integer
+    Friend SetupTabIndex As Integer
     Friend PrintFields As Hashtable
     Friend PageSpacing As Integer
     Friend ShowBorders As Boolean
@@ -51,7 +51,7 @@ Partial Friend Class PageLayout
         HeaderList = ""
         FooterList = ""
         ColumnCount = 1
-        RowIndex = 0
+        SetupTabIndex = 0
         PrintFields = New Hashtable
         PageSpacing = 1
         ShowBorders = False
