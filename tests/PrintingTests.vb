@@ -188,7 +188,7 @@ Public Class PrintingTests
     Public Sub PrintingWritesThePagesWithHeaderAndFooterCodes()
         ResetOptions()
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
-        options.PageSpacing = 7
+        options.StartPageNumber = 7
         Reporting.Separators.cwe = "/data/luong/thang12.xls"
         Dim doc As New prTienLuong(SalaryTable(80))
         doc.txt_Month.Text = "&FP&FN|Trang &P / &GTP|"

@@ -274,10 +274,10 @@ Partial Friend Class PrintPreviewForm
 
             ' The page number is stored and the image reloaded only when the value changes. A
             ' digit string beyond Integer range makes CInt throw, and the Catch logs it.
-            tmp1 = AppCore.AppState.CurrentPrintOptions.PageSpacing <> CDbl(str)
+            tmp1 = AppCore.AppState.CurrentPrintOptions.StartPageNumber <> CDbl(str)
 
             If tmp1 = True Then
-                AppCore.AppState.CurrentPrintOptions.PageSpacing = CInt(str)
+                AppCore.AppState.CurrentPrintOptions.StartPageNumber = CInt(str)
 
                 EtaPrintPreview1.pic_Main.Image = _document.PageImage
             End If

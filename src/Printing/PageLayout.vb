@@ -16,7 +16,7 @@ Partial Friend Class PageLayout
     Friend ColumnCount As Integer
     Friend SetupTabIndex As Integer
     Friend PrintFields As Hashtable
-    Friend PageSpacing As Integer
+    Friend StartPageNumber As Integer
     Friend ShowBorders As Boolean
     Friend PrinterName As String
     Private m_PrintArea As System.Drawing.RectangleF
@@ -53,7 +53,7 @@ Partial Friend Class PageLayout
         ColumnCount = 1
         SetupTabIndex = 0
         PrintFields = New Hashtable
-        PageSpacing = 1
+        StartPageNumber = 1
         ShowBorders = False
         PrinterName = ""
         m_PrintArea = New System.Drawing.RectangleF
@@ -122,11 +122,11 @@ Partial Friend Class PageLayout
 
     ''' <summary>
     ''' What the header and footer codes add to a 1-based page number: with the start number
-    ''' (PageSpacing) at 5, page 1 prints as 5.
+    ''' (StartPageNumber) at 5, page 1 prints as 5.
     ''' </summary>
     Friend ReadOnly Property PageNumberOffset() As Integer
         Get
-            Return PageSpacing - 1
+            Return StartPageNumber - 1
         End Get
     End Property
 
