@@ -117,7 +117,7 @@ Public Class PrintingTests
                                     End Function)
         Assert.Equal("OK Kopfzeile 2 True", result)
         Assert.Equal(1.5F, AppCore.AppState.CurrentPrintOptions.LeftMarginFactor)
-        Assert.Equal(0.8F, AppCore.AppState.CurrentPrintOptions.SpacingFactor)
+        Assert.Equal(0.8F, AppCore.AppState.CurrentPrintOptions.FooterFactor)
     End Sub
 
     <Fact>

@@ -87,7 +87,7 @@ Friend Class PageSetupForm
                 txt_MarginTop.Text = .TopMarginFactor.ToString.Replace(",", ".")
                 txt_MarginBottom.Text = .BottomMarginFactor.ToString.Replace(",", ".")
                 txt_MarginHeader.Text = .HeaderFactor.ToString.Replace(",", ".")
-                txt_MarginFooter.Text = .SpacingFactor.ToString.Replace(",", ".")
+                txt_MarginFooter.Text = .FooterFactor.ToString.Replace(",", ".")
                 _headerText = .HeaderText
                 Dim sa() As String
                 Dim c As Boolean
@@ -165,7 +165,7 @@ Friend Class PageSetupForm
             If s = "" Then s = "10"
             s = s.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             s = CStr(az.ValueConverter.ToDouble(s, 0))
-            AppCore.AppState.CurrentPrintOptions.SpacingFactor = CSng(s)
+            AppCore.AppState.CurrentPrintOptions.FooterFactor = CSng(s)
             ' This is reached only after all six fields have been stored.
             DialogResult = System.Windows.Forms.DialogResult.OK
         Catch ex As Exception

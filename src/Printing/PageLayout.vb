@@ -6,7 +6,7 @@ Partial Friend Class PageLayout
     Friend RightMarginFactor As Single
     Friend BottomMarginFactor As Single
     Friend HeaderFactor As Single
-    Friend SpacingFactor As Single
+    Friend FooterFactor As Single
     Private m_Landscape As Boolean
     Friend HeaderText As String
     Friend FooterText As String
@@ -44,7 +44,7 @@ Partial Friend Class PageLayout
         RightMarginFactor = 1.0F
         BottomMarginFactor = 1.0F
         HeaderFactor = 0.0F
-        SpacingFactor = 0.0F
+        FooterFactor = 0.0F
         m_Landscape = False
         HeaderText = Resources2.StringTable.GetString(64206)
         FooterText = Resources2.StringTable.GetString(64226)
@@ -130,8 +130,8 @@ Partial Friend Class PageLayout
         End Get
     End Property
 
-    Friend Function GetSpacing() As Single
-        Return SpacingFactor * UnitScale
+    Friend Function GetFooterMargin() As Single
+        Return FooterFactor * UnitScale
     End Function
 
     Friend Function GetTotalWidth() As Single

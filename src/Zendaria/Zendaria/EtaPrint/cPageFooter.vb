@@ -162,9 +162,9 @@ Partial Public Class cPageFooter
     Friend Sub DrawFooter(ByVal g As Graphics, ByVal ArgRow As Integer)
         Dim rect As Rectangle, CenterSection_ As String, is_run As Boolean
         rect = Me.Rectangle
-        is_run = (AppCore.AppState.CurrentPrintOptions.SpacingFactor = 0.0F)
+        is_run = (AppCore.AppState.CurrentPrintOptions.FooterFactor = 0.0F)
         If is_run Then
-            ' This lifts the footer about 2.85 units, only when SpacingFactor is 0. CInt rounds, so Top 100
+            ' This lifts the footer about 2.85 units, only when FooterFactor is 0. CInt rounds, so Top 100
             ' becomes 97.
             rect.Location = New Point(rect.Left, CInt(rect.Top - 2.845275669629963))
         End If

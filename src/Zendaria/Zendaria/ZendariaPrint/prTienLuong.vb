@@ -151,7 +151,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
 
             Dim footer As New EtaPrint.cPageFooter
             footer.Sections = txt_Year.Text
-            footer.Rectangle = New Rectangle(r.Left, CInt(pageSize.Height - options.GetSpacing() - 20), r.Width, 20)
+            footer.Rectangle = New Rectangle(r.Left, CInt(pageSize.Height - options.GetFooterMargin() - 20), r.Width, 20)
             footer.DrawFooter(g, page + 1)
 
             If Reporting.Separators.ShowMarginGrids Then
