@@ -225,7 +225,7 @@ Public Class PrintingTests
     End Sub
 
     <Fact>
-    Public Sub PrintingTheCurrentPagePrintsPagePtOnly()
+    Public Sub PrintingTheCurrentPagePrintsPageToPrintOnly()
         ResetOptions()
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
         options.PrinterName = "PDF"
