@@ -110,28 +110,28 @@ Public Class cReportHeader
                 If cellTable Is Nothing Then Exit Sub
                 If cellTable.Rows.Count = 0 Then Exit Sub
                 ' An empty filter keeps every row, and the sort string sets the drawing order.
-                Dim cols As DataRow() = cellTable.Select("", Resources2.StringTable.GetString(76314))
-                If cols Is Nothing Then Exit Sub
-                If cols.Length = 0 Then Exit Sub
+                Dim rows As DataRow() = cellTable.Select("", Resources2.StringTable.GetString(76314))
+                If rows Is Nothing Then Exit Sub
+                If rows.Length = 0 Then Exit Sub
                 Dim y As Integer = Top
-                For ix As Integer = 0 To cols.Length - 1
-                    Dim h As Integer = cols(ix)(Resources2.StringTable.GetString(76334))
+                For ix As Integer = 0 To rows.Length - 1
+                    Dim h As Integer = rows(ix)(Resources2.StringTable.GetString(76334))
                     ' Rows with a negative height are skipped and take no vertical space.
                     If h < 0 Then Continue For
                     Dim val As String = ""
-                    val = GetRowValue(cols(ix), 3)
+                    val = GetRowValue(rows(ix), 3)
                     ' A row with no text still moves y down by its stored height.
                     If val = "" Then GoTo ly
-                    Dim col As Grid.TableCell = New Grid.TableCell(-1, -1, 0, 0)
-                    col.Load(1, 1, val)
-                    val = GetCellValue(col)
+                    Dim cell As Grid.TableCell = New Grid.TableCell(-1, -1, 0, 0)
+                    cell.Load(1, 1, val)
+                    val = GetCellValue(cell)
                     If val = "" Then GoTo ly
                     ' The text wraps to the header width, so long text takes several lines.
-                    Dim sz As SizeF = e.MeasureString(val, col.Font(), New SizeF(Width, 100.0F))
+                    Dim sz As SizeF = e.MeasureString(val, cell.Font(), New SizeF(Width, 100.0F))
                     h = CInt(sz.Height)
                     ' The measured height never goes below rowHeight.
                     If h < rowHeight Then h = rowHeight
-                    DrawText(e, val, col.Font(), Brushes.Black, ToRectangleF(New Rectangle(.Left, y, .Width, h)), GetStringFormat(col))
+                    DrawText(e, val, cell.Font(), Brushes.Black, ToRectangleF(New Rectangle(.Left, y, .Width, h)), GetStringFormat(cell))
 ly:
                     y = y + h
                 Next
