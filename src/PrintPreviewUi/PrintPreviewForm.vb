@@ -136,7 +136,7 @@ Partial Friend Class PrintPreviewForm
 
     Friend Sub RefreshPreview()
         Dim objEtaPrintPreview As ImageViewer.ImageViewerControl
-        Dim totalPages As Boolean
+        Dim singlePage As Boolean
         Try
             _document.PageToPrint = _document.CurrentPage
 
@@ -146,11 +146,11 @@ Partial Friend Class PrintPreviewForm
             objEtaPrintPreview._isUpdatingScroll = True
             objEtaPrintPreview.VScrollBar1.Value = CInt(_document.CurrentPage)
 
-            totalPages = _document.PageCount <= 1
+            singlePage = _document.PageCount <= 1
 
             ' With one page or none, the scroll bar keeps a maximum of 1 and both navigation
             ' buttons stay disabled.
-            If totalPages Then
+            If singlePage Then
                 objEtaPrintPreview.VScrollBar1.Maximum = 1
                 cmd_NextPage.Enabled = False
                 cmd_PrevPage.Enabled = False
