@@ -259,13 +259,9 @@ Partial Friend Class PrintPreviewForm
     Private Sub txt_StartPageNum_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles txt_StartPageNum.LostFocus
         Try
             Dim str As String = Trim(txt_StartPageNum.Text)
-            Dim tmp As Boolean
-            Dim tmp1 As Boolean
 
             ' Empty or non-numeric text resets the box to "1".
-            tmp = Not IsNumeric(str)
-
-            If tmp = True Then
+            If Not IsNumeric(str) Then
                 str = "1"
                 txt_StartPageNum.Text = str
             Else
@@ -274,9 +270,7 @@ Partial Friend Class PrintPreviewForm
 
             ' The page number is stored and the image reloaded only when the value changes. A
             ' digit string beyond Integer range makes CInt throw, and the Catch logs it.
-            tmp1 = AppCore.AppState.CurrentPrintOptions.StartPageNumber <> CDbl(str)
-
-            If tmp1 = True Then
+            If AppCore.AppState.CurrentPrintOptions.StartPageNumber <> CDbl(str) Then
                 AppCore.AppState.CurrentPrintOptions.StartPageNumber = CInt(str)
 
                 EtaPrintPreview1.pic_Main.Image = _document.PageImage
