@@ -90,9 +90,7 @@ Friend Class PageSetupForm
                 txt_MarginFooter.Text = .FooterFactor.ToString.Replace(",", ".")
                 _headerText = .HeaderText
                 Dim sa() As String
-                Dim c As Boolean
-                c = Not (.HeaderList = "")
-                If c Then
+                If Not (.HeaderList = "") Then
                     ' HeaderList holds the whole header list joined by the separator. When it is
                     ' empty, the designer's default items stay.
                     sa = Split(.HeaderList, Reporting.Separators.Separator)
@@ -106,8 +104,7 @@ Friend Class PageSetupForm
                 ' SelectedIndexChanged draws the preview.
                 cb_Header.Text = _headerText
                 _footerText = .FooterText
-                c = Not (.FooterList = "")
-                If c Then
+                If Not (.FooterList = "") Then
                     sa = Split(.FooterList, Reporting.Separators.Separator)
                     cb_Footer.Items.Clear()
                     Dim sd As Integer
