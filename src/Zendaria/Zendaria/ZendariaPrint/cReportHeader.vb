@@ -16,8 +16,7 @@ Public Class cReportHeader
     ''' </summary>
     Public Property Location() As Point
         Get
-            Dim mp As New Point(Left, Top)
-            Return mp
+            Return New Point(Left, Top)
         End Get
         Set(ByVal value As Point)
 
@@ -27,8 +26,7 @@ Public Class cReportHeader
     End Property
     Public Property Size() As Size
         Get
-            Dim mp As New Size(Width, Height)
-            Return mp
+            Return New Size(Width, Height)
         End Get
         Set(ByVal value As Size)
             Width = value.Width
@@ -37,8 +35,7 @@ Public Class cReportHeader
     End Property
     Public Property Rectangle() As Rectangle
         Get
-            Dim mp As New Rectangle(Left, Top, Width, Height)
-            Return mp
+            Return New Rectangle(Left, Top, Width, Height)
         End Get
         Set(ByVal value As Rectangle)
             With value
