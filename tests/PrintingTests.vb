@@ -87,7 +87,7 @@ Public Class PrintingTests
                                         f.txt_StartPageNum.Focus()
                                         f.cmd_Zoom.Focus()
                                         Application.DoEvents()
-                                        Dim offset As Integer = AppCore.AppState.CurrentPrintOptions.dvz
+                                        Dim offset As Integer = AppCore.AppState.CurrentPrintOptions.PageNumberOffset
                                         f.chk_ShowMarginGrids.Checked = True
                                         Dim img As Bitmap = CType(f.EtaPrintPreview1.pic_Main.Image, Bitmap)
                                         ' The left-margin guide runs down the page at 2 cm (79 units), the
@@ -117,7 +117,7 @@ Public Class PrintingTests
                                     End Function)
         Assert.Equal("OK Kopfzeile 2 True", result)
         Assert.Equal(1.5F, AppCore.AppState.CurrentPrintOptions.LeftMarginFactor)
-        Assert.Equal(0.8F, AppCore.AppState.CurrentPrintOptions.SpacingFactor)
+        Assert.Equal(0.8F, AppCore.AppState.CurrentPrintOptions.FooterFactor)
     End Sub
 
     <Fact>
@@ -188,12 +188,12 @@ Public Class PrintingTests
     Public Sub PrintingWritesThePagesWithHeaderAndFooterCodes()
         ResetOptions()
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
-        options.PageSpacing = 7
+        options.StartPageNumber = 7
         Reporting.Separators.DocumentPath = "/data/luong/thang12.xls"
         Dim doc As New prTienLuong(SalaryTable(80))
         doc.txt_Month.Text = "&FP&FN|Trang &P / &GTP|"
         doc.txt_Year.Text = "So #Row# cua #Page#^^Tep " & Resources2.StringTable.GetString(75106)
-        Dim pages As Integer = doc.pk
+        Dim pages As Integer = doc.PageCount
         ' The preview's print button: the dialog picks the PDF printer and all pages.
         Dim text As String = PrintAndRead(Sub() OnUi(Function()
                                                           Dim f As New PrintPreviewUi.PrintPreviewForm
@@ -225,13 +225,13 @@ Public Class PrintingTests
     End Sub
 
     <Fact>
-    Public Sub PrintingTheCurrentPagePrintsPagePtOnly()
+    Public Sub PrintingTheCurrentPagePrintsPageToPrintOnly()
         ResetOptions()
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
         options.PrinterName = "PDF"
         Dim doc As New prTienLuong(SalaryTable(80))
         doc.txt_Month.Text = "Trang &P"
-        doc.pt = 1
+        doc.PageToPrint = 1
         Dim text As String = PrintAndRead(Sub() doc.ApplySettings())
         Assert.Equal(1, text.Split(ChrW(12)).Count(Function(p) p.Trim() <> ""))
         Assert.Contains("Trang 2", text)
@@ -243,7 +243,7 @@ Public Class PrintingTests
         Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
         ' No printer chosen: the print area is empty and adds no strip.
         Assert.Equal(New Rectangle(79, 20, 709, 1110), options.GetPrintRectangle())
-        options.SetPrinting(True)
+        options.SetLandscape(True)
         Assert.Equal(New Rectangle(79, 20, 1051, 768), options.GetPrintRectangle())
         ' A printer whose printable area leaves 16 units on each side narrows it by that strip.
         options.SetPrintArea(New RectangleF(16, 16, 795, 1137))
@@ -260,8 +260,8 @@ Public Class PrintingTests
         ResetOptions()
         For Each table As DataTable In New DataTable() {Nothing, New DataTable, SalaryTable(0)}
             Dim doc As New prTienLuong(table)
-            Assert.Equal(1, doc.pk)
-            Assert.Equal(New Size(827, 1169), doc.oo().Size)
+            Assert.Equal(1, doc.PageCount)
+            Assert.Equal(New Size(827, 1169), doc.PageImage().Size)
         Next
         Assert.Equal(4, New prTienLuong(SalaryTable(1)).ColumnCount)
         ' Without heading rows every column is printed.
@@ -270,7 +270,7 @@ Public Class PrintingTests
         plain.Columns.Add("b")
         plain.Rows.Add("x", "y")
         Assert.Equal(2, New prTienLuong(plain).ColumnCount)
-        Assert.True(New prTienLuong(SalaryTable(200)).pk > New prTienLuong(SalaryTable(20)).pk)
+        Assert.True(New prTienLuong(SalaryTable(200)).PageCount > New prTienLuong(SalaryTable(20)).PageCount)
     End Sub
 
     <Fact>
@@ -297,7 +297,7 @@ Public Class PrintingTests
                                         f.ShowDialog()
                                         Dim footer As New Zendaria.Zendaria.EtaPrint.cPageFooter
                                         footer.Sections = f._footerText
-                                        Return footer.LeftSection & footer.CenterSection & footer.RightSection & " " & AppCore.AppState.CurrentPrintOptions.Subtitle.EndsWith("A^B^C")
+                                        Return footer.LeftSection & footer.CenterSection & footer.RightSection & " " & AppCore.AppState.CurrentPrintOptions.FooterList.EndsWith("A^B^C")
                                     End Function)
         Assert.Equal("ABC True", result)
     End Sub

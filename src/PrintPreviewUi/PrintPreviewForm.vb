@@ -4,8 +4,8 @@ Namespace PrintPreviewUi
 Partial Friend Class PrintPreviewForm
 
     ''' <summary>
-    ''' Members such as pt, pn, pk and oo are resolved by late binding at run time. A missing member
-    ''' raises an exception, which each handler's Catch logs.
+    ''' Members such as PageToPrint, CurrentPage, PageCount and PageImage are resolved by late
+    ''' binding at run time. A missing member raises an exception, which each handler's Catch logs.
     ''' </summary>
     Private _document As Object = New Object
     Private _isInitializing As Boolean = False
@@ -39,7 +39,7 @@ Partial Friend Class PrintPreviewForm
             ' pageIndex is zero-based, so index 0 of 5 pages shows "Trang 1 / 5".
             lb_Status.Text = "Trang " & pageIndex + 1 & " / " & pageCount
 
-            EtaPrintPreview1.pic_Main.Image = _document.oo(pageIndex)
+            EtaPrintPreview1.pic_Main.Image = _document.PageImage(pageIndex)
             ' With 5 pages, index 4 disables Next and index 0 disables Previous.
             cmd_NextPage.Enabled = pageIndex < pageCount - 1
             cmd_PrevPage.Enabled = pageIndex > 0
@@ -57,28 +57,28 @@ Partial Friend Class PrintPreviewForm
 
         Try
 
-            _document.pt = _document.pn
-            bo.AppState.CurrentPrintOptions.ColumnCount = CInt(_document.ColumnCount)
+            _document.PageToPrint = _document.CurrentPage
+            AppCore.AppState.CurrentPrintOptions.ColumnCount = CInt(_document.ColumnCount)
 
             obj = EtaPrintPreview1
             obj._isUpdatingScroll = True
             obj.VScrollBar1.Value = 0
 
-            If _document.pk <= 1 Then
+            If _document.PageCount <= 1 Then
                 obj.VScrollBar1.Maximum = 1
                 cmd_NextPage.Enabled = False
                 cmd_PrevPage.Enabled = False
             Else
-                obj.VScrollBar1.Maximum = CInt(_document.pk - 1)
+                obj.VScrollBar1.Maximum = CInt(_document.PageCount - 1)
             End If
 
             obj._isUpdatingScroll = False
             obj = Nothing
 
-            lb_Status.Text = "Trang " & _document.pn + 1 & " / " & _document.pk
+            lb_Status.Text = "Trang " & _document.CurrentPage + 1 & " / " & _document.PageCount
 
-            EtaPrintPreview1.pic_Main.Image = _document.oo
-            bo.AppState.CurrentPrintOptions.BuildPrintFields()
+            EtaPrintPreview1.pic_Main.Image = _document.PageImage
+            AppCore.AppState.CurrentPrintOptions.BuildPrintFields()
 
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi: Cài đặt ban đầu của bản xem trước bản in", "")
@@ -95,13 +95,13 @@ Partial Friend Class PrintPreviewForm
             ' The A4 search runs once per application state. If no printer size is A4, the flag
             ' stays False and the search repeats on every load. Printer query errors are logged
             ' and do not stop the load.
-            If bo.AppState.IsPaperSizeLoaded = False Then
+            If AppCore.AppState.IsPaperSizeLoaded = False Then
                 Try
                     With New PrinterSettings
                         For Each Pg In .PaperSizes
                             If Pg.Kind = PaperKind.A4 Then
-                                bo.AppState.CurrentPaperSize = Pg
-                                bo.AppState.IsPaperSizeLoaded = True
+                                AppCore.AppState.CurrentPaperSize = Pg
+                                AppCore.AppState.IsPaperSizeLoaded = True
                                 Exit For
                             End If
                         Next
@@ -136,26 +136,26 @@ Partial Friend Class PrintPreviewForm
 
     Friend Sub RefreshPreview()
         Dim objEtaPrintPreview As ImageViewer.ImageViewerControl
-        Dim totalPages As Boolean
+        Dim singlePage As Boolean
         Try
-            _document.pt = _document.pn
+            _document.PageToPrint = _document.CurrentPage
 
-            lb_Status.Text = "Trang " & _document.pn + 1 & " / " & _document.pk
+            lb_Status.Text = "Trang " & _document.CurrentPage + 1 & " / " & _document.PageCount
 
             objEtaPrintPreview = EtaPrintPreview1
             objEtaPrintPreview._isUpdatingScroll = True
-            objEtaPrintPreview.VScrollBar1.Value = CInt(_document.pn)
+            objEtaPrintPreview.VScrollBar1.Value = CInt(_document.CurrentPage)
 
-            totalPages = _document.pk <= 1
+            singlePage = _document.PageCount <= 1
 
             ' With one page or none, the scroll bar keeps a maximum of 1 and both navigation
             ' buttons stay disabled.
-            If totalPages Then
+            If singlePage Then
                 objEtaPrintPreview.VScrollBar1.Maximum = 1
                 cmd_NextPage.Enabled = False
                 cmd_PrevPage.Enabled = False
             Else
-                objEtaPrintPreview.VScrollBar1.Maximum = CInt(_document.pk - 1)
+                objEtaPrintPreview.VScrollBar1.Maximum = CInt(_document.PageCount - 1)
             End If
 
             objEtaPrintPreview._isUpdatingScroll = False
@@ -163,10 +163,10 @@ Partial Friend Class PrintPreviewForm
             ' The current layout flag is passed unchanged, so a refresh keeps the zoom the user
             ' picked.
             objEtaPrintPreview.UpdateLayout(EtaPrintPreview1._isLayoutCurrent, 0, 0)
-            objEtaPrintPreview.pic_Main.Image = _document.oo
+            objEtaPrintPreview.pic_Main.Image = _document.PageImage
             objEtaPrintPreview = Nothing
 
-            bo.AppState.CurrentPrintOptions.BuildPrintFields()
+            AppCore.AppState.CurrentPrintOptions.BuildPrintFields()
 
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi thay đổi các thiết lập trước khi in, zoom, ngày", "")
@@ -177,7 +177,7 @@ Partial Friend Class PrintPreviewForm
     Private Sub cmd_Landscape_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmd_Landscape.Click
         Try
 
-            bo.AppState.CurrentPrintOptions.SetPrinting(Not bo.AppState.CurrentPrintOptions.IsPrinting())
+            AppCore.AppState.CurrentPrintOptions.SetLandscape(Not AppCore.AppState.CurrentPrintOptions.IsLandscape())
             RefreshPreview()
 
         Catch ex As Exception
@@ -198,19 +198,19 @@ Partial Friend Class PrintPreviewForm
             PS = New PrintingUi.PrintDialog
 
 
-            PS.SetPrinterSettings(bo.AppState.CurrentPrintOptions.BuildPrinterSettings())
+            PS.SetPrinterSettings(AppCore.AppState.CurrentPrintOptions.BuildPrinterSettings())
 
             ' On cancel the print options are left untouched.
             blRes = PS.ShowDialog = Windows.Forms.DialogResult.OK
 
             If blRes = False Then Exit Sub
 
-            oPS = bo.AppState.CurrentPrintOptions
+            oPS = AppCore.AppState.CurrentPrintOptions
 
             ' The chosen printer settings are copied into the shared options before the document
             ' applies them.
-            oPS.PrinterName = CType(PS.GetPrinterSettings.PrinterName, String)
-            oPS.Collate = CType(PS.GetPrinterSettings.Collate, Boolean)
+            oPS.PrinterName = PS.GetPrinterSettings.PrinterName
+            oPS.Collate = PS.GetPrinterSettings.Collate
 
             oPS.Copies = PS.GetPrinterSettings.Copies
             oPS.PrintRange = PS.GetPrinterSettings.PrintRange
@@ -229,7 +229,7 @@ Partial Friend Class PrintPreviewForm
 
     Private Sub chk_InNhomKieuCu_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chk_InNhomKieuCu.CheckedChanged
         Try
-            bo.AppState.PrintGroupOldStyle = chk_InNhomKieuCu.Checked
+            AppCore.AppState.PrintGroupOldStyle = chk_InNhomKieuCu.Checked
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi check", "")
         End Try
@@ -259,13 +259,9 @@ Partial Friend Class PrintPreviewForm
     Private Sub txt_StartPageNum_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles txt_StartPageNum.LostFocus
         Try
             Dim str As String = Trim(txt_StartPageNum.Text)
-            Dim tmp As Boolean
-            Dim tmp1 As Boolean
 
             ' Empty or non-numeric text resets the box to "1".
-            tmp = Not IsNumeric(str)
-
-            If tmp = True Then
+            If Not IsNumeric(str) Then
                 str = "1"
                 txt_StartPageNum.Text = str
             Else
@@ -274,12 +270,10 @@ Partial Friend Class PrintPreviewForm
 
             ' The page number is stored and the image reloaded only when the value changes. A
             ' digit string beyond Integer range makes CInt throw, and the Catch logs it.
-            tmp1 = bo.AppState.CurrentPrintOptions.PageSpacing <> CDbl(str)
+            If AppCore.AppState.CurrentPrintOptions.StartPageNumber <> CDbl(str) Then
+                AppCore.AppState.CurrentPrintOptions.StartPageNumber = CInt(str)
 
-            If tmp1 = True Then
-                bo.AppState.CurrentPrintOptions.PageSpacing = CInt(str)
-
-                EtaPrintPreview1.pic_Main.Image = _document.oo
+                EtaPrintPreview1.pic_Main.Image = _document.PageImage
             End If
         Catch ex As Exception
             Logging.ErrorLogger.LogError(ex, "Lỗi nhảy trang", "")
@@ -308,10 +302,10 @@ Partial Friend Class PrintPreviewForm
         Try
 
             With New PageSetup.PageSetupForm
-                ._isLoaded = bo.AppState.CurrentPrintOptions.IsPrinting()
+                ._isLandscape = AppCore.AppState.CurrentPrintOptions.IsLandscape()
                 If .ShowDialog <> Windows.Forms.DialogResult.OK Then .Dispose() : Exit Sub
-                bo.AppState.CurrentPrintOptions.HeaderText = ._headerText
-                bo.AppState.CurrentPrintOptions.FooterText = ._footerText
+                AppCore.AppState.CurrentPrintOptions.HeaderText = ._headerText
+                AppCore.AppState.CurrentPrintOptions.FooterText = ._footerText
                 ' The document's text boxes get the new header and footer too, before the preview
                 ' is rebuilt.
                 _document.txt_Month.Text = ._headerText

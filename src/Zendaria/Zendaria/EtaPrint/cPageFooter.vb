@@ -139,9 +139,9 @@ Partial Public Class cPageFooter
         Is_Run = (ln = "")
         If Is_Run Then Return ""
         fm = ln
-        ' The printed row is dvz offset by the caller's row, not the raw ArgRow.
-        fm = fm.Replace("#Row#", CStr(bo.AppState.CurrentPrintOptions.dvz + ArgRow))
-        fm = fm.Replace("#Page#", CStr(bo.AppState.CurrentPrintOptions.dvw))
+        ' The printed row is the caller's row plus PageNumberOffset, not the raw ArgRow.
+        fm = fm.Replace("#Row#", CStr(AppCore.AppState.CurrentPrintOptions.PageNumberOffset + ArgRow))
+        fm = fm.Replace("#Page#", CStr(AppCore.AppState.CurrentPrintOptions.TotalPages))
         fm = fm.Replace("#Date#", Converters.DateFormatter.ToDateText(Now))
         fm = fm.Replace(Resources2.StringTable.GetString(75068), Converters.DateFormatter.ToDateTimeText(Now))
         middleLine = Reporting.Separators.DocumentPath
@@ -162,9 +162,9 @@ Partial Public Class cPageFooter
     Friend Sub DrawFooter(ByVal g As Graphics, ByVal ArgRow As Integer)
         Dim rect As Rectangle, CenterSection_ As String, is_run As Boolean
         rect = Me.Rectangle
-        is_run = (bo.AppState.CurrentPrintOptions.SpacingFactor = 0.0F)
+        is_run = (AppCore.AppState.CurrentPrintOptions.FooterFactor = 0.0F)
         If is_run Then
-            ' This lifts the footer about 2.85 units, only when SpacingFactor is 0. CInt rounds, so Top 100
+            ' This lifts the footer about 2.85 units, only when FooterFactor is 0. CInt rounds, so Top 100
             ' becomes 97.
             rect.Location = New Point(rect.Left, CInt(rect.Top - 2.845275669629963))
         End If

@@ -3,8 +3,8 @@ Namespace Zendaria.Zendaria.ZendariaPrint
     ''' The salary report: the grid's table laid out on pages of CurrentPrintOptions. Rows 0 to 2 of
     ''' the table are the title, rows 3 and 4 the column headings and rows from 5 on the data; cells
     ''' are read by ordinal and through TableCell.Load, as the grid reads them. One page routine
-    ''' draws into any Graphics in hundredths of an inch: a Bitmap for the preview (oo), the printer
-    ''' for ApplySettings. The preview and its viewer bind to the members below by name.
+    ''' draws into any Graphics in hundredths of an inch: a Bitmap for the preview (PageImage), the
+    ''' printer for ApplySettings. The preview and its viewer bind to the members below by name.
     ''' </summary>
     Public Class prTienLuong
         Private Const TitleRowCount As Integer = 3
@@ -14,9 +14,9 @@ Namespace Zendaria.Zendaria.ZendariaPrint
 
         Private ReadOnly _table As DataTable
         ''' <summary>Current page, 0-based.</summary>
-        Public pn As Integer = 0
+        Public CurrentPage As Integer = 0
         ''' <summary>The page "print this page" prints, 0-based.</summary>
-        Public pt As Integer = 0
+        Public PageToPrint As Integer = 0
         ''' <summary>Page header text (starts as CurrentPrintOptions.HeaderText; page setup sets both).</summary>
         Public txt_Month As New TextBox
         ''' <summary>Page footer text (starts as CurrentPrintOptions.FooterText; page setup sets both).</summary>
@@ -36,12 +36,12 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' </summary>
         Public Sub New(ByVal table As DataTable)
             _table = table
-            txt_Month.Text = bo.AppState.CurrentPrintOptions.HeaderText
-            txt_Year.Text = bo.AppState.CurrentPrintOptions.FooterText
+            txt_Month.Text = AppCore.AppState.CurrentPrintOptions.HeaderText
+            txt_Year.Text = AppCore.AppState.CurrentPrintOptions.FooterText
         End Sub
 
         ''' <summary>Page count.</summary>
-        Public ReadOnly Property pk() As Integer
+        Public ReadOnly Property PageCount() As Integer
             Get
                 Layout()
                 Return _pages.Count
@@ -57,12 +57,12 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         End Property
 
         ''' <summary>
-        ''' The page (the current page pn when none is given) as an image of
+        ''' The page (CurrentPage when none is given) as an image of
         ''' CurrentPrintOptions.GetPageSize(), one pixel per hundredth of an inch.
         ''' </summary>
-        Public Function oo(Optional ByVal page As Integer = -1) As Image
-            If page < 0 Then page = pn
-            Dim size As Size = bo.AppState.CurrentPrintOptions.GetPageSize()
+        Public Function PageImage(Optional ByVal page As Integer = -1) As Image
+            If page < 0 Then page = CurrentPage
+            Dim size As Size = AppCore.AppState.CurrentPrintOptions.GetPageSize()
             Dim bmp As New Bitmap(size.Width, size.Height)
             bmp.SetResolution(100, 100)
             Using g As Graphics = Graphics.FromImage(bmp)
@@ -74,27 +74,27 @@ Namespace Zendaria.Zendaria.ZendariaPrint
 
         ''' <summary>
         ''' Prints through the printer, copies and collation of CurrentPrintOptions, on its paper and
-        ''' orientation, the pages its PrintRange names: the page pt (current page, which Mono carries
-        ''' as Selection), all pages, or FromPage to ToPage (0-based).
+        ''' orientation, the pages its PrintRange names: the page PageToPrint (current page, which Mono
+        ''' carries as Selection), all pages, or FromPage to ToPage (0-based).
         ''' </summary>
         Public Sub ApplySettings()
-            Dim options As Printing.PageLayout = bo.AppState.CurrentPrintOptions
+            Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Dim first As Integer = 0
-            Dim last As Integer = pk - 1
+            Dim last As Integer = PageCount - 1
             Select Case options.PrintRange
                 Case System.Drawing.Printing.PrintRange.CurrentPage, System.Drawing.Printing.PrintRange.Selection
-                    first = pt
-                    last = pt
+                    first = PageToPrint
+                    last = PageToPrint
                 Case System.Drawing.Printing.PrintRange.SomePages
                     first = Math.Max(options.FromPage, 0)
-                    last = Math.Min(options.ToPage, pk - 1)
+                    last = Math.Min(options.ToPage, PageCount - 1)
             End Select
             If first > last Then Exit Sub
             Dim nextPage As Integer = first
             Using doc As New System.Drawing.Printing.PrintDocument
                 doc.PrinterSettings = options.BuildPrinterSettings()
-                doc.DefaultPageSettings.Landscape = options.IsPrinting()
-                doc.DefaultPageSettings.PaperSize = bo.AppState.CurrentPaperSize
+                doc.DefaultPageSettings.Landscape = options.IsLandscape()
+                doc.DefaultPageSettings.PaperSize = AppCore.AppState.CurrentPaperSize
                 AddHandler doc.PrintPage, Sub(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
                                               ' Hundredths of an inch, as points scaled by 0.72: Mono's printer
                                               ' places text in points whatever the page unit, so this is the
@@ -115,12 +115,12 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' margin guides.
         ''' </summary>
         Private Sub DrawPage(ByVal g As Graphics, ByVal page As Integer)
-            Dim options As Printing.PageLayout = bo.AppState.CurrentPrintOptions
+            Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Layout()
             If page < 0 OrElse page >= _pages.Count Then Exit Sub
             Dim r As Rectangle = options.GetPrintRectangle()
             Dim pageSize As Size = options.GetPageSize()
-            options.dvw = _pages.Count
+            options.TotalPages = _pages.Count
 
             Dim header As New cPageHeader
             header.Sections = txt_Month.Text
@@ -151,7 +151,7 @@ Namespace Zendaria.Zendaria.ZendariaPrint
 
             Dim footer As New EtaPrint.cPageFooter
             footer.Sections = txt_Year.Text
-            footer.Rectangle = New Rectangle(r.Left, CInt(pageSize.Height - options.GetSpacing() - 20), r.Width, 20)
+            footer.Rectangle = New Rectangle(r.Left, CInt(pageSize.Height - options.GetFooterMargin() - 20), r.Width, 20)
             footer.DrawFooter(g, page + 1)
 
             If Reporting.Separators.ShowMarginGrids Then
@@ -174,9 +174,9 @@ Namespace Zendaria.Zendaria.ZendariaPrint
         ''' page geometry and the table are as they were at the last call.
         ''' </summary>
         Private Sub Layout()
-            Dim options As Printing.PageLayout = bo.AppState.CurrentPrintOptions
+            Dim options As Printing.PageLayout = AppCore.AppState.CurrentPrintOptions
             Dim r As Rectangle = options.GetPrintRectangle()
-            Dim key As String = r.ToString() & options.IsPrinting() & RowCount() & ColumnTotal()
+            Dim key As String = r.ToString() & options.IsLandscape() & RowCount() & ColumnTotal()
             If key = _layoutKey Then Exit Sub
 
             Using bmp As New Bitmap(1, 1)
