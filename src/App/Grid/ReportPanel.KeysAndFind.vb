@@ -19,7 +19,7 @@ Namespace App.Grid
                         Exit Sub
                     Case Keys.Escape
                         If _isEditing Then
-                            fwb()
+                            CancelEdit()
                         End If
                         Exit Sub
                     Case Keys.PageUp
@@ -118,7 +118,7 @@ Namespace App.Grid
                         Exit Sub
                     ' Delete clears like Ctrl+X, without the copy.
                     Case Keys.Delete
-                        fwi(True)
+                        ClearSelection(True)
                         RepaintGrid()
                         Exit Sub
                     ' Without Ctrl, the letter keys C, F, V, X, Y and Z fall through to the typing
@@ -127,7 +127,7 @@ Namespace App.Grid
                     Case Keys.C
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            ApplyPendingUpdates()
+                            CopySelection()
                             Exit Sub
                         End If
                     Case Keys.F
@@ -145,21 +145,21 @@ Namespace App.Grid
                     Case Keys.V
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            LoadData()
+                            PasteClipboard()
                             RepaintGrid()
                             Exit Sub
                         End If
                     Case Keys.X
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            ExecuteStepF()
+                            CutSelection()
                             RepaintGrid()
                             Exit Sub
                         End If
                     Case Keys.Y
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            If fwk() Then
+                            If Redo() Then
                                 RepaintGrid()
                             End If
                             Exit Sub
@@ -167,7 +167,7 @@ Namespace App.Grid
                     Case Keys.Z
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            If IsStepJReady() Then
+                            If Undo() Then
                                 RepaintGrid()
                             End If
                             Exit Sub
@@ -175,7 +175,7 @@ Namespace App.Grid
                     Case Keys.F2
                         If Not _isEditing Then
                             e.SuppressKeyPress = True
-                            fwa(True)
+                            BeginEdit(True)
                         End If
                         Exit Sub
                     ' F5 is swallowed with no action.
@@ -186,7 +186,7 @@ Namespace App.Grid
 
                 ' Reached only by keys the Select does not handle. Ctrl and Alt chords are
                 ' ignored.
-                If Not fvy() Then
+                If Not IsEditBlocked() Then
                     If My.Computer.Keyboard.CtrlKeyDown Then Exit Sub
                     If My.Computer.Keyboard.AltKeyDown Then Exit Sub
                     ' The spans are reset before the bounds are computed, because the rectangle is
@@ -194,7 +194,7 @@ Namespace App.Grid
                     Cursor.RowSpan = 1
                     Cursor.ColumnSpan = 1
                     Cursor.Bounds = _painter.GetRangeBounds(Cursor)
-                    fwa(False)
+                    BeginEdit(False)
                 End If
             Catch ex As Exception
                 Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(90796), "")

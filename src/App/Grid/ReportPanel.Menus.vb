@@ -122,7 +122,7 @@ Partial Friend Class ReportPanel
 
     Private Sub ReloadView(ByVal sender As Object, ByVal e As EventArgs) Handles CutMenuItem.Click
         Try
-            ExecuteStepF()
+            CutSelection()
             RepaintGrid()
         Catch ex As Exception
             CompilerServices.ProjectData.SetProjectError(ex)
@@ -131,7 +131,7 @@ Partial Friend Class ReportPanel
 
     Private Sub ProcessPendingUpdates(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Copy.Click
         Try
-            ApplyPendingUpdates()
+            CopySelection()
         Catch ex As Exception
             CompilerServices.ProjectData.SetProjectError(ex)
         End Try
@@ -139,7 +139,7 @@ Partial Friend Class ReportPanel
 
     Private Sub InitializeData(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Paste.Click
         Try
-            LoadData()
+            PasteClipboard()
             RepaintGrid()
         Catch ex As Exception
             CompilerServices.ProjectData.SetProjectError(ex)

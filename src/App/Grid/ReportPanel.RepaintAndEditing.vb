@@ -162,7 +162,7 @@ Namespace App.Grid
 
 #Region "In-place editing, clipboard and undo"
         ''' <summary>True when a typed key must not start an edit.</summary>
-        Private Function fvy() As Boolean
+        Private Function IsEditBlocked() As Boolean
             Return _isEditing OrElse Cursor Is Nothing OrElse Cursor.Row < CurrentIndex OrElse CountRows() = 0
         End Function
 
@@ -170,7 +170,7 @@ Namespace App.Grid
         ''' Starts editing the cursor cell in txt_Focus, placed over the cell. keepText (F2) starts from
         ''' the cell's value and lets Left/Right move the caret; a typed key starts from an empty box.
         ''' </summary>
-        Private Sub fwa(ByVal keepText As Boolean)
+        Private Sub BeginEdit(ByVal keepText As Boolean)
             If Cursor Is Nothing OrElse Cursor.Row < CurrentIndex Then Return
             If Cursor.Column < _minWidth OrElse Cursor.Column > TailThirdColumn Then Return
             Dim row As DataRow = FindRow(Cursor.Row)
@@ -188,7 +188,7 @@ Namespace App.Grid
         End Sub
 
         ''' <summary>Cancels the edit; the cell keeps its value.</summary>
-        Private Sub fwb()
+        Private Sub CancelEdit()
             _isEditing = False
             _isDirty2 = False
             ParkEditor()
@@ -246,7 +246,7 @@ Namespace App.Grid
         End Function
 
         ''' <summary>Clears the selected data cells; with recordUndo the clearing is one undo step.</summary>
-        Private Sub fwi(ByVal recordUndo As Boolean)
+        Private Sub ClearSelection(ByVal recordUndo As Boolean)
             Dim changes As New List(Of Object())
             For Each item As Object() In SelectedCells()
                 ChangeCell(changes, CType(item(0), DataRow), CInt(item(1)), "")
@@ -255,7 +255,7 @@ Namespace App.Grid
         End Sub
 
         ''' <summary>Copies the selection to the clipboard: tab between columns, a line per row.</summary>
-        Private Sub ApplyPendingUpdates()
+        Private Sub CopySelection()
             Dim text As New System.Text.StringBuilder
             Dim cell As New TableCell(-1, -1, 0, 0)
             Dim lastRow As DataRow = Nothing
@@ -270,7 +270,7 @@ Namespace App.Grid
         End Sub
 
         ''' <summary>Pastes clipboard text (tabs and lines) from the cursor cell on, as one undo step.</summary>
-        Private Sub LoadData()
+        Private Sub PasteClipboard()
             If Cursor Is Nothing OrElse Not Clipboard.ContainsText() Then Return
             Dim lines() As String = Split(Clipboard.GetText().TrimEnd(ChrW(13), ChrW(10)), vbLf)
             Dim changes As New List(Of Object())
@@ -289,13 +289,13 @@ Namespace App.Grid
         End Sub
 
         ''' <summary>Cut: copy, then clear.</summary>
-        Private Sub ExecuteStepF()
-            ApplyPendingUpdates()
-            fwi(True)
+        Private Sub CutSelection()
+            CopySelection()
+            ClearSelection(True)
         End Sub
 
         ''' <summary>Undo: puts back the old values of the last step. False when there is none.</summary>
-        Private Function IsStepJReady() As Boolean
+        Private Function Undo() As Boolean
             If _undoSteps.Count = 0 Then Return False
             Dim changes As List(Of Object()) = _undoSteps.Pop()
             For i As Integer = changes.Count - 1 To 0 Step -1
@@ -306,7 +306,7 @@ Namespace App.Grid
         End Function
 
         ''' <summary>Redo: writes the new values of the last undone step again.</summary>
-        Private Function fwk() As Boolean
+        Private Function Redo() As Boolean
             If _redoSteps.Count = 0 Then Return False
             Dim changes As List(Of Object()) = _redoSteps.Pop()
             For Each change As Object() In changes
