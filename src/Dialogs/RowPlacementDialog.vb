@@ -1,6 +1,6 @@
 Namespace Dialogs
     ''' <summary>
-    ''' Asks where new grid rows go (above or below the selected row) and how many; ReportPanel.EditRecord
+    ''' Asks where new grid rows go (above or below the selected row) and how many; ReportPanel.InsertRowsAtCursor
     ''' reads AboveSelected and ChosenRowCount after OK.
     ''' </summary>
     Friend Class RowPlacementDialog

@@ -54,7 +54,7 @@ Partial Friend Class ReportPanel
         passCount = 0
     End Sub
 
-    Private Sub ConfirmClose(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CMS_Grid.Opening
+    Private Sub CMS_Grid_Opening(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles CMS_Grid.Opening
         ' Cancels only the first close after the flag is set, then resets it so the next close
         ' goes through.
         If _contextMenuShown Then
@@ -63,7 +63,7 @@ Partial Friend Class ReportPanel
         End If
     End Sub
 
-    Private Sub RefreshGridData(ByVal sender As Object, ByVal e As EventArgs) Handles OkMenuItem.Click, mnuS_Warnning.Click, mnuS_Error.Click, mnus_Clear.Click
+    Private Sub MarkSelectedRows(ByVal sender As Object, ByVal e As EventArgs) Handles OkMenuItem.Click, mnuS_Warnning.Click, mnuS_Error.Click, mnus_Clear.Click
         Try
             If Cursor Is Nothing Then Exit Sub
             ' Rows 0 to 4 cannot be marked.
@@ -120,7 +120,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub ReloadView(ByVal sender As Object, ByVal e As EventArgs) Handles CutMenuItem.Click
+    Private Sub CutMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CutMenuItem.Click
         Try
             CutSelection()
             RepaintGrid()
@@ -129,7 +129,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub ProcessPendingUpdates(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Copy.Click
+    Private Sub mnu_Copy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Copy.Click
         Try
             CopySelection()
         Catch ex As Exception
@@ -137,7 +137,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub InitializeData(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Paste.Click
+    Private Sub mnu_Paste_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_Paste.Click
         Try
             PasteClipboard()
             RepaintGrid()
@@ -146,12 +146,12 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub ResetState(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_RowInsert.Click
-        EditRecord(False)
+    Private Sub mnu_RowInsert_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_RowInsert.Click
+        InsertRowsAtCursor(False)
     End Sub
 
-    Private Sub ApplyChanges(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_RowRemove.Click
-        ConfirmAndSave()
+    Private Sub mnu_RowRemove_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnu_RowRemove.Click
+        DeleteSelectedRows()
     End Sub
 
     Private Sub ApplyColumnWidths(ByVal sender As Object, ByVal e As EventArgs) Handles chk_HienCotHS.CheckedChanged

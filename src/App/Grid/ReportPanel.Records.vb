@@ -171,7 +171,7 @@ Partial Friend Class ReportPanel
         _dataTable.AcceptChanges()
     End Sub
 
-    Friend Sub EditRecord(Optional ByVal askPlacement As Boolean = False)
+    Friend Sub InsertRowsAtCursor(Optional ByVal askPlacement As Boolean = False)
         Dim offset As Integer
         Dim dialog As RowPlacementDialog
         Try
@@ -200,7 +200,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Friend Sub ConfirmAndSave()
+    Friend Sub DeleteSelectedRows()
         Try
             If Cursor Is Nothing Then
                 Exit Sub
