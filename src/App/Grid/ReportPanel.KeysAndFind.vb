@@ -11,11 +11,11 @@ Namespace App.Grid
                 Select Case e.KeyCode
                     Case Keys.Enter
                         e.SuppressKeyPress = True
-                        ' The edit is committed first, so the page append sees the edited value.
+                        ' The edit is committed first, so MoveDown sees the edited value.
                         If _isEditing Then
                             CommitEdit()
                         End If
-                        AppendPage()
+                        MoveDown()
                         Exit Sub
                     Case Keys.Escape
                         If _isEditing Then
@@ -53,18 +53,18 @@ Namespace App.Grid
                     Case Keys.End
                         If Not _isEditing Then
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncVerticalScroll()
+                                MoveToLastCell()
                             Else
-                                SyncHorizontalEnd()
+                                MoveToLastColumn()
                             End If
                         End If
                         Exit Sub
                     Case Keys.Home
                         If Not _isEditing Then
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncPageToIndex()
+                                MoveToFirstCell()
                             Else
-                                SyncHorizontalStart()
+                                MoveToFirstColumn()
                             End If
                         End If
                         Exit Sub
@@ -75,9 +75,9 @@ Namespace App.Grid
                             e.SuppressKeyPress = True
                             CommitEdit()
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncHorizontalStart()
+                                MoveToFirstColumn()
                             Else
-                                RemoveEmptyPages()
+                                MoveLeft()
                             End If
                         End If
                         Exit Sub
@@ -91,7 +91,7 @@ Namespace App.Grid
                         If My.Computer.Keyboard.CtrlKeyDown Then
                             ResetToFirstRow()
                         Else
-                            TrimPages()
+                            MoveUp()
                         End If
                         Exit Sub
                     Case Keys.Right
@@ -99,9 +99,9 @@ Namespace App.Grid
                             e.SuppressKeyPress = True
                             CommitEdit()
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncHorizontalEnd()
+                                MoveToLastColumn()
                             Else
-                                RebuildPages()
+                                MoveRight()
                             End If
                         End If
                         Exit Sub
@@ -111,9 +111,9 @@ Namespace App.Grid
                             CommitEdit()
                         End If
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            SyncVerticalToEnd()
+                            MoveToLastRow()
                         Else
-                            AppendPage()
+                            MoveDown()
                         End If
                         Exit Sub
                     ' Delete clears like Ctrl+X, without the copy.

@@ -167,7 +167,7 @@ Partial Friend Class ReportPanel
 #End Region
 
 #Region "Di chuyen o"
-    Private Sub SyncPageToIndex()
+    Private Sub MoveToFirstCell()
         Try
             Cursor.Row = CurrentIndex
             Cursor.Column = TargetIndex
@@ -185,7 +185,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncVerticalScroll()
+    Private Sub MoveToLastCell()
         Try
             ' This needs at least three row keys, or the index is out of range and the call only
             ' logs. With 10 keys the cell goes to key 9, the top row to key 7, and the scroll
@@ -219,7 +219,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncVerticalToEnd()
+    Private Sub MoveToLastRow()
         Try
             Cursor.Row = _painter._rowKeys(_painter.RowKeyCount - 1)
             SavedIndex = _painter._rowKeys(_painter.RowKeyCount - 3)
@@ -236,7 +236,7 @@ Partial Friend Class ReportPanel
     ''' Moves left to the nearest column with width above zero. If none is found, the column stays
     ''' put, but its bounds are still recomputed.
     ''' </summary>
-    Private Sub RemoveEmptyPages()
+    Private Sub MoveLeft()
         Dim i As Integer
         Try
             If Cursor Is Nothing Then Exit Sub
@@ -254,7 +254,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub RebuildPages()
+    Private Sub MoveRight()
         Dim i As Integer
         Try
             If Cursor Is Nothing Then Exit Sub
@@ -274,7 +274,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub TrimPages()
+    Private Sub MoveUp()
         Try
             If Cursor Is Nothing Then Exit Sub
             ' Steps one row up without checking whether that row is visible. Row 0 is the stop.
@@ -287,7 +287,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub AppendPage()
+    Private Sub MoveDown()
         Try
             If Cursor Is Nothing Then Exit Sub
             ' GetLastId() is the bottom stop for stepping down.
@@ -300,7 +300,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncHorizontalStart()
+    Private Sub MoveToFirstColumn()
         Try
             ' The first column key becomes both the remembered column and the cell column, and the
             ' scroll bar returns to 0.
@@ -315,7 +315,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncHorizontalEnd()
+    Private Sub MoveToLastColumn()
         Try
             ' This needs at least three column keys. The third-last key is remembered, and the
             ' cell goes to the last key.
