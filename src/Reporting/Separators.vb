@@ -137,7 +137,7 @@ Namespace Reporting
         End Function
 
         ''' <summary>
-        ''' The unit-price catalogue ReportPanel.ProcessImport checks rows against: code -> fields joined
+        ''' The unit-price catalogue ReportPanel.CheckAgainstCatalogue checks rows against: code -> fields joined
         ''' by Separator. A Hashtable, so a missing code reads as Nothing. Nothing fills it in the
         ''' program, so it starts empty.
         ''' </summary>

@@ -38,7 +38,7 @@ Namespace App.Grid
             Next
         End Sub
 
-        Private Sub ApplyRowFilter()
+        Private Sub UpdateGroupVisibility()
             If _dataTable Is Nothing Then
                 Return
             End If

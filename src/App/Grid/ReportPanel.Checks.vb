@@ -52,7 +52,7 @@ Partial Friend Class ReportPanel
         End Try
     End Function
 
-    Private Sub ProcessImport(Optional s As String = "")
+    Private Sub CheckAgainstCatalogue(Optional s As String = "")
         Try
             If Separators.Entries Is Nothing Then Return
             If Separators.Entries.Count = 0 Then Return
@@ -100,27 +100,27 @@ Partial Friend Class ReportPanel
                 rk.Load(1, 1, cellText)
                 itemStr = ValueConverter.ToText(rk.Value, "").Trim.ToUpper
 
-                ' FillRowValues runs on the row in both branches before any mark is written. The
+                ' ClearCheckResults runs on the row in both branches before any mark is written. The
                 ' branches differ only in what goes into the flag column.
                 If itemStr = StringTable.GetString(88332) Then
-                    FillRowValues(rs(i))
+                    ClearCheckResults(rs(i))
                     r(StringTable.GetString(88340)) = StringTable.GetString(88354)
                 Else
-                    FillRowValues(rs(i))
+                    ClearCheckResults(rs(i))
                     r(StringTable.GetString(88374)) = ""
                 End If
 
                 If itemStr <> "" And itemStr <> StringTable.GetString(88388) Then
                     cellText = Separators.Entries(itemStr)
                     If cellText = "" Then
-                        FillRowValues(rs(i))
+                        ClearCheckResults(rs(i))
                         r(StringTable.GetString(88396)) = StringTable.GetString(88410)
                     Else
                         parts = Split(cellText, Separators.Separator)
                         ' A catalogue entry must have at least 8 fields, because fields 3 to 7 are
                         ' read below. A shorter entry marks the row instead of throwing.
                         If parts.Length < 8 Then
-                            FillRowValues(rs(i))
+                            ClearCheckResults(rs(i))
                             r(StringTable.GetString(88430)) = StringTable.GetString(88444)
                         Else
                             xitemStr = parts(3)
@@ -200,7 +200,7 @@ Partial Friend Class ReportPanel
                                 r(StringTable.GetString(88700)) = curItemStr
                             End If
 
-                            ' A difference of 0.0001 or more marks the row, as in FillRowDetails,
+                            ' A difference of 0.0001 or more marks the row, as in CheckGroupTotal,
                             ' so a rounding rest of the division alone does not.
                             If Math.Abs(refValue1 - curValue1) >= 0.0001 Then
                                 r(StringTable.GetString(88716)) = (curValue1 * factor1) & StringTable.GetString(88728) & (refValue1 * factor1)
@@ -246,7 +246,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub FillRowDetails(row As DataRow)
+    Private Sub CheckGroupTotal(row As DataRow)
         If row Is Nothing Then Return
 
         Dim rvNum As Double
@@ -262,7 +262,7 @@ Partial Friend Class ReportPanel
         If itemStr.StartsWith(StringTable.GetString(89032)) Then Return
         If itemStr.StartsWith(StringTable.GetString(89038)) Then Return
 
-        ' A row whose group index is empty or not a number is skipped, so PopulateRows goes on
+        ' A row whose group index is empty or not a number is skipped, so CheckGroupTotals goes on
         ' with the later rows.
         If Not IsNumeric(row(StringTable.GetString(89044))) Then Return
         Dim groupIdx As Integer = CInt(row(StringTable.GetString(89044)))
@@ -303,7 +303,7 @@ Partial Friend Class ReportPanel
         End If
     End Sub
 
-    Private Sub PopulateRows(Optional s As String = "")
+    Private Sub CheckGroupTotals(Optional s As String = "")
         Try
             If _dataTable Is Nothing Then
                 Return
@@ -314,7 +314,7 @@ Partial Friend Class ReportPanel
             If _dataTable.Columns.Contains(StringTable.GetString(89236)) = False Then Return
 
             ' This runs before the rows are selected below.
-            ApplyRowFilter(s)
+            ComputeAmounts(s)
 
             Dim rs() As DataRow
             rs = _dataTable.Select(StringTable.GetString(89256) & IIf(s = "", "", StringTable.GetString(89312) & s & StringTable.GetString(89324)), StringTable.GetString(89330))
@@ -323,7 +323,7 @@ Partial Friend Class ReportPanel
             If rs.Length = 0 Then Return
 
             For i = 0 To rs.Length - 1
-                FillRowDetails(rs(i))
+                CheckGroupTotal(rs(i))
             Next
 
         Catch ex As Exception
@@ -338,7 +338,7 @@ Partial Friend Class ReportPanel
     ''' followed by unkeyed row B gives B "p". Rows before the first keyed row get "". The sort
     ''' order in the Select decides which row is "earlier".
     ''' </summary>
-    Private Sub RunBatchUpdate()
+    Private Sub FillDownValues()
         Try
             If _dataTable Is Nothing Then Return
             If _dataTable.Rows.Count = 0 Then Return

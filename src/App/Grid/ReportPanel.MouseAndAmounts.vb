@@ -319,7 +319,7 @@ Partial Friend Class ReportPanel
     ''' Returns False when the table or its required column is missing or an error occurs. Returns
     ''' True when no rows match or all matched rows were updated.
     ''' </summary>
-    Private Function ApplyRowFilter(Optional ByVal filter As String = "") As Boolean
+    Private Function ComputeAmounts(Optional ByVal filter As String = "") As Boolean
         Dim label As TextLabel
         Dim rows() As DataRow
         Dim cell As TableCell

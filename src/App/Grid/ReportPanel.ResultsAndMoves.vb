@@ -25,17 +25,17 @@ Partial Friend Class ReportPanel
             If _dataTable.Columns.Count = 0 Then Exit Sub
             If Not _dataTable.Columns.Contains(StringTable.GetString(89622)) Then Exit Sub
             ' The data steps run before the filters so the filters mark the freshly filled rows.
-            ProcessImport(e)
-            PopulateRows(e)
-            RunBatchUpdate()
+            CheckAgainstCatalogue(e)
+            CheckGroupTotals(e)
+            FillDownValues()
             ' A filter is run here only when its box is unchecked, to mark the matching rows with
             ' -1. Checked boxes need no pass because the rows are shown.
             If Not chkHienCV_ChuaTD.Checked Then ApplyUnansweredFilter(Nothing, Nothing)
             If Not chkHienCV_Dung.Checked Then ApplyCorrectFilter(Nothing, Nothing)
             If Not chkHienCV_Sai.Checked Then ApplyWrongFilter(Nothing, Nothing)
-            ' This runs again even when all three boxes are checked, so the row filter and repaint
+            ' This runs again even when all three boxes are checked, so the group visibility and repaint
             ' always happen once after a refresh.
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RepaintGrid()
         Catch ex As Exception
             ErrorLogger.LogError(ex, StringTable.GetString(89642), "")
@@ -44,7 +44,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Friend Sub FillRowValues(Optional ByVal e As DataRow = Nothing)
+    Friend Sub ClearCheckResults(Optional ByVal e As DataRow = Nothing)
         Dim parts() As String
         Dim temprows() As DataRow
         Dim cell As TableCell
@@ -113,11 +113,11 @@ Partial Friend Class ReportPanel
             If temprows.Length = 0 Then Exit Sub
             For i As Integer = 0 To temprows.Length - 1
                 ' A checked box writes 0 and an unchecked box writes -1 to every matching row.
-                ' Only then are the filter, key map and repaint rebuilt from those flags.
+                ' Only then are the group visibility, key map and repaint rebuilt from those flags.
                 temprows(i)(StringTable.GetString(89958)) = IIf(chkHienCV_Dung.Checked, 0, -1)
             Next
             temprows = Nothing
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RebuildKeyMap(0)
             RepaintGrid()
         Catch ex As Exception
@@ -137,7 +137,7 @@ Partial Friend Class ReportPanel
                 temprows(i)(StringTable.GetString(90086)) = IIf(chkHienCV_Sai.Checked, 0, -1)
             Next
             temprows = Nothing
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RebuildKeyMap(0)
             RepaintGrid()
         Catch ex As Exception
@@ -157,7 +157,7 @@ Partial Friend Class ReportPanel
                 temprows(i)(StringTable.GetString(90218)) = IIf(chkHienCV_ChuaTD.Checked, 0, -1)
             Next
             temprows = Nothing
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RebuildKeyMap(0)
             RepaintGrid()
         Catch ex As Exception
