@@ -88,7 +88,7 @@ Public Class GridTests
                  ' ... in the title cell's fore colour.
                  Assert.True(blue > 20)
                  Dim top As Integer = Painter(grid).GetRowBounds(0).Top
-                 Assert.Equal(grid.FooterHeight, top)
+                 Assert.Equal(grid.HeaderHeight, top)
                  ' Rows 3 on need the table's hidden column names: the painter stops at title row 2.
                  Assert.Equal(2, Painter(grid)._lastRowIndex)
              End Sub)

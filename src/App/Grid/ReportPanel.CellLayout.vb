@@ -16,7 +16,7 @@ Namespace App.Grid
             If _dataTable Is Nothing Then
                 Return
             End If
-            Dim rows() As DataRow = _dataTable.Select(StringTable.GetString(85804) & SavedIndex & StringTable.GetString(85830), StringTable.GetString(85982))
+            Dim rows() As DataRow = _dataTable.Select(StringTable.GetString(85804) & TopRow & StringTable.GetString(85830), StringTable.GetString(85982))
             If rows Is Nothing Then
                 Return
             End If
@@ -108,12 +108,12 @@ Namespace App.Grid
                 Dim cell As New TableCell(-1, -1, 1, 1)
                 cell.Row = _painter.FindRowAt(pt.Y, -1)
                 cell.Column = _painter.FindColumnAt(pt.X, -1)
-                ' Header rows 0 to 2 span from _minWidth through TailThirdColumn. In rows 3 and 4,
+                ' Header rows 0 to 2 span from FirstDataColumn through TailThirdColumn. In rows 3 and 4,
                 ' columns up to RangeStart become one two-row block starting at row 3, and other
                 ' row 3 hits become the caption block (Group, Summary or Tail) under the click.
                 If cell.Row <= 2 Then
-                    cell.Column = _minWidth
-                    cell.ColumnSpan = TailThirdColumn - _minWidth + 1
+                    cell.Column = FirstDataColumn
+                    cell.ColumnSpan = TailThirdColumn - FirstDataColumn + 1
                 ElseIf cell.Row <= 4 Then
                     If cell.Column <= RangeStart Then
                         cell.Row = 3
@@ -130,7 +130,7 @@ Namespace App.Grid
                             cell.ColumnSpan = 4
                         End If
                     End If
-                ElseIf cell.Column >= _bottomMargin And cell.Column <= TailThirdColumn Then
+                ElseIf cell.Column >= DescriptionColumn And cell.Column <= TailThirdColumn Then
                     Dim row As DataRow = FindRow(cell.Row)
                     If row IsNot Nothing Then
                         Dim text As String = ValueConverter.ToText(row(StringTable.GetString(86150)), "")
@@ -138,8 +138,8 @@ Namespace App.Grid
                         textCell.Load(1, 1, text)
                         text = ValueConverter.ToText(textCell.Value, "").ToUpper()
                         If text = StringTable.GetString(86162) Or text = StringTable.GetString(86170) Or text = StringTable.GetString(86180) Or text = StringTable.GetString(86186) Or text = StringTable.GetString(86192) Then
-                            cell.Column = _bottomMargin
-                            cell.ColumnSpan = TailThirdColumn - _bottomMargin + 1
+                            cell.Column = DescriptionColumn
+                            cell.ColumnSpan = TailThirdColumn - DescriptionColumn + 1
                         End If
                     End If
                 End If
@@ -254,7 +254,7 @@ Namespace App.Grid
             End If
             Try
                 ' Keys are positions 0..n-1 in filter order, and each maps to a value from that
-                ' row, which later becomes SavedIndex.
+                ' row, which later becomes TopRow.
                 _cellCache = New Hashtable
                 If _dataTable IsNot Nothing Then
                     If _dataTable.Rows.Count > 0 Then
@@ -307,9 +307,9 @@ Namespace App.Grid
                 If _cellCache.Count = 0 Then
                     Return
                 End If
-                ' A missing key keeps the old SavedIndex, but the view is still refreshed.
+                ' A missing key keeps the old TopRow, but the view is still refreshed.
                 If _cellCache.ContainsKey(VScrollBar1.Value) Then
-                    SavedIndex = CInt(_cellCache(VScrollBar1.Value))
+                    TopRow = CInt(_cellCache(VScrollBar1.Value))
                 End If
                 RepaintGrid()
             Catch ex As Exception

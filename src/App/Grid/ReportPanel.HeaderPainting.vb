@@ -300,8 +300,8 @@ Namespace App.Grid
             e.DrawLine(Pens.Black, TotalWidth, rowTop, x, rowTop)
             e.DrawLine(Pens.Black, TotalWidth, rowTop + topHeight + bottomHeight, x, rowTop + topHeight + bottomHeight)
             ' This is filled after the header, so it covers anything drawn in the first
-            ' FooterHeight pixels of the canvas.
-            rect = New Rectangle(0, 0, _canvasSize.Width, FooterHeight)
+            ' HeaderHeight pixels of the canvas.
+            rect = New Rectangle(0, 0, _canvasSize.Width, HeaderHeight)
             Using brush As New SolidBrush(FillColor)
                 e.FillRectangle(brush, rect)
             End Using

@@ -49,7 +49,7 @@ Partial Friend Class ReportPanel
         Cursor.ColumnSpan = 1
         Cursor.Bounds = GetCellBounds(Cursor)
         IsVerticalUpdate = False
-        SavedIndex = foundRow
+        TopRow = foundRow
         RepaintGrid()
         passCount = 0
     End Sub

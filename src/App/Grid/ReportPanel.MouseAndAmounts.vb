@@ -38,7 +38,7 @@ Partial Friend Class ReportPanel
 
         ' Painting with False first erases the old selection before Cursor changes; the repaint
         ' further down draws the new one.
-        _painter.PaintSheet(Pic_Main, _graphics, Cursor, SavedIndex, False, True)
+        _painter.PaintSheet(Pic_Main, _graphics, Cursor, TopRow, False, True)
 
         ' Shift extends the selection from the existing anchor, so the anchor is not moved.
         If My.Computer.Keyboard.ShiftKeyDown Then
@@ -48,7 +48,7 @@ Partial Friend Class ReportPanel
             _anchorCell = HitTestCell(e.Location, False)
             ' A press in the header band on a column border starts a resize and returns before any
             ' cell is selected.
-            If e.Y < FooterHeight Then
+            If e.Y < HeaderHeight Then
                 If Pic_Main.Cursor = Separators.SplitCursor Then
                     _inputText = StringTable.GetString(86822)
                     _activeColumn = FindColumnBorder(e.Location)
@@ -61,7 +61,7 @@ Partial Friend Class ReportPanel
             Cursor = HitTestCell(e.Location, False)
         End If
 
-        _painter.PaintSheet(Pic_Main, _graphics, Cursor, SavedIndex, True, True)
+        _painter.PaintSheet(Pic_Main, _graphics, Cursor, TopRow, True, True)
         txt_Focus.Focus()
         Dim rowAtMouse As Integer = _painter.FindRowAt(e.Y, -1)
 
@@ -125,7 +125,7 @@ Partial Friend Class ReportPanel
         ' Listeners are notified before the Try, so their errors are not logged here.
         OnMouseMove(e)
         Try
-            If e.Y < FooterHeight Then
+            If e.Y < HeaderHeight Then
                 If e.Button = MouseButtons.Left Then
                     If _inputText = StringTable.GetString(87482) Then
                         Dim g As Graphics = Pic_Main.CreateGraphics()
@@ -180,15 +180,15 @@ Partial Friend Class ReportPanel
 
                     If Cursor IsNot Nothing Then
                         If hoverCell.Row() <> Cursor.Row() Or hoverCell.RowSpan() <> Cursor.RowSpan() Or hoverCell.Column() <> Cursor.Column() Or hoverCell.ColumnSpan() <> Cursor.ColumnSpan() Then
-                            ' Inside rows 5 to SavedIndex - 1 the Refresh below redraws the
+                            ' Inside rows 5 to TopRow - 1 the Refresh below redraws the
                             ' selection. Elsewhere the old selection is erased and the new one
                             ' painted explicitly.
-                            If hoverCell.Row() > 4 And hoverCell.Row() < SavedIndex Then
+                            If hoverCell.Row() > 4 And hoverCell.Row() < TopRow Then
                                 Cursor = hoverCell
                             Else
-                                _painter.PaintSheet(Pic_Main, _graphics, Cursor, SavedIndex, False, True)
+                                _painter.PaintSheet(Pic_Main, _graphics, Cursor, TopRow, False, True)
                                 Cursor = hoverCell
-                                _painter.PaintSheet(Pic_Main, _graphics, Cursor, SavedIndex, True, True)
+                                _painter.PaintSheet(Pic_Main, _graphics, Cursor, TopRow, True, True)
                             End If
                             Pic_Main.Refresh()
                         End If

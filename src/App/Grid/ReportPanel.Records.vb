@@ -265,10 +265,10 @@ Partial Friend Class ReportPanel
 
     ''' <summary>
     ''' Fills and outlines the header band across the full width and the left column down the full
-    ''' height, then separates them with a line at FooterHeight.
+    ''' height, then separates them with a line at HeaderHeight.
     ''' </summary>
     Private Sub PaintGrid()
-        Dim area As New Rectangle(0, 0, _canvasSize.Width, FooterHeight)
+        Dim area As New Rectangle(0, 0, _canvasSize.Width, HeaderHeight)
         Using brush As New SolidBrush(FillColor)
             _graphics.FillRectangle(brush, area)
             _graphics.DrawRectangle(_borderPen2, area)
@@ -276,7 +276,7 @@ Partial Friend Class ReportPanel
             _graphics.FillRectangle(brush, area)
             _graphics.DrawRectangle(_borderPen2, area)
         End Using
-        _graphics.DrawLine(_borderPen2, 1, FooterHeight, TotalWidth - 1, FooterHeight)
+        _graphics.DrawLine(_borderPen2, 1, HeaderHeight, TotalWidth - 1, HeaderHeight)
     End Sub
 
 #End Region

@@ -21,7 +21,7 @@ Namespace App.Grid
             InitializeComponent()
             _painter = New SheetRenderer
             TotalWidth = 40
-            FooterHeight = 20
+            HeaderHeight = 20
             MaxHeight = 20
             GridFont = New Font("Arial", 9.0!)
             _italicFont = New Font("Arial", 9.0!, FontStyle.Italic)
@@ -31,10 +31,10 @@ Namespace App.Grid
             _borderPen2 = New Pen(Color.Gray)
             FillColor = Color.FromArgb(238, 238, 238)
 
-            TargetIndex = 0
-            _minWidth = 1
-            _rightMargin = 2
-            _bottomMargin = 3
+            StatusColumn = 0
+            FirstDataColumn = 1
+            TypeColumn = 2
+            DescriptionColumn = 3
             RowLimit = 4
             LeadColumn = 5
             SecondColumn = 6
@@ -59,20 +59,20 @@ Namespace App.Grid
             _columnWidths = CType(_columnWidths2.Clone(), Integer())
 
             ' Data starts at row 5; Ctrl+End goes to the last column.
-            CurrentIndex = 5
-            PendingIndex = TailThirdColumn
-            SavedIndex = CurrentIndex
-            ColumnCount = TargetIndex
-            Cursor = New TableCell(CurrentIndex, _minWidth, 1, 1)
+            FirstDataRow = 5
+            LastColumn = TailThirdColumn
+            TopRow = FirstDataRow
+            ColumnCount = StatusColumn
+            Cursor = New TableCell(FirstDataRow, FirstDataColumn, 1, 1)
             _painter._marginWidth = TotalWidth
-            _painter._headerHeight = FooterHeight
+            _painter._headerHeight = HeaderHeight
             ParkEditor()
         End Sub
 
         ''' <summary>
         ''' The one repaint: a back buffer the size of Pic_Main, the painter's rows and columns
         ''' rebuilt (ColumnCount is the first visible column), header band, title rows 0-2, heading
-        ''' rows 3-4, data rows from SavedIndex, then the selection.
+        ''' rows 3-4, data rows from TopRow, then the selection.
         ''' </summary>
         Friend Sub RepaintGrid()
             If _painter Is Nothing Then Return
@@ -90,7 +90,7 @@ Namespace App.Grid
                 HScrollBar1.Maximum = Math.Max(_painter.ColumnKeyCount - 1, 0)
                 IsHorizontalUpdate = False
                 PaintGrid()
-                Dim top As Integer = FooterHeight
+                Dim top As Integer = HeaderHeight
                 If _dataTable IsNot Nothing Then
                     PaintTitleRows(top)
                     PaintRows(_graphics, top)
@@ -98,7 +98,7 @@ Namespace App.Grid
                 End If
                 _painter._rowCount = _painter._lastRowIndex + 1
                 _isDirty = True
-                _painter.PaintSheet(Pic_Main, _graphics, Cursor, SavedIndex, True, True)
+                _painter.PaintSheet(Pic_Main, _graphics, Cursor, TopRow, True, True)
             Catch ex As Exception
                 ErrorLogger.LogError(ex, "RepaintGrid", "")
             Finally
@@ -113,12 +113,12 @@ Namespace App.Grid
         ''' </summary>
         Private Sub PaintTitleRows(ByRef top As Integer)
             Dim cell As New TableCell(-1, -1, 0, 0)
-            Dim left As Integer = ComputeColumnOffset(_minWidth)
+            Dim left As Integer = ComputeColumnOffset(FirstDataColumn)
             Dim width As Integer = ComputeColumnOffset(TailThirdColumn + 1) - left
             For Each row As DataRow In _dataTable.Rows
                 Dim id As Integer = ValueConverter.ToInteger(row(24), -1)
                 If id >= 0 AndAlso id <= 2 Then
-                    cell.Load(id, _minWidth, ValueConverter.ToText(row(_minWidth), ""))
+                    cell.Load(id, FirstDataColumn, ValueConverter.ToText(row(FirstDataColumn), ""))
                     Dim height As Integer = CInt(_graphics.MeasureString(ValueConverter.ToText(cell.Value, ""), cell.Font, Math.Max(width, 1)).Height) + 4
                     If height < MaxHeight Then height = MaxHeight
                     cell.Bounds = New Rectangle(left, top, width, height)
@@ -134,7 +134,7 @@ Namespace App.Grid
         ''' The visible column whose right border lies within 2 px of pt in the header band, or -1.
         ''' </summary>
         Private Function FindColumnBorder(ByVal pt As Point) As Integer
-            If pt.Y >= FooterHeight Then Return -1
+            If pt.Y >= HeaderHeight Then Return -1
             Dim x As Integer = TotalWidth
             For column As Integer = ColumnCount To Math.Min(TailThirdColumn, _columnWidths2.Length - 1)
                 If _columnWidths2(column) > 0 Then
@@ -163,7 +163,7 @@ Namespace App.Grid
 #Region "In-place editing, clipboard and undo"
         ''' <summary>True when a typed key must not start an edit.</summary>
         Private Function IsEditBlocked() As Boolean
-            Return _isEditing OrElse Cursor Is Nothing OrElse Cursor.Row < CurrentIndex OrElse CountRows() = 0
+            Return _isEditing OrElse Cursor Is Nothing OrElse Cursor.Row < FirstDataRow OrElse CountRows() = 0
         End Function
 
         ''' <summary>
@@ -171,8 +171,8 @@ Namespace App.Grid
         ''' the cell's value and lets Left/Right move the caret; a typed key starts from an empty box.
         ''' </summary>
         Private Sub BeginEdit(ByVal keepText As Boolean)
-            If Cursor Is Nothing OrElse Cursor.Row < CurrentIndex Then Return
-            If Cursor.Column < _minWidth OrElse Cursor.Column > TailThirdColumn Then Return
+            If Cursor Is Nothing OrElse Cursor.Row < FirstDataRow Then Return
+            If Cursor.Column < FirstDataColumn OrElse Cursor.Column > TailThirdColumn Then Return
             Dim row As DataRow = FindRow(Cursor.Row)
             If row Is Nothing Then Return
             Dim bounds As Rectangle = _painter.GetRangeBounds(New TableCell(Cursor.Row, Cursor.Column, 1, 1))
@@ -232,13 +232,13 @@ Namespace App.Grid
             _redoSteps.Clear()
         End Sub
 
-        ''' <summary>Data cells of the selection (rows from CurrentIndex, columns 1 to TailThirdColumn).</summary>
+        ''' <summary>Data cells of the selection (rows from FirstDataRow, columns 1 to TailThirdColumn).</summary>
         Private Iterator Function SelectedCells() As IEnumerable(Of Object())
             If Cursor Is Nothing OrElse _dataTable Is Nothing Then Return
-            For r As Integer = Math.Max(Cursor.Row, CurrentIndex) To Cursor.Row + Cursor.RowSpan - 1
+            For r As Integer = Math.Max(Cursor.Row, FirstDataRow) To Cursor.Row + Cursor.RowSpan - 1
                 Dim row As DataRow = FindRow(r)
                 If row IsNot Nothing Then
-                    For c As Integer = Math.Max(Cursor.Column, _minWidth) To Math.Min(Cursor.Column + Cursor.ColumnSpan - 1, TailThirdColumn)
+                    For c As Integer = Math.Max(Cursor.Column, FirstDataColumn) To Math.Min(Cursor.Column + Cursor.ColumnSpan - 1, TailThirdColumn)
                         Yield New Object() {row, c}
                     Next
                 End If
@@ -276,10 +276,10 @@ Namespace App.Grid
             Dim changes As New List(Of Object())
             For i As Integer = 0 To lines.Length - 1
                 Dim row As DataRow = FindRow(Cursor.Row + i)
-                If row IsNot Nothing AndAlso Cursor.Row + i >= CurrentIndex Then
+                If row IsNot Nothing AndAlso Cursor.Row + i >= FirstDataRow Then
                     Dim fields() As String = Split(lines(i).TrimEnd(ChrW(13)), vbTab)
                     For j As Integer = 0 To fields.Length - 1
-                        If Cursor.Column + j >= _minWidth AndAlso Cursor.Column + j <= TailThirdColumn Then
+                        If Cursor.Column + j >= FirstDataColumn AndAlso Cursor.Column + j <= TailThirdColumn Then
                             ChangeCell(changes, row, Cursor.Column + j, fields(j))
                         End If
                     Next

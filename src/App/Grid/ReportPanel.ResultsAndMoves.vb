@@ -169,10 +169,10 @@ Partial Friend Class ReportPanel
 #Region "Di chuyen o"
     Private Sub MoveToFirstCell()
         Try
-            Cursor.Row = CurrentIndex
-            Cursor.Column = TargetIndex
-            SavedIndex = CurrentIndex
-            ColumnCount = TargetIndex
+            Cursor.Row = FirstDataRow
+            Cursor.Column = StatusColumn
+            TopRow = FirstDataRow
+            ColumnCount = StatusColumn
             IsVerticalUpdate = True
             VScrollBar1.Value = 0
             IsVerticalUpdate = False
@@ -191,8 +191,8 @@ Partial Friend Class ReportPanel
             ' logs. With 10 keys the cell goes to key 9, the top row to key 7, and the scroll
             ' value to 7.
             Cursor.Row = _painter._rowKeys(_painter.RowKeyCount - 1)
-            Cursor.Column = PendingIndex
-            SavedIndex = _painter._rowKeys(_painter.RowKeyCount - 3)
+            Cursor.Column = LastColumn
+            TopRow = _painter._rowKeys(_painter.RowKeyCount - 3)
             ColumnCount = _painter._columnKeys(_painter.ColumnKeyCount - 3)
             IsVerticalUpdate = True
             VScrollBar1.Value = _painter.RowKeyCount - 3
@@ -208,8 +208,8 @@ Partial Friend Class ReportPanel
 
     Private Sub ResetToFirstRow()
         Try
-            Cursor.Row = CurrentIndex
-            SavedIndex = CurrentIndex
+            Cursor.Row = FirstDataRow
+            TopRow = FirstDataRow
             IsVerticalUpdate = True
             VScrollBar1.Value = 0
             IsVerticalUpdate = False
@@ -222,7 +222,7 @@ Partial Friend Class ReportPanel
     Private Sub MoveToLastRow()
         Try
             Cursor.Row = _painter._rowKeys(_painter.RowKeyCount - 1)
-            SavedIndex = _painter._rowKeys(_painter.RowKeyCount - 3)
+            TopRow = _painter._rowKeys(_painter.RowKeyCount - 3)
             IsVerticalUpdate = True
             VScrollBar1.Value = _painter.RowKeyCount - 3
             IsVerticalUpdate = False

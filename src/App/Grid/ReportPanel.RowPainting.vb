@@ -59,7 +59,7 @@ Namespace App.Grid
                 w = 0
                 For i As Integer = ColumnCount To TailThirdColumn
                     x += _columnWidths2(i)
-                    If i >= _bottomMargin And i <= GroupFourthColumn Then
+                    If i >= DescriptionColumn And i <= GroupFourthColumn Then
                         w += _columnWidths2(i)
                     End If
                 Next
@@ -75,7 +75,7 @@ Namespace App.Grid
                         ' rather than at its own column width.
                         h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(w, 100)).Height)
                     Else
-                        h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(_bottomMargin), 100)).Height)
+                        h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(DescriptionColumn), 100)).Height)
                     End If
                 End If
                 ' When the description is empty, h still holds the stored height read at the top,
@@ -154,10 +154,10 @@ Namespace App.Grid
                 x = TotalWidth
                 rec1 = New Rectangle(0, 0, 0, 0)
 
-                If _columnWidths2(TargetIndex) > 0 Then
-                    If TargetIndex >= ColumnCount Then
+                If _columnWidths2(StatusColumn) > 0 Then
+                    If StatusColumn >= ColumnCount Then
                         x += rec1.Width
-                        rec1 = New Rectangle(x, y + 1, _columnWidths2(TargetIndex), h - 1)
+                        rec1 = New Rectangle(x, y + 1, _columnWidths2(StatusColumn), h - 1)
                         ' These four types, an empty type and an unrecognised status all leave the
                         ' icon cell blank, but its grid line is still drawn.
                         If loai = StringTable.GetString(85246) Or loai = StringTable.GetString(85254) Or loai = StringTable.GetString(85264) Or loai = StringTable.GetString(85270) Then
@@ -177,38 +177,38 @@ Namespace App.Grid
                             If img IsNot Nothing Then
                                 ' The icon is drawn at its own size, shifted by half the spare
                                 ' column width and placed 2 pixels below the row top.
-                                e.DrawImage(img, TotalWidth + (_columnWidths2(TargetIndex) - img.Width) \ 2, y + 2)
+                                e.DrawImage(img, TotalWidth + (_columnWidths2(StatusColumn) - img.Width) \ 2, y + 2)
                             End If
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(TargetIndex), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(StatusColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If
 
-                If _columnWidths2(_minWidth) > 0 Then
-                    If _minWidth >= ColumnCount Then
+                If _columnWidths2(FirstDataColumn) > 0 Then
+                    If FirstDataColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85376)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
-                        rec1 = New Rectangle(x, y + 1, _columnWidths2(_minWidth), h - 1)
+                        rec1 = New Rectangle(x, y + 1, _columnWidths2(FirstDataColumn), h - 1)
                         ' A value equal to this marker is left blank rather than printed.
                         If ds1 <> StringTable.GetString(85386) Then
                             e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.cyv)
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(_minWidth), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(FirstDataColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If
 
-                If _columnWidths2(_rightMargin) > 0 Then
-                    If _rightMargin >= ColumnCount Then
+                If _columnWidths2(TypeColumn) > 0 Then
+                    If TypeColumn >= ColumnCount Then
                         ds1 = loai
                         x += rec1.Width
                         ' Text cells are inset 3 pixels from the left and 1 pixel from the top.
                         ' The full cell rectangle is rebuilt afterwards only to place the
                         ' right-hand grid line.
-                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(_rightMargin) - 3, h - 1)
+                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TypeColumn) - 3, h - 1)
                         If ds1 <> "" Then
                             ' These types show their label in blue in the Separators.czs font; any
                             ' other non-empty type uses the cell font in black.
@@ -218,18 +218,18 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, rec.Format)
                             End If
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(_rightMargin), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(TypeColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If
 
-                If _columnWidths2(_bottomMargin) > 0 Then
-                    If _bottomMargin >= ColumnCount Then
+                If _columnWidths2(DescriptionColumn) > 0 Then
+                    If DescriptionColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85424)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
-                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(_bottomMargin) - 3, h - 1)
+                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(DescriptionColumn) - 3, h - 1)
                         If ds1 <> "" Then
                             ' For a row with no type, the colour comes from how the value ends:
                             ' brown when it ends with this suffix, blue otherwise.
@@ -249,7 +249,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, rec.Format)
                             End If
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(_bottomMargin), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(DescriptionColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If

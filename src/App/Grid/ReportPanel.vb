@@ -84,10 +84,10 @@ Partial Friend Class ReportPanel
     Private _graphics As Graphics
     Private _canvasSize As Size
     Friend TotalWidth As Integer
-    Friend FooterHeight As Integer
+    Friend HeaderHeight As Integer
     Friend MaxHeight As Integer
     Private _scrollOffset As Integer
-    Friend CurrentIndex As Integer
+    Friend FirstDataRow As Integer
     Private _isDirty As Boolean
     Friend _columnWidths As Integer()
     Friend _columnWidths2 As Integer()
@@ -111,10 +111,10 @@ Partial Friend Class ReportPanel
     Private _borderPen As Pen
     Private _borderPen2 As Pen
     Private _painter As SheetRenderer
-    Friend TargetIndex As Integer
-    Friend _minWidth As Integer
-    Friend _rightMargin As Integer
-    Friend _bottomMargin As Integer
+    Friend StatusColumn As Integer
+    Friend FirstDataColumn As Integer
+    Friend TypeColumn As Integer
+    Friend DescriptionColumn As Integer
     Friend RowLimit As Integer
     Friend LeadColumn As Integer
     Friend SecondColumn As Integer
@@ -153,7 +153,7 @@ Partial Friend Class ReportPanel
     Private _backupImage As Bitmap
     Private _focusRectangle As Rectangle
     Friend _totalRows As Integer
-    Friend PendingIndex As Integer
+    Friend LastColumn As Integer
     Friend _selectedCount As Integer
     Private _headerBrush As SolidBrush
     Private _selectionBrush As SolidBrush
@@ -161,7 +161,7 @@ Partial Friend Class ReportPanel
     Friend PreviousCell As TableCell
     Private _dragStart As Point
     Private _inputText As String
-    Friend SavedIndex As Integer
+    Friend TopRow As Integer
     Friend _pendingHeight As Integer
     Private _frameCounter As Integer
     Friend ColumnCount As Integer
