@@ -1,7 +1,7 @@
 Namespace Formulas
 Friend Class FormulaPanel
 
-    Private Sub GridTL1_RowsLoaded(ByVal address As String, ByVal row As DataRow, ByVal sourceCell As Grid.TableCell) Handles GridTL1.RowsLoaded
+    Private Sub GridTL1_CellChanged(ByVal address As String, ByVal row As DataRow, ByVal sourceCell As Grid.TableCell) Handles GridTL1.CellChanged
         Try
             UFormulaBar1.SetAddressText(address)
             Dim formulaText As String
@@ -17,7 +17,7 @@ Friend Class FormulaPanel
             formulaText = CStr(cell.Value())
             UFormulaBar1.SetFormulaText(formulaText)
         Catch ex As Exception
-            ' Errors are logged, not rethrown, so none escape into the grid's RowsLoaded event.
+            ' Errors are logged, not rethrown, so none escape into the grid's CellChanged event.
             Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(92632), "")
         End Try
     End Sub

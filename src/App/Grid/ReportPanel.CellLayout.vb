@@ -10,9 +10,9 @@ Namespace App.Grid
         Inherits UserControl
 
         Friend Event SelectionChanged As ActionHandler
-        Friend Event RowsLoaded As CellChangedHandler
+        Friend Event CellChanged As CellChangedHandler
 
-        Private Sub PaintRows2(ByRef g As Graphics, ByRef top As Integer)
+        Private Sub PaintDataRows(ByRef g As Graphics, ByRef top As Integer)
             If _dataTable Is Nothing Then
                 Return
             End If

@@ -12,7 +12,7 @@ Namespace App.Grid
         ''' TotalWidth, and moves rowTop down by both band heights. rows(0) gives the top band texts
         ''' and the group captions; rows(1) gives the bottom band texts under each group.
         ''' </summary>
-        Private Sub PaintRows(ByRef e As Graphics, ByRef rowTop As Integer)
+        Private Sub PaintHeadingRows(ByRef e As Graphics, ByRef rowTop As Integer)
             Dim spanWidth, x As Integer
             Dim rows() As DataRow
             Dim cell As TableCell
@@ -71,9 +71,9 @@ Namespace App.Grid
                     End If
                 End With
             Next
-            ' Both bands are at least MaxHeight tall, even when every text is empty.
-            If topHeight < MaxHeight Then topHeight = MaxHeight
-            If bottomHeight < MaxHeight Then bottomHeight = MaxHeight
+            ' Both bands are at least LineHeight tall, even when every text is empty.
+            If topHeight < LineHeight Then topHeight = LineHeight
+            If bottomHeight < LineHeight Then bottomHeight = LineHeight
 
             With rows(0)
                 cellHeight = CInt(.Item(StringTable.GetString(85074)))
@@ -89,7 +89,7 @@ Namespace App.Grid
                     End If
                 Next
                 cellHeight = tallest
-                If cellHeight < MaxHeight Then cellHeight = MaxHeight
+                If cellHeight < LineHeight Then cellHeight = LineHeight
                 ' Drawing moves left to right from TotalWidth. The strip from 0 to TotalWidth is
                 ' covered by the _painter rows added at the end.
                 x = TotalWidth

@@ -105,7 +105,7 @@ Partial Friend Class ReportPanel
                         End If
                     End If
                 ElseIf Cursor.Row() > 0 Then
-                    RaiseEvent RowsLoaded(CStr(Cursor.RowSpan()) & StringTable.GetString(87464) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87476), FindRow(Cursor.Row()), Cursor)
+                    RaiseEvent CellChanged(CStr(Cursor.RowSpan()) & StringTable.GetString(87464) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87476), FindRow(Cursor.Row()), Cursor)
                 End If
             End If
         End If
@@ -166,14 +166,14 @@ Partial Friend Class ReportPanel
                         If CountRows() > 0 Then
                             If Cursor IsNot Nothing Then
                                 If Cursor.Row() > 4 Then
-                                    RaiseEvent RowsLoaded(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
+                                    RaiseEvent CellChanged(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
                                 End If
                             End If
                         End If
                     ElseIf CountRows() > 0 Then
                         If Cursor IsNot Nothing Then
                             If Cursor.Row() > 4 Then
-                                RaiseEvent RowsLoaded(CStr(Cursor.RowSpan()) & StringTable.GetString(87512) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87524), FindRow(Cursor.Row()), Cursor)
+                                RaiseEvent CellChanged(CStr(Cursor.RowSpan()) & StringTable.GetString(87512) & CStr(Cursor.ColumnSpan()) & StringTable.GetString(87524), FindRow(Cursor.Row()), Cursor)
                             End If
                         End If
                     End If
@@ -227,7 +227,7 @@ Partial Friend Class ReportPanel
                     If Cursor IsNot Nothing Then
                         If CountRows() > 0 Then
                             If Cursor.Row() >= 0 Then
-                                RaiseEvent RowsLoaded(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
+                                RaiseEvent CellChanged(ColumnNames2.ToColumnName(Cursor.Column()) & CStr(Cursor.Row() + 1), FindRow(Cursor.Row()), Cursor)
                             End If
                         End If
                     End If

@@ -22,7 +22,7 @@ Namespace App.Grid
             _painter = New SheetRenderer
             TotalWidth = 40
             HeaderHeight = 20
-            MaxHeight = 20
+            LineHeight = 20
             GridFont = New Font("Arial", 9.0!)
             _italicFont = New Font("Arial", 9.0!, FontStyle.Italic)
             _headerFont = New Font("Arial", 8.25!)
@@ -93,8 +93,8 @@ Namespace App.Grid
                 Dim top As Integer = HeaderHeight
                 If _dataTable IsNot Nothing Then
                     PaintTitleRows(top)
-                    PaintRows(_graphics, top)
-                    PaintRows2(_graphics, top)
+                    PaintHeadingRows(_graphics, top)
+                    PaintDataRows(_graphics, top)
                 End If
                 _painter._rowCount = _painter._lastRowIndex + 1
                 _isDirty = True
@@ -120,7 +120,7 @@ Namespace App.Grid
                 If id >= 0 AndAlso id <= 2 Then
                     cell.Load(id, FirstDataColumn, ValueConverter.ToText(row(FirstDataColumn), ""))
                     Dim height As Integer = CInt(_graphics.MeasureString(ValueConverter.ToText(cell.Value, ""), cell.Font, Math.Max(width, 1)).Height) + 4
-                    If height < MaxHeight Then height = MaxHeight
+                    If height < LineHeight Then height = LineHeight
                     cell.Bounds = New Rectangle(left, top, width, height)
                     cell.Draw(_graphics)
                     _painter.AddRow(id, New Rectangle(0, top, TotalWidth, height))

@@ -95,16 +95,16 @@ Namespace App.Grid
                         maxh = h
                     End If
                 End If
-                ' MaxHeight is the floor for the row height, so a row with short or empty text is
+                ' LineHeight is the floor for the row height, so a row with short or empty text is
                 ' still one standard line high.
-                If maxh < MaxHeight Then
-                    maxh = MaxHeight
+                If maxh < LineHeight Then
+                    maxh = LineHeight
                 End If
                 h = maxh
 
                 ' Two-part values are measured here before they are split, as one string. Below,
-                ' the new value is drawn at y + MaxHeight with height MaxHeight - 1, so it stays
-                ' inside the row only when h is at least twice MaxHeight.
+                ' the new value is drawn at y + LineHeight with height LineHeight - 1, so it stays
+                ' inside the row only when h is at least twice LineHeight.
                 For i As Integer = RangeStart To GroupFourthColumn
                     ds1 = ValueConverter.ToText(c(i), "")
                     rec.Load(1, 1, ds1)
@@ -116,8 +116,8 @@ Namespace App.Grid
                         End If
                     End If
                 Next
-                If maxh < MaxHeight Then
-                    maxh = MaxHeight
+                If maxh < LineHeight Then
+                    maxh = LineHeight
                 End If
                 h = maxh
 
@@ -262,7 +262,7 @@ Namespace App.Grid
                         ' Splitting an empty string gives a single empty element, so a blank value
                         ' takes the one-part path and draws nothing. With two or more parts, only
                         ' the first two are shown: the old value struck through in red on the
-                        ' first line, and the new one in blue one MaxHeight lower.
+                        ' first line, and the new one in blue one LineHeight lower.
                         s = Split(ds1, StringTable.GetString(85492))
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RowLimit) - 3, h - 1)
@@ -279,7 +279,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyv)
                             End If
                             ds1 = s(1)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RowLimit) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(RowLimit) - 3, LineHeight - 1)
                             ' Regular clears every style, so all columns drawn after this one use
                             ' a plain cell font, whatever style it had before.
                             oldFont = rec.Font
@@ -424,9 +424,9 @@ Namespace App.Grid
                             ' one with False; the Group columns pass True for both.
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwa, True, True)
                             x += rec1.Width
-                            ' The first line is limited to MaxHeight - 1 so that the
+                            ' The first line is limited to LineHeight - 1 so that the
                             ' struck-through value does not run into the line of the new value.
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -434,7 +434,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwa, False, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(RangeStart) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -464,7 +464,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -472,7 +472,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupStartColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -501,7 +501,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -509,7 +509,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupSecondColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -538,7 +538,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -546,7 +546,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupThirdColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -575,7 +575,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(0), 0.0), Separators.cwb, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -583,7 +583,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.cyw)
                             End If
                             ds1 = ValueConverter.GetColorText(ValueConverter.ToDouble(s(1), 0.0), Separators.cwb, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupFourthColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()

@@ -85,7 +85,7 @@ Partial Friend Class ReportPanel
     Private _canvasSize As Size
     Friend TotalWidth As Integer
     Friend HeaderHeight As Integer
-    Friend MaxHeight As Integer
+    Friend LineHeight As Integer
     Private _scrollOffset As Integer
     Friend FirstDataRow As Integer
     Private _isDirty As Boolean
