@@ -354,7 +354,7 @@ Namespace Grid
 			If Me._value Is Nothing Then Return
 			Me._renderedText = CStr(Me.Value)
 			Using brush As New SolidBrush(Me._foreColor)
-				g.DrawString(Me._renderedText, Me._font, brush, CType(Me._bounds, RectangleF), Me._format)
+				g.DrawString(Me._renderedText, Me._font, brush, Me._bounds, Me._format)
 			End Using
 		End Sub
 

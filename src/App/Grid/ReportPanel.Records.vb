@@ -252,7 +252,7 @@ Partial Friend Class ReportPanel
         Dim g As Graphics
         ' This draws on the PictureBox image itself; the second icon is a copy with a vertical
         ' line through the same centre point (4, 4).
-        _expandIcon = CType(CType(Me.Pic_ExpandBG, PictureBox).Image, Bitmap)
+        _expandIcon = CType(Me.Pic_ExpandBG.Image, Bitmap)
         g = Graphics.FromImage(_expandIcon)
         g.DrawLine(Pens.Black, 2, 4, 6, 4)
         g.Dispose()
