@@ -85,9 +85,9 @@ Partial Friend Class ReportPanel
             If rs Is Nothing Then Return
             If rs.Length = 0 Then Return
 
-            ' One cell is reused for every row, and each SetText replaces the text from the
+            ' One cell is reused for every row, and each Load replaces the text from the
             ' previous row.
-            Dim rk As New TableCell(-1, -1, 0, 0)
+            Dim cell As New TableCell(-1, -1, 0, 0)
             ' The bar's Maximum is the number of selected rows, and it advances by one per row.
             ' The loop sets Value to i + 1, so it ends exactly at Maximum.
             My.Forms.MainForm.ProgressBar1.Value = 0
@@ -97,8 +97,8 @@ Partial Friend Class ReportPanel
             For i As Integer = 0 To rs.Length - 1
                 r = rs(i)
                 cellText = ValueConverter.ToText(r(StringTable.GetString(88320)), "")
-                rk.Load(1, 1, cellText)
-                itemStr = ValueConverter.ToText(rk.Value, "").Trim.ToUpper
+                cell.Load(1, 1, cellText)
+                itemStr = ValueConverter.ToText(cell.Value, "").Trim.ToUpper
 
                 ' ClearCheckResults runs on the row in both branches before any mark is written. The
                 ' branches differ only in what goes into the flag column.
@@ -130,8 +130,8 @@ Partial Friend Class ReportPanel
                             refValue4 = ValueConverter.ToDouble(parts(7), 0)
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88464)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88476))
                             factor1 = ValueConverter.ToDouble(parts(0), 1)
                             ' An empty or unparsable factor already defaults to 1 here, and zero
@@ -140,28 +140,28 @@ Partial Friend Class ReportPanel
                             If factor1 = 0 Then factor1 = 1
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88484)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88496))
                             factor2 = ValueConverter.ToDouble(parts(0), 1)
                             If factor2 = 0 Then factor2 = 1
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88504)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88514))
                             factor3 = ValueConverter.ToDouble(parts(0), 1)
                             If factor3 = 0 Then factor3 = 1
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88522)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88538))
                             curItemStr = parts(0)
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88546)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88558))
                             ' Current values are divided by their factor so they can be compared
                             ' with the catalogue values, which are taken as per-factor amounts.
@@ -170,22 +170,22 @@ Partial Friend Class ReportPanel
                             curValue1 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor1))
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88566)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88580))
                             ' This value is scaled by factor1, the same factor as the previous
                             ' one, not by factor2.
                             curValue2 = CDbl(IIf(factor1 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor1))
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88588)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88600))
                             curValue3 = CDbl(IIf(factor2 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor2))
 
                             cellText = ValueConverter.ToText(r(StringTable.GetString(88608)), "")
-                            rk.Load(1, 1, cellText)
-                            cellText = ValueConverter.ToText(rk.Value, "")
+                            cell.Load(1, 1, cellText)
+                            cellText = ValueConverter.ToText(cell.Value, "")
                             parts = Split(cellText, StringTable.GetString(88618))
                             curValue4 = CDbl(IIf(factor3 = 0, 0, ValueConverter.ToDouble(parts(0), 0) / factor3))
 
