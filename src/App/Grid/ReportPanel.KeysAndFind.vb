@@ -11,15 +11,15 @@ Namespace App.Grid
                 Select Case e.KeyCode
                     Case Keys.Enter
                         e.SuppressKeyPress = True
-                        ' The edit is committed first, so the page append sees the edited value.
+                        ' The edit is committed first, so MoveDown sees the edited value.
                         If _isEditing Then
                             CommitEdit()
                         End If
-                        AppendPage()
+                        MoveDown()
                         Exit Sub
                     Case Keys.Escape
                         If _isEditing Then
-                            fwb()
+                            CancelEdit()
                         End If
                         Exit Sub
                     Case Keys.PageUp
@@ -53,18 +53,18 @@ Namespace App.Grid
                     Case Keys.End
                         If Not _isEditing Then
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncVerticalScroll()
+                                MoveToLastCell()
                             Else
-                                SyncHorizontalEnd()
+                                MoveToLastColumn()
                             End If
                         End If
                         Exit Sub
                     Case Keys.Home
                         If Not _isEditing Then
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncPageToIndex()
+                                MoveToFirstCell()
                             Else
-                                SyncHorizontalStart()
+                                MoveToFirstColumn()
                             End If
                         End If
                         Exit Sub
@@ -75,9 +75,9 @@ Namespace App.Grid
                             e.SuppressKeyPress = True
                             CommitEdit()
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncHorizontalStart()
+                                MoveToFirstColumn()
                             Else
-                                RemoveEmptyPages()
+                                MoveLeft()
                             End If
                         End If
                         Exit Sub
@@ -91,7 +91,7 @@ Namespace App.Grid
                         If My.Computer.Keyboard.CtrlKeyDown Then
                             ResetToFirstRow()
                         Else
-                            TrimPages()
+                            MoveUp()
                         End If
                         Exit Sub
                     Case Keys.Right
@@ -99,9 +99,9 @@ Namespace App.Grid
                             e.SuppressKeyPress = True
                             CommitEdit()
                             If My.Computer.Keyboard.CtrlKeyDown Then
-                                SyncHorizontalEnd()
+                                MoveToLastColumn()
                             Else
-                                RebuildPages()
+                                MoveRight()
                             End If
                         End If
                         Exit Sub
@@ -111,14 +111,14 @@ Namespace App.Grid
                             CommitEdit()
                         End If
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            SyncVerticalToEnd()
+                            MoveToLastRow()
                         Else
-                            AppendPage()
+                            MoveDown()
                         End If
                         Exit Sub
                     ' Delete clears like Ctrl+X, without the copy.
                     Case Keys.Delete
-                        fwi(True)
+                        ClearSelection(True)
                         RepaintGrid()
                         Exit Sub
                     ' Without Ctrl, the letter keys C, F, V, X, Y and Z fall through to the typing
@@ -127,7 +127,7 @@ Namespace App.Grid
                     Case Keys.C
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            ApplyPendingUpdates()
+                            CopySelection()
                             Exit Sub
                         End If
                     Case Keys.F
@@ -145,21 +145,21 @@ Namespace App.Grid
                     Case Keys.V
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            LoadData()
+                            PasteClipboard()
                             RepaintGrid()
                             Exit Sub
                         End If
                     Case Keys.X
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            ExecuteStepF()
+                            CutSelection()
                             RepaintGrid()
                             Exit Sub
                         End If
                     Case Keys.Y
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            If fwk() Then
+                            If Redo() Then
                                 RepaintGrid()
                             End If
                             Exit Sub
@@ -167,7 +167,7 @@ Namespace App.Grid
                     Case Keys.Z
                         If _isEditing Then Exit Sub
                         If My.Computer.Keyboard.CtrlKeyDown Then
-                            If IsStepJReady() Then
+                            If Undo() Then
                                 RepaintGrid()
                             End If
                             Exit Sub
@@ -175,7 +175,7 @@ Namespace App.Grid
                     Case Keys.F2
                         If Not _isEditing Then
                             e.SuppressKeyPress = True
-                            fwa(True)
+                            BeginEdit(True)
                         End If
                         Exit Sub
                     ' F5 is swallowed with no action.
@@ -186,7 +186,7 @@ Namespace App.Grid
 
                 ' Reached only by keys the Select does not handle. Ctrl and Alt chords are
                 ' ignored.
-                If Not fvy() Then
+                If Not IsEditBlocked() Then
                     If My.Computer.Keyboard.CtrlKeyDown Then Exit Sub
                     If My.Computer.Keyboard.AltKeyDown Then Exit Sub
                     ' The spans are reset before the bounds are computed, because the rectangle is
@@ -194,7 +194,7 @@ Namespace App.Grid
                     Cursor.RowSpan = 1
                     Cursor.ColumnSpan = 1
                     Cursor.Bounds = _painter.GetRangeBounds(Cursor)
-                    fwa(False)
+                    BeginEdit(False)
                 End If
             Catch ex As Exception
                 Logging.ErrorLogger.LogError(ex, Resources2.StringTable.GetString(90796), "")

@@ -25,17 +25,17 @@ Partial Friend Class ReportPanel
             If _dataTable.Columns.Count = 0 Then Exit Sub
             If Not _dataTable.Columns.Contains(StringTable.GetString(89622)) Then Exit Sub
             ' The data steps run before the filters so the filters mark the freshly filled rows.
-            ProcessImport(e)
-            PopulateRows(e)
-            RunBatchUpdate()
+            CheckAgainstCatalogue(e)
+            CheckGroupTotals(e)
+            FillDownValues()
             ' A filter is run here only when its box is unchecked, to mark the matching rows with
             ' -1. Checked boxes need no pass because the rows are shown.
             If Not chkHienCV_ChuaTD.Checked Then ApplyUnansweredFilter(Nothing, Nothing)
             If Not chkHienCV_Dung.Checked Then ApplyCorrectFilter(Nothing, Nothing)
             If Not chkHienCV_Sai.Checked Then ApplyWrongFilter(Nothing, Nothing)
-            ' This runs again even when all three boxes are checked, so the row filter and repaint
+            ' This runs again even when all three boxes are checked, so the group visibility and repaint
             ' always happen once after a refresh.
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RepaintGrid()
         Catch ex As Exception
             ErrorLogger.LogError(ex, StringTable.GetString(89642), "")
@@ -44,7 +44,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Friend Sub FillRowValues(Optional ByVal e As DataRow = Nothing)
+    Friend Sub ClearCheckResults(Optional ByVal e As DataRow = Nothing)
         Dim parts() As String
         Dim temprows() As DataRow
         Dim cell As TableCell
@@ -113,11 +113,11 @@ Partial Friend Class ReportPanel
             If temprows.Length = 0 Then Exit Sub
             For i As Integer = 0 To temprows.Length - 1
                 ' A checked box writes 0 and an unchecked box writes -1 to every matching row.
-                ' Only then are the filter, key map and repaint rebuilt from those flags.
+                ' Only then are the group visibility, key map and repaint rebuilt from those flags.
                 temprows(i)(StringTable.GetString(89958)) = IIf(chkHienCV_Dung.Checked, 0, -1)
             Next
             temprows = Nothing
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RebuildKeyMap(0)
             RepaintGrid()
         Catch ex As Exception
@@ -137,7 +137,7 @@ Partial Friend Class ReportPanel
                 temprows(i)(StringTable.GetString(90086)) = IIf(chkHienCV_Sai.Checked, 0, -1)
             Next
             temprows = Nothing
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RebuildKeyMap(0)
             RepaintGrid()
         Catch ex As Exception
@@ -157,7 +157,7 @@ Partial Friend Class ReportPanel
                 temprows(i)(StringTable.GetString(90218)) = IIf(chkHienCV_ChuaTD.Checked, 0, -1)
             Next
             temprows = Nothing
-            ApplyRowFilter()
+            UpdateGroupVisibility()
             RebuildKeyMap(0)
             RepaintGrid()
         Catch ex As Exception
@@ -167,12 +167,12 @@ Partial Friend Class ReportPanel
 #End Region
 
 #Region "Di chuyen o"
-    Private Sub SyncPageToIndex()
+    Private Sub MoveToFirstCell()
         Try
-            Cursor.Row = CurrentIndex
-            Cursor.Column = TargetIndex
-            SavedIndex = CurrentIndex
-            ColumnCount = TargetIndex
+            Cursor.Row = FirstDataRow
+            Cursor.Column = StatusColumn
+            TopRow = FirstDataRow
+            ColumnCount = StatusColumn
             IsVerticalUpdate = True
             VScrollBar1.Value = 0
             IsVerticalUpdate = False
@@ -185,14 +185,14 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncVerticalScroll()
+    Private Sub MoveToLastCell()
         Try
             ' This needs at least three row keys, or the index is out of range and the call only
             ' logs. With 10 keys the cell goes to key 9, the top row to key 7, and the scroll
             ' value to 7.
             Cursor.Row = _painter._rowKeys(_painter.RowKeyCount - 1)
-            Cursor.Column = PendingIndex
-            SavedIndex = _painter._rowKeys(_painter.RowKeyCount - 3)
+            Cursor.Column = LastColumn
+            TopRow = _painter._rowKeys(_painter.RowKeyCount - 3)
             ColumnCount = _painter._columnKeys(_painter.ColumnKeyCount - 3)
             IsVerticalUpdate = True
             VScrollBar1.Value = _painter.RowKeyCount - 3
@@ -208,8 +208,8 @@ Partial Friend Class ReportPanel
 
     Private Sub ResetToFirstRow()
         Try
-            Cursor.Row = CurrentIndex
-            SavedIndex = CurrentIndex
+            Cursor.Row = FirstDataRow
+            TopRow = FirstDataRow
             IsVerticalUpdate = True
             VScrollBar1.Value = 0
             IsVerticalUpdate = False
@@ -219,10 +219,10 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncVerticalToEnd()
+    Private Sub MoveToLastRow()
         Try
             Cursor.Row = _painter._rowKeys(_painter.RowKeyCount - 1)
-            SavedIndex = _painter._rowKeys(_painter.RowKeyCount - 3)
+            TopRow = _painter._rowKeys(_painter.RowKeyCount - 3)
             IsVerticalUpdate = True
             VScrollBar1.Value = _painter.RowKeyCount - 3
             IsVerticalUpdate = False
@@ -236,7 +236,7 @@ Partial Friend Class ReportPanel
     ''' Moves left to the nearest column with width above zero. If none is found, the column stays
     ''' put, but its bounds are still recomputed.
     ''' </summary>
-    Private Sub RemoveEmptyPages()
+    Private Sub MoveLeft()
         Dim i As Integer
         Try
             If Cursor Is Nothing Then Exit Sub
@@ -254,7 +254,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub RebuildPages()
+    Private Sub MoveRight()
         Dim i As Integer
         Try
             If Cursor Is Nothing Then Exit Sub
@@ -274,7 +274,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub TrimPages()
+    Private Sub MoveUp()
         Try
             If Cursor Is Nothing Then Exit Sub
             ' Steps one row up without checking whether that row is visible. Row 0 is the stop.
@@ -287,7 +287,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub AppendPage()
+    Private Sub MoveDown()
         Try
             If Cursor Is Nothing Then Exit Sub
             ' GetLastId() is the bottom stop for stepping down.
@@ -300,7 +300,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncHorizontalStart()
+    Private Sub MoveToFirstColumn()
         Try
             ' The first column key becomes both the remembered column and the cell column, and the
             ' scroll bar returns to 0.
@@ -315,7 +315,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Private Sub SyncHorizontalEnd()
+    Private Sub MoveToLastColumn()
         Try
             ' This needs at least three column keys. The third-last key is remembered, and the
             ' cell goes to the last key.

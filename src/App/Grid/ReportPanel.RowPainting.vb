@@ -59,7 +59,7 @@ Namespace App.Grid
                 w = 0
                 For i As Integer = ColumnCount To TailThirdColumn
                     x += _columnWidths2(i)
-                    If i >= _bottomMargin And i <= GroupFourthColumn Then
+                    If i >= DescriptionColumn And i <= GroupFourthColumn Then
                         w += _columnWidths2(i)
                     End If
                 Next
@@ -75,7 +75,7 @@ Namespace App.Grid
                         ' rather than at its own column width.
                         h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(w, 100)).Height)
                     Else
-                        h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(_bottomMargin), 100)).Height)
+                        h = CInt(e.MeasureString(ds1, _italicFont, New SizeF(_columnWidths2(DescriptionColumn), 100)).Height)
                     End If
                 End If
                 ' When the description is empty, h still holds the stored height read at the top,
@@ -95,16 +95,16 @@ Namespace App.Grid
                         maxh = h
                     End If
                 End If
-                ' MaxHeight is the floor for the row height, so a row with short or empty text is
+                ' LineHeight is the floor for the row height, so a row with short or empty text is
                 ' still one standard line high.
-                If maxh < MaxHeight Then
-                    maxh = MaxHeight
+                If maxh < LineHeight Then
+                    maxh = LineHeight
                 End If
                 h = maxh
 
                 ' Two-part values are measured here before they are split, as one string. Below,
-                ' the new value is drawn at y + MaxHeight with height MaxHeight - 1, so it stays
-                ' inside the row only when h is at least twice MaxHeight.
+                ' the new value is drawn at y + LineHeight with height LineHeight - 1, so it stays
+                ' inside the row only when h is at least twice LineHeight.
                 For i As Integer = RangeStart To GroupFourthColumn
                     ds1 = ValueConverter.ToText(c(i), "")
                     rec.Load(1, 1, ds1)
@@ -116,8 +116,8 @@ Namespace App.Grid
                         End If
                     End If
                 Next
-                If maxh < MaxHeight Then
-                    maxh = MaxHeight
+                If maxh < LineHeight Then
+                    maxh = LineHeight
                 End If
                 h = maxh
 
@@ -154,10 +154,10 @@ Namespace App.Grid
                 x = TotalWidth
                 rec1 = New Rectangle(0, 0, 0, 0)
 
-                If _columnWidths2(TargetIndex) > 0 Then
-                    If TargetIndex >= ColumnCount Then
+                If _columnWidths2(StatusColumn) > 0 Then
+                    If StatusColumn >= ColumnCount Then
                         x += rec1.Width
-                        rec1 = New Rectangle(x, y + 1, _columnWidths2(TargetIndex), h - 1)
+                        rec1 = New Rectangle(x, y + 1, _columnWidths2(StatusColumn), h - 1)
                         ' These four types, an empty type and an unrecognised status all leave the
                         ' icon cell blank, but its grid line is still drawn.
                         If loai = StringTable.GetString(85246) Or loai = StringTable.GetString(85254) Or loai = StringTable.GetString(85264) Or loai = StringTable.GetString(85270) Then
@@ -177,38 +177,38 @@ Namespace App.Grid
                             If img IsNot Nothing Then
                                 ' The icon is drawn at its own size, shifted by half the spare
                                 ' column width and placed 2 pixels below the row top.
-                                e.DrawImage(img, TotalWidth + (_columnWidths2(TargetIndex) - img.Width) \ 2, y + 2)
+                                e.DrawImage(img, TotalWidth + (_columnWidths2(StatusColumn) - img.Width) \ 2, y + 2)
                             End If
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(TargetIndex), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(StatusColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If
 
-                If _columnWidths2(_minWidth) > 0 Then
-                    If _minWidth >= ColumnCount Then
+                If _columnWidths2(FirstDataColumn) > 0 Then
+                    If FirstDataColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85376)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
-                        rec1 = New Rectangle(x, y + 1, _columnWidths2(_minWidth), h - 1)
+                        rec1 = New Rectangle(x, y + 1, _columnWidths2(FirstDataColumn), h - 1)
                         ' A value equal to this marker is left blank rather than printed.
                         If ds1 <> StringTable.GetString(85386) Then
                             e.DrawString(ds1, rec.Font, Brushes.Black, rec1, Separators.TopLeftFormat)
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(_minWidth), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(FirstDataColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If
 
-                If _columnWidths2(_rightMargin) > 0 Then
-                    If _rightMargin >= ColumnCount Then
+                If _columnWidths2(TypeColumn) > 0 Then
+                    If TypeColumn >= ColumnCount Then
                         ds1 = loai
                         x += rec1.Width
                         ' Text cells are inset 3 pixels from the left and 1 pixel from the top.
                         ' The full cell rectangle is rebuilt afterwards only to place the
                         ' right-hand grid line.
-                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(_rightMargin) - 3, h - 1)
+                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(TypeColumn) - 3, h - 1)
                         If ds1 <> "" Then
                             ' These types show their label in blue in Separators.LabelFont; any
                             ' other non-empty type uses the cell font in black.
@@ -218,18 +218,18 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, rec.Format)
                             End If
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(_rightMargin), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(TypeColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If
 
-                If _columnWidths2(_bottomMargin) > 0 Then
-                    If _bottomMargin >= ColumnCount Then
+                If _columnWidths2(DescriptionColumn) > 0 Then
+                    If DescriptionColumn >= ColumnCount Then
                         ds1 = ValueConverter.ToText(c(StringTable.GetString(85424)), "")
                         rec.Load(1, 1, ds1)
                         ds1 = CStr(rec.Value)
                         x += rec1.Width
-                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(_bottomMargin) - 3, h - 1)
+                        rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(DescriptionColumn) - 3, h - 1)
                         If ds1 <> "" Then
                             ' For a row with no type, the colour comes from how the value ends:
                             ' brown when it ends with this suffix, blue otherwise.
@@ -249,7 +249,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Black, rec1, rec.Format)
                             End If
                         End If
-                        rec1 = New Rectangle(x, y, _columnWidths2(_bottomMargin), h)
+                        rec1 = New Rectangle(x, y, _columnWidths2(DescriptionColumn), h)
                         e.DrawLine(Pens.Black, rec1.Right, rec1.Top, rec1.Right, rec1.Bottom)
                     End If
                 End If
@@ -262,7 +262,7 @@ Namespace App.Grid
                         ' Splitting an empty string gives a single empty element, so a blank value
                         ' takes the one-part path and draws nothing. With two or more parts, only
                         ' the first two are shown: the old value struck through in red on the
-                        ' first line, and the new one in blue one MaxHeight lower.
+                        ' first line, and the new one in blue one LineHeight lower.
                         s = Split(ds1, StringTable.GetString(85492))
                         x += rec1.Width
                         rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RowLimit) - 3, h - 1)
@@ -279,7 +279,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopLeftFormat)
                             End If
                             ds1 = s(1)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RowLimit) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(RowLimit) - 3, LineHeight - 1)
                             ' Regular clears every style, so all columns drawn after this one use
                             ' a plain cell font, whatever style it had before.
                             oldFont = rec.Font
@@ -424,9 +424,9 @@ Namespace App.Grid
                             ' one with False; the Group columns pass True for both.
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.RangeDecimals, True, True)
                             x += rec1.Width
-                            ' The first line is limited to MaxHeight - 1 so that the
+                            ' The first line is limited to LineHeight - 1 so that the
                             ' struck-through value does not run into the line of the new value.
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(RangeStart) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -434,7 +434,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.RangeDecimals, False, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(RangeStart) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(RangeStart) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -464,7 +464,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupStartColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -472,7 +472,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupStartColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupStartColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -501,7 +501,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupSecondColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -509,7 +509,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupSecondColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupSecondColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -538,7 +538,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupThirdColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -546,7 +546,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupThirdColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupThirdColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()
@@ -575,7 +575,7 @@ Namespace App.Grid
                         Else
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(0), 0.0), Separators.GroupDecimals, True, True)
                             x += rec1.Width
-                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + 1, _columnWidths2(GroupFourthColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Strikeout)
                             oldFont.Dispose()
@@ -583,7 +583,7 @@ Namespace App.Grid
                                 e.DrawString(ds1, rec.Font, Brushes.Red, rec1, Separators.TopRightFormat)
                             End If
                             ds1 = ValueConverter.NumberToString(ValueConverter.ToDouble(s(1), 0.0), Separators.GroupDecimals, True, True)
-                            rec1 = New Rectangle(x + 3, y + MaxHeight + 1, _columnWidths2(GroupFourthColumn) - 3, MaxHeight - 1)
+                            rec1 = New Rectangle(x + 3, y + LineHeight + 1, _columnWidths2(GroupFourthColumn) - 3, LineHeight - 1)
                             oldFont = rec.Font
                             rec.Font = New Font(oldFont, FontStyle.Regular)
                             oldFont.Dispose()

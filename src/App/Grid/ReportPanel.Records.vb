@@ -171,7 +171,7 @@ Partial Friend Class ReportPanel
         _dataTable.AcceptChanges()
     End Sub
 
-    Friend Sub EditRecord(Optional ByVal askPlacement As Boolean = False)
+    Friend Sub InsertRowsAtCursor(Optional ByVal askPlacement As Boolean = False)
         Dim offset As Integer
         Dim dialog As RowPlacementDialog
         Try
@@ -200,7 +200,7 @@ Partial Friend Class ReportPanel
         End Try
     End Sub
 
-    Friend Sub ConfirmAndSave()
+    Friend Sub DeleteSelectedRows()
         Try
             If Cursor Is Nothing Then
                 Exit Sub
@@ -252,7 +252,7 @@ Partial Friend Class ReportPanel
         Dim g As Graphics
         ' This draws on the PictureBox image itself; the second icon is a copy with a vertical
         ' line through the same centre point (4, 4).
-        _expandIcon = CType(CType(Me.Pic_ExpandBG, PictureBox).Image, Bitmap)
+        _expandIcon = CType(Me.Pic_ExpandBG.Image, Bitmap)
         g = Graphics.FromImage(_expandIcon)
         g.DrawLine(Pens.Black, 2, 4, 6, 4)
         g.Dispose()
@@ -265,10 +265,10 @@ Partial Friend Class ReportPanel
 
     ''' <summary>
     ''' Fills and outlines the header band across the full width and the left column down the full
-    ''' height, then separates them with a line at FooterHeight.
+    ''' height, then separates them with a line at HeaderHeight.
     ''' </summary>
     Private Sub PaintGrid()
-        Dim area As New Rectangle(0, 0, _canvasSize.Width, FooterHeight)
+        Dim area As New Rectangle(0, 0, _canvasSize.Width, HeaderHeight)
         Using brush As New SolidBrush(FillColor)
             _graphics.FillRectangle(brush, area)
             _graphics.DrawRectangle(_borderPen2, area)
@@ -276,7 +276,7 @@ Partial Friend Class ReportPanel
             _graphics.FillRectangle(brush, area)
             _graphics.DrawRectangle(_borderPen2, area)
         End Using
-        _graphics.DrawLine(_borderPen2, 1, FooterHeight, TotalWidth - 1, FooterHeight)
+        _graphics.DrawLine(_borderPen2, 1, HeaderHeight, TotalWidth - 1, HeaderHeight)
     End Sub
 
 #End Region
