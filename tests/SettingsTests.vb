@@ -88,7 +88,7 @@ Public Class SettingsTests
         Dim doc As Cache.EntryIndex = store.Document
         ' The wage accessors read records by their keys; put one record under each key they read.
         For Each id As Integer In New Integer() {5434, 5524, 5794, 5822, 5934, 5960}
-            doc.AddEntry(StringTable.GetString(id), New Records2.SegmentRecord(""))
+            doc.AddEntry(StringTable.GetString(id), New Records.SegmentRecord(""))
         Next
         doc.GetEntry(StringTable.GetString(5434)).SetSegment6("0.5")
         doc.GetEntry(StringTable.GetString(5524)).SetSegment6("0.2")
@@ -213,8 +213,8 @@ Public Class SettingsTests
         Assert.True(New App.Model.ModelNode("").GetFlag(True))
         Assert.NotNull(New j.TextValue("").GetConfig())
         Assert.Equal("", New j.TextValue("a" & Sep() & "b").GetValueText())
-        Assert.Equal("", New Records2.SegmentRecord("").GetSegment4())
-        Assert.Equal("", New Records2.SegmentRecord("1" & Sep() & "2").GetSegment10())
+        Assert.Equal("", New Records.SegmentRecord("").GetSegment4())
+        Assert.Equal("", New Records.SegmentRecord("1" & Sep() & "2").GetSegment10())
     End Sub
 
     <Fact>

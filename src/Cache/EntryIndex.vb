@@ -1,4 +1,4 @@
-Imports Records2
+Imports Records
 
 Namespace Cache
     Friend Class EntryIndex

@@ -7,7 +7,7 @@ Imports Zendaria.Enums
 Imports j
 Imports Logging
 Imports Pricing
-Imports Records2
+Imports Records
 Imports Reporting
 Imports Resources2
 Imports Security

@@ -26,8 +26,8 @@ Namespace v
         Public Sub New(ByVal table As Hashtable, ByVal flag As Boolean)
             If table Is Nothing Then Return
             For Each entry As DictionaryEntry In table
-                If TypeOf entry.Value Is Records2.SegmentRecord Then
-                    _values(CStr(entry.Key)) = DirectCast(entry.Value, Records2.SegmentRecord).ComposeText()
+                If TypeOf entry.Value Is Records.SegmentRecord Then
+                    _values(CStr(entry.Key)) = DirectCast(entry.Value, Records.SegmentRecord).ComposeText()
                 Else
                     _values(CStr(entry.Key)) = Convert.ToString(entry.Value)
                 End If

@@ -1,6 +1,6 @@
 Imports Reporting
 
-Namespace Records2
+Namespace Records
 ''' <summary>
 ''' Holds ten text fields. SegmentN accessors follow the constructor order: Segment1 is maSo and
 ''' Segment10 is expressionCMd.
