@@ -126,13 +126,13 @@ Public Class SettingsTests
         ' A list in the layout Items reads gives one node per known code.
         e.Values("DM2") = "Cement" & StringTable.GetString(7610) & "x" & StringTable.GetString(7616) & "VL01" & StringTable.GetString(7616) & "2"
         Assert.Single(e.Items("DM2"))
-        ' The same lists across templates: ComposeRecord adds the record where the key lives.
+        ' The same lists across templates: AddRecord adds the record where the key lives.
         Dim store As App.Settings.SettingsStore = TwoTemplates(Entry("A", Nothing, New String() {"DM1"}), Entry("B", Nothing, New String() {}))
-        Assert.True(store.ComposeRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
+        Assert.True(store.AddRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
         Assert.Contains("VL01", CStr(store.FindEntry("A").Values("DM1")))
         Assert.Equal("A", store.FindInheritedValue("DM1"))
         store.FindEntry("A").Values("DM1") = "Old" & StringTable.GetString(9110) & "VL01" & StringTable.GetString(9110) & "VL01" & StringTable.GetString(9104)
-        Assert.True(store.ComposeRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
+        Assert.True(store.AddRecord("DM1", "Cement", "VL01", 2, "kg", "VL", "", ""))
         Assert.DoesNotContain("Old", CStr(store.FindEntry("A").Values("DM1")))
     End Sub
 
@@ -141,8 +141,8 @@ Public Class SettingsTests
         Dim store As App.Settings.SettingsStore = TwoTemplates(
             Entry("A", New String() {"a" & Sep() & "Wall plaster", "a" & Sep() & "Floor tiles"}, New String() {"VL01"}),
             Entry("B", New String() {"b" & Sep() & "Wall paint"}, New String() {"NC01"}))
-        Assert.Equal(New String() {"a" & Sep() & "Wall plaster", "b" & Sep() & "Wall paint"}, store.ParsePath("WALL"))
-        Assert.Single(store.FilterTokens("nc01"))
+        Assert.Equal(New String() {"a" & Sep() & "Wall plaster", "b" & Sep() & "Wall paint"}, store.FilterNames("WALL"))
+        Assert.Single(store.FilterChildNames("nc01"))
     End Sub
 
     <Fact>
@@ -244,10 +244,10 @@ Public Class SettingsTests
         Dim store As App.Settings.SettingsStore = TwoTemplates(
             Entry("A", New String() {"a" & Sep() & "one"}, New String() {"VL01"}),
             Entry("B", New String() {"b" & Sep() & "two"}, New String() {"NC01"}))
-        Assert.Equal(2, store.ParsePath("").Length)
-        Assert.All(store.ParsePath(""), Sub(line) Assert.NotNull(line))
-        Assert.Equal(2, store.FilterTokens("").Length)
-        Assert.All(store.FilterTokens(""), Sub(line) Assert.NotNull(line))
+        Assert.Equal(2, store.FilterNames("").Length)
+        Assert.All(store.FilterNames(""), Sub(line) Assert.NotNull(line))
+        Assert.Equal(2, store.FilterChildNames("").Length)
+        Assert.All(store.FilterChildNames(""), Sub(line) Assert.NotNull(line))
     End Sub
 
     <Fact>

@@ -452,7 +452,7 @@ Namespace App.Settings
         End Sub
 
         'Xác định danh sách các mẫu khớp với pattern
-        Public Function ParsePath(ByVal pattern As String) As String()
+        Public Function FilterNames(ByVal pattern As String) As String()
             Dim parts() As String
             Dim matches() As String
             Try
@@ -502,7 +502,7 @@ Namespace App.Settings
         ''' mode removes names that contain any of three markers, and any other mode keeps all
         ''' names. Filter throws on a Nothing list, and nothing here catches it.
         ''' </summary>
-        Public Function FilterTokens(ByVal text As String, Optional ByVal mode As String = "") As String()
+        Public Function FilterChildNames(ByVal text As String, Optional ByVal mode As String = "") As String()
             Dim lines() As String
             Dim tokens() As String
             lines = ChildNames()
@@ -906,7 +906,7 @@ Namespace App.Settings
         ''' Record layout is category, code, amount, unit, kind, note, extra. The key must exist in
         ''' the active entry's Cache, and the code must be non-blank and differ from the key.
         ''' </summary>
-        Public Function ComposeRecord(ByVal key As String, ByVal category As String, ByVal code As String, ByVal amount As Double, ByVal unit As String, ByVal kind As String, ByVal note As String, ByVal extra As String) As Boolean
+        Public Function AddRecord(ByVal key As String, ByVal category As String, ByVal code As String, ByVal amount As Double, ByVal unit As String, ByVal kind As String, ByVal note As String, ByVal extra As String) As Boolean
             Dim keys() As String
             Dim parts() As String
             Dim fields() As String
@@ -962,7 +962,7 @@ Namespace App.Settings
             End Try
         End Function
 
-        Public Function ParseRecord(ByVal key As String, ByVal code As String, ByVal value As String, ByVal kind As String) As Boolean
+        Public Function UpdateRecord(ByVal key As String, ByVal code As String, ByVal value As String, ByVal kind As String) As Boolean
             Dim keys() As String
             Dim records() As String
             Dim fields() As String
@@ -1030,11 +1030,11 @@ Namespace App.Settings
         End Function
 
         ''' <summary>
-        ''' Despite its name, this removes from every matching entry each record that starts with
+        ''' This removes from every matching entry each record that starts with
         ''' the marker and code prefix, then writes back what is left. It returns False as soon as
         ''' an entry's text is empty, and entries already visited stay modified.
         ''' </summary>
-        Public Function HasEntry(ByVal key As String, ByVal code As String) As Boolean
+        Public Function RemoveRecord(ByVal key As String, ByVal code As String) As Boolean
             Dim keys() As String
             Dim records() As String
             Dim text As String
