@@ -675,7 +675,7 @@ Namespace Payroll
         ''' Rebuilds the list without the entries that start with the marked code. Empty entries are
         ''' dropped too. Returns True even when nothing was removed.
         ''' </summary>
-        Public Function AppendValue(ByVal name As String, ByVal code As String) As Boolean
+        Public Function RemoveRecord(ByVal name As String, ByVal code As String) As Boolean
             Try
                 If name = "" Then Return False
                 If code = "" Then Return False
@@ -781,7 +781,7 @@ Namespace Payroll
         ''' whole inner field. The fourth kind drops lines holding any of three tokens. Any other
         ''' kind skips this step.
         ''' </summary>
-        Public Function SplitFilter(ByVal text As String, Optional ByVal kind As String = "") As String()
+        Public Function FilterSortedValues(ByVal text As String, Optional ByVal kind As String = "") As String()
             Dim result As String() = SortedValues
             Select Case kind
                 Case StringTable.GetString(7420)
@@ -1149,7 +1149,7 @@ Namespace Payroll
         ''' one. The row has 11 fields with the code in field 1, the field LoadFile keys Cache on.
         ''' Codes are stored as given, not upper-cased.
         ''' </summary>
-        Public Function ValidateRow(ByVal row As PriceCalculator) As Boolean
+        Public Function AddCacheRows(ByVal row As PriceCalculator) As Boolean
             Dim code, prefix, text As String
             Try
                 If row Is Nothing Then Return False
