@@ -228,7 +228,7 @@ Friend Class ModelNode
         End Try
     End Function
 
-    Public Function ProductOfChildren() As Double
+    Public Function SumNumber1TimesNumber3TimesFactor() As Double
         Try
             If Me.m_Children Is Nothing Then
                 Return 0
@@ -247,7 +247,7 @@ Friend Class ModelNode
         End Try
     End Function
 
-    Public Function SumChildProducts() As Double
+    Public Function SumNumber1TimesNumber5() As Double
         Try
             If Me.m_Children Is Nothing Then
                 Return 0
@@ -271,7 +271,7 @@ Friend Class ModelNode
             Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
                 Sum_1 = Me.SumNumber1TimesNumber3()
             Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
-                Sum_1 = Me.SumChildProducts()
+                Sum_1 = Me.SumNumber1TimesNumber5()
             Case Else
                 Sum_1 = Me.SumNumber1TimesNumber2()
         End Select
@@ -303,7 +303,7 @@ Friend Class ModelNode
             Case Zendaria.Enums.mEnums.GiaEnum.GiaTB
                 TT1 = GetNumber1() * Me.SumNumber1TimesNumber3()
             Case Zendaria.Enums.mEnums.GiaEnum.GiaHT
-                TT1 = GetNumber1() * Me.SumChildProducts()
+                TT1 = GetNumber1() * Me.SumNumber1TimesNumber5()
             Case Else
                 TT1 = GetNumber1() * Me.SumNumber1TimesNumber2()
         End Select
@@ -341,7 +341,7 @@ Friend Class ModelNode
         Return GetNumber5() - GetNumber3()
     End Function
 
-    Public Function CalcProductNumber5MinusNumber3() As Double
+    Public Function CalcNumber1TimesNumber5MinusNumber3() As Double
         Return GetNumber1() * (GetNumber5() - GetNumber3())
     End Function
 
