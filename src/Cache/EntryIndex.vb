@@ -15,14 +15,14 @@ Namespace Cache
         Public Function GetRootName() As String
             Return Me.mRootName
         End Function
-        Public Sub SetRootName(ByVal dec As String)
-            Me.mRootName = dec
+        Public Sub SetRootName(ByVal value As String)
+            Me.mRootName = value
         End Sub
         Public Function GetEntries() As Hashtable
             Return Me.mEntries
         End Function
-        Public Sub SetEntries(ByVal dec As Hashtable)
-            Me.mEntries = dec
+        Public Sub SetEntries(ByVal value As Hashtable)
+            Me.mEntries = value
         End Sub
 
         Public Function GetEntry(ByVal MaCauHoi As String) As SegmentRecord
@@ -47,17 +47,17 @@ Namespace Cache
         Public Function GetValue(ByVal MaCauHoi As String) As String
             If Me.mEntries Is Nothing Then Return Nothing
             If Me.mEntries.ContainsKey(MaCauHoi) = False Then Return Nothing
-            Dim cc As SegmentRecord = CType(mEntries.Item(key:=MaCauHoi), SegmentRecord)
-            If cc Is Nothing Then Return ""
-            Return cc.ComposeText()
+            Dim record As SegmentRecord = CType(mEntries.Item(key:=MaCauHoi), SegmentRecord)
+            If record Is Nothing Then Return ""
+            Return record.ComposeText()
         End Function
-        Public Sub SetValue(ByVal MaCauHoi As String, ByVal dec As String)
+        Public Sub SetValue(ByVal MaCauHoi As String, ByVal text As String)
             If Me.mEntries Is Nothing Then Me.mEntries = New Hashtable
-            Dim cc As SegmentRecord = New SegmentRecord(dec)
+            Dim record As SegmentRecord = New SegmentRecord(text)
             If Me.mEntries.ContainsKey(MaCauHoi) = True Then
-                Me.mEntries.Item(key:=MaCauHoi) = cc
+                Me.mEntries.Item(key:=MaCauHoi) = record
             Else
-                Me.mEntries.Add(key:=MaCauHoi, value:=cc)
+                Me.mEntries.Add(key:=MaCauHoi, value:=record)
             End If
         End Sub
 
@@ -71,30 +71,30 @@ Namespace Cache
         ''' </summary>
         Public Function GetKeys() As String()
             If Me.CountEntries() = 0 Then Return Nothing
-            Dim re((Me.CountEntries()) - 1) As String
-            Me.mEntries.Keys.CopyTo(re, 0)
-            Return re
+            Dim result((Me.CountEntries()) - 1) As String
+            Me.mEntries.Keys.CopyTo(result, 0)
+            Return result
         End Function
         Public Function GetEntryArray() As SegmentRecord()
             If Me.CountEntries() = 0 Then Return Nothing
-            Dim re((Me.CountEntries()) - 1) As SegmentRecord
-            Me.mEntries.Values.CopyTo(re, 0)
-            Return re
+            Dim result((Me.CountEntries()) - 1) As SegmentRecord
+            Me.mEntries.Values.CopyTo(result, 0)
+            Return result
         End Function
         Public Function GetValues() As String()
             Dim arr As SegmentRecord() = Nothing
-            Dim re As String() = Nothing
+            Dim result As String() = Nothing
 
             If Me.CountEntries() = 0 Then Return Nothing
             ReDim arr((Me.CountEntries()) - 1)
             Me.mEntries.Values.CopyTo(arr, 0)
-            ReDim re(0 To (arr.Length - 1))
+            ReDim result(0 To (arr.Length - 1))
 
             For i As Integer = 0 To arr.Length - 1
-                re(i) = If(arr(i) Is Nothing, "", arr(i).ComposeText())
+                result(i) = If(arr(i) Is Nothing, "", arr(i).ComposeText())
             Next
             arr = Nothing
-            Return re
+            Return result
         End Function
 
 
@@ -107,22 +107,22 @@ Namespace Cache
         ''' Keys the record by its own Segment4 value rather than a given code and replaces any
         ''' record already under it; an empty Segment4 is refused.
         ''' </summary>
-        Public Function StoreEntry(ByVal dec As SegmentRecord) As Boolean
-            If dec Is Nothing Then Return False
-            If dec.GetSegment4() = "" Then Return False
+        Public Function StoreEntry(ByVal record As SegmentRecord) As Boolean
+            If record Is Nothing Then Return False
+            If record.GetSegment4() = "" Then Return False
             If Me.mEntries Is Nothing Then Me.mEntries = New Hashtable
-            If Me.mEntries.ContainsKey(dec.GetSegment4()) = True Then
-                Me.mEntries.Item(key:=dec.GetSegment4()) = dec
+            If Me.mEntries.ContainsKey(record.GetSegment4()) = True Then
+                Me.mEntries.Item(key:=record.GetSegment4()) = record
             Else
-                Me.mEntries.Add(key:=dec.GetSegment4(), value:=dec)
+                Me.mEntries.Add(key:=record.GetSegment4(), value:=record)
             End If
             Return True
         End Function
         ''' <summary>
         ''' Returns the Boolean from StoreEntry boxed as Object.
         ''' </summary>
-        Public Function CreateEntry(ByVal info As String, ByVal pk As String, ByVal val As String, ByVal exp As String, ByVal comp As String, ByVal ExpId As String, ByVal CompID As String, ByVal ComponentPath As String, ByVal PartitionID As String, ByVal CapacityID As String) As Object
-            Dim rec As SegmentRecord = New SegmentRecord(info, pk, val, exp, comp, ExpId, CompID, ComponentPath, PartitionID, CapacityID)
+        Public Function CreateEntry(ByVal maSo As String, ByVal ten As String, ByVal cell As String, ByVal trangTinh As String, ByVal sheetName As String, ByVal dongTinh As String, ByVal cotGiaTri As String, ByVal dongGiaTri As String, ByVal giaTriCell As String, ByVal expressionCMd As String) As Object
+            Dim rec As SegmentRecord = New SegmentRecord(maSo, ten, cell, trangTinh, sheetName, dongTinh, cotGiaTri, dongGiaTri, giaTriCell, expressionCMd)
             Return Me.StoreEntry(rec)
         End Function
         Public Function RemoveEntry(ByVal info As String) As Boolean
@@ -143,16 +143,16 @@ Namespace Cache
         ''' </summary>
         Public Function BuildPath() As String
             Dim arr As String()
-            Dim re As String = Me.mRootName & Reporting.Separators.eCR
+            Dim result As String = Me.mRootName & Reporting.Separators.eCR
 
             arr = Me.GetValues()
-            If arr Is Nothing Then Return re
-            If arr.Length = 0 Then Return re
+            If arr Is Nothing Then Return result
+            If arr.Length = 0 Then Return result
 
             For i As Integer = 0 To arr.Length - 1
-                re &= Reporting.Separators.eCR & arr(i)
+                result &= Reporting.Separators.eCR & arr(i)
             Next
-            Return re
+            Return result
         End Function
 
 
@@ -164,17 +164,17 @@ Namespace Cache
         Public Function LoadFrom(ByVal Info As String) As Boolean
             Me.Reset()
             Dim arr As String()
-            Dim cc As SegmentRecord
+            Dim record As SegmentRecord
             If Info = "" Then Return False
             arr = Split(Info, Reporting.Separators.eCR)
             Me.mRootName = arr(0)
             If arr.Length > 1 Then
                 For i As Integer = 1 To arr.Length - 1
-                    cc = New SegmentRecord(arr(i))
-                    If cc.GetSegment4() <> "" Then
+                    record = New SegmentRecord(arr(i))
+                    If record.GetSegment4() <> "" Then
                         ' Hashtable.Add throws on a repeated key, so the text must not hold two
                         ' records with the same Segment4 key.
-                        Me.mEntries.Add(cc.GetSegment4(), cc)
+                        Me.mEntries.Add(record.GetSegment4(), record)
                     End If
                 Next
             End If
