@@ -196,16 +196,16 @@ Public Class MiscTests
     <Fact>
     Public Sub LunarCalendarConvertsBothWaysAndCharts()
         Dim cal As New LunarCalendar()
-        Dim lunar As LunarCalendar.DateParts = cal.ResolveTermDate(10, 2, 2024, 7)
+        Dim lunar As LunarCalendar.DateParts = cal.SolarToLunar(10, 2, 2024, 7)
         Assert.Equal({1.0, 1.0, 2024.0}, {lunar.Day, lunar.Month, lunar.Year})
-        Dim solar As LunarCalendar.DateParts = cal.ComputeMidTerm(1, 1, 2024, 0, 7)
+        Dim solar As LunarCalendar.DateParts = cal.LunarToSolar(1, 1, 2024, 0, 7)
         Assert.Equal({10.0, 2.0, 2024.0}, {solar.Day, solar.Month, solar.Year})
         Dim chart As LunarCalendar.CalendarEntry = cal.BuildChart(10, 2, 2024, 7)
         Assert.Equal("Thứ bảy", chart.Weekday)
-        Assert.Equal("Giáp Thìn", chart.YearPillar)
-        Assert.Equal("Bính Dần", chart.LunarMonthPillar)
         Assert.Equal("Giáp Thìn", chart.DayPillar)
-        Assert.Equal(29.0, chart.Offset)
+        Assert.Equal("Bính Dần", chart.MonthPillar)
+        Assert.Equal("Giáp Thìn", chart.YearPillar)
+        Assert.Equal(29.0, chart.MonthLength)
     End Sub
 #End Region
 
@@ -326,19 +326,19 @@ Public Class MiscTests
     Public Sub LeapYearMonthsMapToTheRightSolarDates()
         Dim cal As New LunarCalendar()
         ' 2023 has a leap second month: Tết falls on 22/1/2023, the leap month starts on 22/3/2023.
-        Dim tet As LunarCalendar.DateParts = cal.ComputeMidTerm(1, 1, 2023, 0, 7)
+        Dim tet As LunarCalendar.DateParts = cal.LunarToSolar(1, 1, 2023, 0, 7)
         Assert.Equal({22.0, 1.0, 2023.0}, {tet.Day, tet.Month, tet.Year})
-        Dim leap As LunarCalendar.DateParts = cal.ComputeMidTerm(1, 2, 2023, 1, 7)
+        Dim leap As LunarCalendar.DateParts = cal.LunarToSolar(1, 2, 2023, 1, 7)
         Assert.Equal({22.0, 3.0, 2023.0}, {leap.Day, leap.Month, leap.Year})
-        Dim third As LunarCalendar.DateParts = cal.ComputeMidTerm(1, 3, 2023, 0, 7)
+        Dim third As LunarCalendar.DateParts = cal.LunarToSolar(1, 3, 2023, 0, 7)
         Assert.Equal({20.0, 4.0, 2023.0}, {third.Day, third.Month, third.Year})
         ' Month 3 is not the leap month, so asking for a leap month 3 gives 0/0/0.
-        Dim none As LunarCalendar.DateParts = cal.ComputeMidTerm(1, 3, 2023, 1, 7)
+        Dim none As LunarCalendar.DateParts = cal.LunarToSolar(1, 3, 2023, 1, 7)
         Assert.Equal({0.0, 0.0, 0.0}, {none.Day, none.Month, none.Year})
         ' The chart measures Tết's own month (29 days), not the month after it, and finds the leap month.
         Dim chart As LunarCalendar.CalendarEntry = cal.BuildChart(22, 1, 2023, 7)
-        Assert.Equal(29.0, chart.Offset)
-        Assert.Equal(2.0, chart.HourIndex)
+        Assert.Equal(29.0, chart.MonthLength)
+        Assert.Equal(2.0, chart.LeapMonth)
         Assert.Equal({22.0, 3.0, 2023.0}, {chart.TermStart.Day, chart.TermStart.Month, chart.TermStart.Year})
         Assert.Equal({19.0, 4.0, 2023.0}, {chart.TermEnd.Day, chart.TermEnd.Month, chart.TermEnd.Year})
     End Sub

@@ -28,28 +28,28 @@ Partial Friend Class LunarCalendar
 
     Public Structure CalendarEntry
         Public Weekday As String
-        Public SolarDate As DateParts
+        Public LunarDate As DateParts
         Public LeapFlag As Double
-        Public LunarDay As Double
-        Public HourIndex As Double
+        Public HasLeapMonth As Double
+        Public LeapMonth As Double
         Public TermStart As DateParts
         Public TermEnd As DateParts
-        Public Offset As Double
+        Public MonthLength As Double
         Public MonthName As String
-        Public YearPillar As String
-        Public LunarMonthPillar As String
         Public DayPillar As String
         Public MonthPillar As String
+        Public YearPillar As String
+        Public HourPillar As String
         Public SolarTerm As String
         Public NextTerm As DateParts
         Public PreviousTerm As DateParts
 
-        Public Function FormatSolarLine() As String
-            Return Resources2.StringTable.GetString(58444) & SolarDate.Day & Resources2.StringTable.GetString(58458) & SolarDate.Month & Resources2.StringTable.GetString(58476) & DayPillar
+        Public Function FormatLunarLine() As String
+            Return Resources2.StringTable.GetString(58444) & LunarDate.Day & Resources2.StringTable.GetString(58458) & LunarDate.Month & Resources2.StringTable.GetString(58476) & YearPillar
         End Function
 
         Public Function FormatTermText() As String
-            Return PreviousTerm.Day & Resources2.StringTable.GetString(58490) & PreviousTerm.Month & Resources2.StringTable.GetString(58496) & DayPillar
+            Return PreviousTerm.Day & Resources2.StringTable.GetString(58490) & PreviousTerm.Month & Resources2.StringTable.GetString(58496) & YearPillar
         End Function
     End Structure
 
@@ -159,7 +159,7 @@ Partial Friend Class LunarCalendar
     End Function
 
 #Region "Public"
-    Public Function ResolveTermDate(ByVal dd As Double, ByVal mm As Double, ByVal yy As Double, ByVal timeZone As Double) As DateParts
+    Public Function SolarToLunar(ByVal dd As Double, ByVal mm As Double, ByVal yy As Double, ByVal timeZone As Double) As DateParts
         Dim result As DateParts
         Dim dayNumber, k, monthStart, a11, b11, lunarYear, lunarDay, diff, lunarLeap, lunarMonth, leapMonthDiff As Double
         dayNumber = JdFromDate(dd, mm, yy)
@@ -213,7 +213,7 @@ Partial Friend Class LunarCalendar
         Return result
     End Function
 
-    Public Function ComputeMidTerm(ByVal lunarDay As Double, ByVal lunarMonth As Double, ByVal lunarYear As Double, ByVal lunarLeap As Double, ByVal timeZone As Double) As DateParts
+    Public Function LunarToSolar(ByVal lunarDay As Double, ByVal lunarMonth As Double, ByVal lunarYear As Double, ByVal lunarLeap As Double, ByVal timeZone As Double) As DateParts
         Dim result As DateParts
         Dim a11, b11, off, leapOff, leapMonth, k, monthStart As Double
         If lunarMonth < 11 Then
@@ -264,7 +264,7 @@ Partial Friend Class LunarCalendar
         ' Day number mod 7 is 0 on a Monday, so adding 1 puts Sunday at index 0, matching
         ' weekdayNames.
         idx = CInt((JdFromDate(dd, mm, yy) + 1) Mod 7)
-        lunar = ResolveTermDate(dd, mm, yy, timeZone)
+        lunar = SolarToLunar(dd, mm, yy, timeZone)
         lunarDay = lunar.Day
         lunarMonth = lunar.Month
         lunarYear = lunar.Year
@@ -279,50 +279,50 @@ Partial Friend Class LunarCalendar
         End If
         ' leapFlag is 1 only when a real leap month number, 1 to 12, was found.
         leapFlag = CDbl(IIf(leapMonth > 12, 0, 1))
-        startDay = ComputeMidTerm(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Day
-        startMonth = ComputeMidTerm(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Month
-        startYear = ComputeMidTerm(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Year
+        startDay = LunarToSolar(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Day
+        startMonth = LunarToSolar(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Month
+        startYear = LunarToSolar(1, lunarMonth, lunarYear, lunar.Leap, timeZone).Year
         jd = JdFromDate(startDay, startMonth, startYear)
         ' Looks for the first day from 25 to 31 days after the month start that is lunar day 1
         ' again, which gives the month length. If none is found, the For counter finishes at 32.
         For dayIndex = 25 To 31
-            If Me.ResolveTermDate(JdToDate(jd + dayIndex).Day, JdToDate(jd + dayIndex).Month, JdToDate(jd + dayIndex).Year, timeZone).Day = 1 Then Exit For
+            If Me.SolarToLunar(JdToDate(jd + dayIndex).Day, JdToDate(jd + dayIndex).Month, JdToDate(jd + dayIndex).Year, timeZone).Day = 1 Then Exit For
         Next
         offset = dayIndex
         entry.Weekday = weekdayNames(idx)
-        entry.SolarDate.Day = lunarDay
-        entry.SolarDate.Month = lunarMonth
-        entry.SolarDate.Year = lunarYear
-        entry.LunarDay = leapFlag
-        entry.HourIndex = CDbl(IIf(leapMonth > 12, 0, leapMonth))
-        entry.Offset = offset
+        entry.LunarDate.Day = lunarDay
+        entry.LunarDate.Month = lunarMonth
+        entry.LunarDate.Year = lunarYear
+        entry.HasLeapMonth = leapFlag
+        entry.LeapMonth = CDbl(IIf(leapMonth > 12, 0, leapMonth))
+        entry.MonthLength = offset
 
         stem = CInt((JdFromDate(dd, mm, yy) + 9) Mod 10)
         branch = CInt((JdFromDate(dd, mm, yy) + 1) Mod 12)
-        entry.YearPillar = stemNames(stem) & " " & branchNames(branch)
+        entry.DayPillar = stemNames(stem) & " " & branchNames(branch)
         ' The stem of the first double-hour (branch Tý) is twice the day stem, mod 10.
         stem = (stem * 2) Mod 10
         branch = 0
-        entry.MonthPillar = stemNames(stem) & " " & branchNames(branch)
+        entry.HourPillar = stemNames(stem) & " " & branchNames(branch)
         stem = CInt((lunarYear * 12 + lunarMonth + 3) Mod 10)
         ' Lunar month 1 maps to branch 2 (Dần) and months 11 and 12 to 0 and 1. For example, month
         ' 1 gives index 2 and month 11 gives 0.
         branch = CInt(IIf(lunarMonth - 11 < 0, lunarMonth + 1, lunarMonth - 11))
-        entry.LunarMonthPillar = stemNames(stem) & " " & branchNames(branch)
+        entry.MonthPillar = stemNames(stem) & " " & branchNames(branch)
         ' Example: year 2024 gives stem (2030 mod 10) = 0 and branch (2032 mod 12) = 4, that is
         ' Giáp Thìn.
         stem = CInt((lunarYear + 6) Mod 10)
         branch = CInt((lunarYear + 8) Mod 12)
-        entry.DayPillar = stemNames(stem) & " " & branchNames(branch)
+        entry.YearPillar = stemNames(stem) & " " & branchNames(branch)
         entry.LeapFlag = 0
 
         If leapFlag = 1 Then
-            entry.TermStart.Day = ComputeMidTerm(1, entry.HourIndex, lunarYear, leapFlag, timeZone).Day
-            entry.TermStart.Month = ComputeMidTerm(1, entry.HourIndex, lunarYear, leapFlag, timeZone).Month
-            entry.TermStart.Year = ComputeMidTerm(1, entry.HourIndex, lunarYear, leapFlag, timeZone).Year
+            entry.TermStart.Day = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Day
+            entry.TermStart.Month = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Month
+            entry.TermStart.Year = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Year
             jd = JdFromDate(entry.TermStart.Day, entry.TermStart.Month, entry.TermStart.Year)
             For dayIndex = 25 To 31
-                If Me.ResolveTermDate(JdToDate(jd + dayIndex).Day, JdToDate(jd + dayIndex).Month, JdToDate(jd + dayIndex).Year, timeZone).Day = 1 Then Exit For
+                If Me.SolarToLunar(JdToDate(jd + dayIndex).Day, JdToDate(jd + dayIndex).Month, JdToDate(jd + dayIndex).Year, timeZone).Day = 1 Then Exit For
             Next
             ' The day before the next day 1 is the last day of the leap month.
             jd = jd + dayIndex - 1
@@ -366,9 +366,9 @@ Partial Friend Class LunarCalendar
         entry.NextTerm.Day = JdToDate(jd - dayIndex).Day
         entry.NextTerm.Month = JdToDate(jd - dayIndex).Month
         entry.NextTerm.Year = JdToDate(jd - dayIndex).Year
-        entry.PreviousTerm.Day = ResolveTermDate(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Day
-        entry.PreviousTerm.Month = ResolveTermDate(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Month
-        entry.PreviousTerm.Year = ResolveTermDate(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Year
+        entry.PreviousTerm.Day = SolarToLunar(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Day
+        entry.PreviousTerm.Month = SolarToLunar(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Month
+        entry.PreviousTerm.Year = SolarToLunar(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Year
         entry.MonthName = GetMonthName(lunarMonth)
         Return entry
     End Function
