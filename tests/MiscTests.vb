@@ -339,8 +339,8 @@ Public Class MiscTests
         Dim chart As LunarCalendar.CalendarEntry = cal.BuildChart(22, 1, 2023, 7)
         Assert.Equal(29.0, chart.MonthLength)
         Assert.Equal(2.0, chart.LeapMonth)
-        Assert.Equal({22.0, 3.0, 2023.0}, {chart.TermStart.Day, chart.TermStart.Month, chart.TermStart.Year})
-        Assert.Equal({19.0, 4.0, 2023.0}, {chart.TermEnd.Day, chart.TermEnd.Month, chart.TermEnd.Year})
+        Assert.Equal({22.0, 3.0, 2023.0}, {chart.LeapMonthStart.Day, chart.LeapMonthStart.Month, chart.LeapMonthStart.Year})
+        Assert.Equal({19.0, 4.0, 2023.0}, {chart.LeapMonthEnd.Day, chart.LeapMonthEnd.Month, chart.LeapMonthEnd.Year})
     End Sub
 #End Region
 

@@ -32,8 +32,8 @@ Partial Friend Class LunarCalendar
         Public LeapFlag As Double
         Public HasLeapMonth As Double
         Public LeapMonth As Double
-        Public TermStart As DateParts
-        Public TermEnd As DateParts
+        Public LeapMonthStart As DateParts
+        Public LeapMonthEnd As DateParts
         Public MonthLength As Double
         Public MonthName As String
         Public DayPillar As String
@@ -41,15 +41,15 @@ Partial Friend Class LunarCalendar
         Public YearPillar As String
         Public HourPillar As String
         Public SolarTerm As String
-        Public NextTerm As DateParts
-        Public PreviousTerm As DateParts
+        Public TermStart As DateParts
+        Public TermStartLunar As DateParts
 
         Public Function FormatLunarLine() As String
             Return Resources2.StringTable.GetString(58444) & LunarDate.Day & Resources2.StringTable.GetString(58458) & LunarDate.Month & Resources2.StringTable.GetString(58476) & YearPillar
         End Function
 
         Public Function FormatTermText() As String
-            Return PreviousTerm.Day & Resources2.StringTable.GetString(58490) & PreviousTerm.Month & Resources2.StringTable.GetString(58496) & YearPillar
+            Return TermStartLunar.Day & Resources2.StringTable.GetString(58490) & TermStartLunar.Month & Resources2.StringTable.GetString(58496) & YearPillar
         End Function
     End Structure
 
@@ -317,27 +317,27 @@ Partial Friend Class LunarCalendar
         entry.LeapFlag = 0
 
         If leapFlag = 1 Then
-            entry.TermStart.Day = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Day
-            entry.TermStart.Month = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Month
-            entry.TermStart.Year = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Year
-            jd = JdFromDate(entry.TermStart.Day, entry.TermStart.Month, entry.TermStart.Year)
+            entry.LeapMonthStart.Day = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Day
+            entry.LeapMonthStart.Month = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Month
+            entry.LeapMonthStart.Year = LunarToSolar(1, entry.LeapMonth, lunarYear, leapFlag, timeZone).Year
+            jd = JdFromDate(entry.LeapMonthStart.Day, entry.LeapMonthStart.Month, entry.LeapMonthStart.Year)
             For dayIndex = 25 To 31
                 If Me.SolarToLunar(JdToDate(jd + dayIndex).Day, JdToDate(jd + dayIndex).Month, JdToDate(jd + dayIndex).Year, timeZone).Day = 1 Then Exit For
             Next
             ' The day before the next day 1 is the last day of the leap month.
             jd = jd + dayIndex - 1
-            entry.TermEnd.Day = JdToDate(jd).Day
-            entry.TermEnd.Month = JdToDate(jd).Month
-            entry.TermEnd.Year = JdToDate(jd).Year
+            entry.LeapMonthEnd.Day = JdToDate(jd).Day
+            entry.LeapMonthEnd.Month = JdToDate(jd).Month
+            entry.LeapMonthEnd.Year = JdToDate(jd).Year
             ' Only month and day are compared here, not the year.
-            If mm = entry.TermStart.Month Then
-                If dd >= entry.TermStart.Day Then
+            If mm = entry.LeapMonthStart.Month Then
+                If dd >= entry.LeapMonthStart.Day Then
                     entry.LeapFlag = 1
                 Else
                     entry.LeapFlag = 0
                 End If
-            ElseIf mm = entry.TermEnd.Month Then
-                If dd <= entry.TermEnd.Day Then
+            ElseIf mm = entry.LeapMonthEnd.Month Then
+                If dd <= entry.LeapMonthEnd.Day Then
                     entry.LeapFlag = 1
                 Else
                     entry.LeapFlag = 0
@@ -346,12 +346,12 @@ Partial Friend Class LunarCalendar
                 entry.LeapFlag = 0
             End If
         Else
-            entry.TermStart.Day = 0
-            entry.TermStart.Month = 0
-            entry.TermStart.Year = 0
-            entry.TermEnd.Day = 0
-            entry.TermEnd.Month = 0
-            entry.TermEnd.Year = 0
+            entry.LeapMonthStart.Day = 0
+            entry.LeapMonthStart.Month = 0
+            entry.LeapMonthStart.Year = 0
+            entry.LeapMonthEnd.Day = 0
+            entry.LeapMonthEnd.Month = 0
+            entry.LeapMonthEnd.Year = 0
         End If
 
         idx = CInt(GetSolarTermIndex(JdFromDate(dd, mm, yy) + 1, timeZone))
@@ -363,12 +363,12 @@ Partial Friend Class LunarCalendar
         For dayIndex = 0 To 20
             If GetSolarTermIndex(jd - dayIndex, timeZone) <> idx Then Exit For
         Next
-        entry.NextTerm.Day = JdToDate(jd - dayIndex).Day
-        entry.NextTerm.Month = JdToDate(jd - dayIndex).Month
-        entry.NextTerm.Year = JdToDate(jd - dayIndex).Year
-        entry.PreviousTerm.Day = SolarToLunar(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Day
-        entry.PreviousTerm.Month = SolarToLunar(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Month
-        entry.PreviousTerm.Year = SolarToLunar(entry.NextTerm.Day, entry.NextTerm.Month, entry.NextTerm.Year, timeZone).Year
+        entry.TermStart.Day = JdToDate(jd - dayIndex).Day
+        entry.TermStart.Month = JdToDate(jd - dayIndex).Month
+        entry.TermStart.Year = JdToDate(jd - dayIndex).Year
+        entry.TermStartLunar.Day = SolarToLunar(entry.TermStart.Day, entry.TermStart.Month, entry.TermStart.Year, timeZone).Day
+        entry.TermStartLunar.Month = SolarToLunar(entry.TermStart.Day, entry.TermStart.Month, entry.TermStart.Year, timeZone).Month
+        entry.TermStartLunar.Year = SolarToLunar(entry.TermStart.Day, entry.TermStart.Month, entry.TermStart.Year, timeZone).Year
         entry.MonthName = GetMonthName(lunarMonth)
         Return entry
     End Function
