@@ -102,7 +102,7 @@ Namespace Records
                         row = row & value5 & Reporting.Separators.Separator
                         row = row & value6 & Reporting.Separators.Separator
 
-                        ' Rows are joined with cxz, with no joiner before the first row.
+                        ' Rows are joined with RecordSeparator, with no joiner before the first row.
                         If i = 0 Then
                             output = row
                         Else
