@@ -347,7 +347,6 @@ Namespace App.Settings
             If keys Is Nothing Then Return ""
             If keys.Length = 0 Then Return ""
             For i As Integer = 0 To keys.Length - 1
-                entry = New Payroll.SettingsStore
                 entry = FindEntry(keys(i))
                 If entry IsNot Nothing Then
                     If entry.Aliases IsNot Nothing Then
@@ -369,7 +368,6 @@ Namespace App.Settings
             If keys Is Nothing Then Return ""
             If keys.Length = 0 Then Return ""
             For i As Integer = 0 To keys.Length - 1
-                entry = New Payroll.SettingsStore
                 entry = FindEntry(keys(i))
                 If entry IsNot Nothing Then
                     If entry.Cache IsNot Nothing Then
@@ -393,7 +391,6 @@ Namespace App.Settings
             If keys Is Nothing Then Return False
             If keys.Length = 0 Then Return False
             For i As Integer = 0 To keys.Length - 1
-                entry = New Payroll.SettingsStore
                 entry = FindEntry(keys(i))
                 If entry IsNot Nothing Then
                     If entry.Cache IsNot Nothing Then
