@@ -1149,11 +1149,11 @@ Namespace Payroll
         ''' one. The row has 11 fields with the code in field 1, the field LoadFile keys Cache on.
         ''' Codes are stored as given, not upper-cased.
         ''' </summary>
-        Public Function AddCacheRows(ByVal row As PriceCalculator) As Boolean
+        Public Function AddCacheRows(ByVal calculator As PriceCalculator) As Boolean
             Dim code, prefix, text As String
             Try
-                If row Is Nothing Then Return False
-                With row
+                If calculator Is Nothing Then Return False
+                With calculator
                     If .GetPrimaryItems() IsNot Nothing Then
                         If .GetPrimaryItems().Length > 0 Then
                             For i As Integer = 0 To .GetPrimaryItems().Length - 1
