@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Text
 Imports App.Grid
-Imports App2
 Imports Formulas
 Imports Grid
 Imports Logging

@@ -6,8 +6,6 @@ Imports az
 Imports Logging
 Imports be
 Imports Resources2
-Imports ab
-Imports y
 Imports Dialogs
 
 Namespace SheetImport
