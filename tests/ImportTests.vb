@@ -134,8 +134,8 @@ Public Class ImportTests
         Assert.Equal(1234.5, SheetUtils.SheetHelpers.GetCellNumber(ws.Cells("B2"), 0))
         Assert.Equal(2469.0, SheetUtils.SheetHelpers.GetCellNumber(ws.Cells(6, 1), 0))
         Assert.Equal(7.0, SheetUtils.SheetHelpers.GetCellNumber(ws.Cells(40, 9), 7))
-        Assert.Equal(6, SheetUtils.SheetHelpers.FindLeftmostDataColumn(ws))
-        Assert.Equal(0, SheetUtils.SheetHelpers.FindLeftmostDataColumn(book2.Worksheets(1)))
+        Assert.Equal(6, SheetUtils.SheetHelpers.FindLastDataRow(ws))
+        Assert.Equal(0, SheetUtils.SheetHelpers.FindLastDataRow(book2.Worksheets(1)))
         IO.File.Delete(file)
     End Sub
 

@@ -169,7 +169,7 @@ Namespace SheetImport
             Try
                 ' The result is used as the zero-based index of the last row to read. It is
                 ' compared against StartRow and drives the progress range.
-                lastRow = SheetHelpers.FindLeftmostDataColumn(e)
+                lastRow = SheetHelpers.FindLastDataRow(e)
                 ' The loop runs from StartRow - 1 to lastRow, so passing this check always yields
                 ' at least three lines. For example, StartRow 6 and lastRow 7 read sheet rows 6, 7
                 ' and 8.
@@ -380,7 +380,7 @@ Namespace SheetImport
                 sheetNames = StringTable.GetString(22506)
                 For i As Integer = 0 To e.Worksheets.Count - 1
                     sheet = e.Worksheets(i)
-                    kind = SheetHelpers.CountStyledCells(sheet)
+                    kind = SheetHelpers.GetMajorityFormatKind(sheet)
                     ' CByte throws if kind is outside 0 to 255. The Catch then returns -1 for the
                     ' whole workbook, not just this sheet.
                     sheetName = ValueConverter.ConvertText(e.Worksheets(i).Name, CByte(kind)).ToLower()
@@ -421,7 +421,7 @@ Namespace SheetImport
                             ' When the cell has a font, only the conversion chosen from the font
                             ' name is tried. Without a font, conversions 0 and 1 are both tried.
                             ' Comparison ignores case and surrounding spaces.
-                            kind = SheetHelpers.ClassifyFormatCode(e.Font.Name)
+                            kind = SheetHelpers.ClassifyFontName(e.Font.Name)
                             text = ValueConverter.ConvertText(text, CByte(kind))
                             Return Trim(text.ToLower()) = Trim(o.ToLower())
                         Else
@@ -724,7 +724,7 @@ Namespace SheetImport
                 End If
 
                 If o.Font IsNot Nothing Then
-                    kind = SheetHelpers.ClassifyFormatCode(o.Font.Name)
+                    kind = SheetHelpers.ClassifyFontName(o.Font.Name)
                     cellText = ValueConverter.ConvertText(cellText, CByte(kind))
                     ' ignoreCase is used only when the cell has a font. The no-font path always
                     ' compares in upper case.
@@ -766,7 +766,7 @@ Namespace SheetImport
                         text = ValueConverter.ToText(sheet.Cells(row, column).Value, "")
                         If text <> "" Then
                             If sheet.Cells(row, column).Font IsNot Nothing Then
-                                kind = SheetHelpers.ClassifyFormatCode(sheet.Cells(row, column).Font.Name)
+                                kind = SheetHelpers.ClassifyFontName(sheet.Cells(row, column).Font.Name)
                                 text = ValueConverter.ConvertText(text, CByte(kind))
                                 ' The cell text is wrapped in the delimiters before the Contains
                                 ' test. searchText is therefore matched as a list of whole

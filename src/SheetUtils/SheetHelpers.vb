@@ -8,7 +8,7 @@ Namespace SheetUtils
         ''' the deepest non-empty row reached. Returns -1 for Nothing or on error, and 0 when no
         ''' cell has data.
         ''' </summary>
-        Friend Function FindLeftmostDataColumn(ByRef worksheet As IWorksheet) As Integer
+        Friend Function FindLastDataRow(ByRef worksheet As IWorksheet) As Integer
             Dim result, foundRow, lastRow, startRow, col, row As Integer
             Dim sheet As IWorksheet
             Dim used As IRange
@@ -50,11 +50,11 @@ Namespace SheetUtils
         End Function
 
         ''' <summary>
-        ''' Mirror of FindLeftmostDataColumn with rows and columns swapped. It returns a column
+        ''' Mirror of FindLastDataRow with rows and columns swapped. It returns a column
         ''' index: the rightmost non-empty column reached, scanning rows top down. Returns -1 for
         ''' Nothing or on error, and 0 when nothing is found.
         ''' </summary>
-        Friend Function FindTopmostDataRow(ByRef worksheet As IWorksheet) As Integer
+        Friend Function FindLastDataColumn(ByRef worksheet As IWorksheet) As Integer
             Dim result, foundCol, lastCol, startCol, lastRow, row, col As Integer
             Dim sheet As IWorksheet
             Dim used As IRange
@@ -151,15 +151,15 @@ Namespace SheetUtils
         End Function
 
         ''' <summary>
-        ''' Returns 0, 1 or 2, the same scale used by GetFormatKind and CountStyledCells. Under VB
+        ''' Returns 0, 1 or 2, the same scale used by GetFormatKind and GetMajorityFormatKind. Under VB
         ''' string comparison, Nothing equals "", so it returns 2 before ToLower is reached.
         ''' </summary>
-        Friend Function ClassifyFormatCode(formatCode As String) As Byte
+        Friend Function ClassifyFontName(fontName As String) As Byte
             Dim code As String
             Dim flag As Boolean
-            flag = formatCode = ""
+            flag = fontName = ""
             If flag Then Return 2
-            code = formatCode.ToLower()
+            code = fontName.ToLower()
             Dim firstList As String = Resources2.StringTable.GetString(30834)
             Dim secondList As String = Resources2.StringTable.GetString(30860)
             ' Wrapping the code in delimiters matches whole list entries, not fragments of longer
@@ -240,7 +240,7 @@ Namespace SheetUtils
         ''' <summary>
         ''' Returns a majority class (0, 1 or 2), not a count. Row and column 0 are never sampled.
         ''' </summary>
-        Friend Function CountStyledCells(ByRef worksheet As IWorksheet) As Integer
+        Friend Function GetMajorityFormatKind(ByRef worksheet As IWorksheet) As Integer
             Dim countA As Integer = 0
             Dim result As Integer
             Dim fontName As String = ""
