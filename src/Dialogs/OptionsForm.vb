@@ -7,7 +7,7 @@ Partial Friend Class OptionsForm
         DialogResult = DialogResult.Cancel
 
     End Sub
-    Private Sub frmEdit_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+    Private Sub OptionsForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then DialogResult = DialogResult.Cancel
     End Sub
 

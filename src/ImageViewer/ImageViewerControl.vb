@@ -150,7 +150,7 @@ Namespace ImageViewer
 #End Region
 
 #Region "Event Form load"
-        Private Sub Msg_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Private Sub ImageViewerControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
             ' The marker takes the panel colour so it never shows.
             Me.pn_ScrollArea.BackColor = Me.pn_Main.BackColor
             ' txt_Focus is added to pn_Main after pic_Main, so it lies behind the picture. It

@@ -45,7 +45,7 @@ Friend Class ExtractionForm
         End If
     End Sub
 
-    Private Sub UnPackage_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub ExtractionForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             If (Not System.IO.File.Exists(Me.ArchivePath)) Then
                 MsgBox("File upadte này bị lỗi: " & Me.ArchivePath, MsgBoxStyle.OkOnly)
