@@ -39,8 +39,8 @@ Module TableImport
                 End If
             Next
             Return True
-        Catch hh As Exception
-            ErrorLogger.LogError(hh, StringTable.GetString(9636), "")
+        Catch ex As Exception
+            ErrorLogger.LogError(ex, StringTable.GetString(9636), "")
             Return False
         End Try
     End Function
@@ -76,7 +76,7 @@ Module TableImport
             ' The table's columns come from the salary grid on the main form. BuildTableColumns
             ' must run before GetTable so the returned table already has its schema.
             Dim bang As ReportPanel = CType(GetGridSalary(GetSalary(ResolveItem(GetSource()))), ReportPanel)
-            FlushBatch(bang)
+            BuildTableColumns(bang)
             S = bang.GetTable()
             bang = Nothing
             If S Is Nothing Then Return Nothing
@@ -155,8 +155,8 @@ Module TableImport
                 End If
             Next
             Return S
-        Catch Jex As Exception
-            ErrorLogger.LogError(Jex, StringTable.GetString(10436), "")
+        Catch ex As Exception
+            ErrorLogger.LogError(ex, StringTable.GetString(10436), "")
             Return Nothing
         End Try
     End Function
@@ -175,10 +175,10 @@ Module TableImport
     End Function
 
     ''' <summary>
-    ''' tsghhj True compares case-insensitively. The result is -1, 0 or 1, and only 0 means equal.
+    ''' ignoreCase True compares case-insensitively. The result is -1, 0 or 1, and only 0 means equal.
     ''' </summary>
-    Friend Function CompareStrings(ByVal Du_lieu As Object, ByVal Du_lieu2 As Object, ByVal tsghhj As Boolean) As Integer
-        Return StrComp(CStr(Du_lieu), CStr(Du_lieu2), If(tsghhj, CompareMethod.Text, CompareMethod.Binary))
+    Friend Function CompareStrings(ByVal Du_lieu As Object, ByVal Du_lieu2 As Object, ByVal ignoreCase As Boolean) As Integer
+        Return StrComp(CStr(Du_lieu), CStr(Du_lieu2), If(ignoreCase, CompareMethod.Text, CompareMethod.Binary))
     End Function
 
     Friend Function GetSource() As Object
@@ -197,7 +197,7 @@ Module TableImport
         Return CType(du_lieu, FormulaPanel).GridTL1
     End Function
 
-    Friend Sub FlushBatch(ByVal du_lieu As Object)
+    Friend Sub BuildTableColumns(ByVal du_lieu As Object)
         CType(du_lieu, ReportPanel).BuildTableColumns()
     End Sub
 
