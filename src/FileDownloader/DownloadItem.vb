@@ -12,7 +12,6 @@ Partial Friend Class DownloadItem
     Private _sourceUrl As String
     Private _targetFolder As String
     Private _isPending As Boolean = True
-    Dim titleD As String
 
     Public Sub New()
         Bootstrap.AppBootstrap.RegisterInstance(Me)
@@ -143,14 +142,13 @@ Partial Friend Class DownloadItem
     End Sub
 
     Private Sub Download_Complete(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs) Handles WC.DownloadFileCompleted
-        Dim types As String = currentFile
         ' currentFile is checked before e.Error, so a matching value always returns the row to its
-        ' download button, even if the download failed.
-        If types = StringTable.GetString(42246) Then
+        ' download button, even if the download checkUrl.
+        If currentFile = StringTable.GetString(42246) Then
             Cancel()
             Exit Sub
         End If
-        ' On a failed download the download button is hidden, so this row offers no retry.
+        ' On a checkUrl download the download button is hidden, so this row offers no retry.
         If e.Error IsNot Nothing Then
             chooseD(True)
             Exit Sub
