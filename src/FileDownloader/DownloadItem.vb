@@ -143,14 +143,14 @@ Partial Friend Class DownloadItem
 
     Private Sub Download_Complete(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs) Handles WC.DownloadFileCompleted
         ' currentFile is checked before e.Error, so a matching value always returns the row to its
-        ' download button, even if the download checkUrl.
+        ' download button, even if the download failed.
         If currentFile = StringTable.GetString(42246) Then
             Cancel()
             Exit Sub
         End If
-        ' On a checkUrl download the download button is hidden, so this row offers no retry.
+        ' On a failed download the download button is hidden, so this row offers no retry.
         If e.Error IsNot Nothing Then
-            chooseD(True)
+            ShowResult(True)
             Exit Sub
         End If
         If e.Cancelled Then
@@ -179,7 +179,7 @@ Partial Friend Class DownloadItem
         Catch ex As Exception
         End Try
 
-        chooseD(False)
+        ShowResult(False)
     End Sub
 
     Private Sub Progress(sender As Object, e As System.Net.DownloadProgressChangedEventArgs) Handles WC.DownloadProgressChanged
@@ -197,13 +197,13 @@ Partial Friend Class DownloadItem
         pn_Center.Visible = False
         pn_Right.Visible = True
     End Sub
-    Private Sub chooseD(Optional checkUrl As Boolean = False)
+    Private Sub ShowResult(Optional failed As Boolean = False)
         pn_Center.Visible = False
         pn_Right.Visible = True
         cmd_Download.Visible = False
         lk_XemChiTiet.Visible = False
         lb_Error.Visible = True
-        If checkUrl Then
+        If failed Then
             lb_Error.ForeColor = Color.Red
             lb_Error.Text = StringTable.GetString(42310)
         Else
