@@ -204,12 +204,12 @@ Namespace ImageViewer
             Catch ex As Exception
                 ErrorLogger.LogError(ex, StringTable.GetString(65130), "")
             Finally
-                ' Fit mode never scrolls. VerySetPicSize turns AutoScroll back on.
+                ' Fit mode never scrolls. SetFullPicSize turns AutoScroll back on.
                 pn_Main.AutoScroll = False
             End Try
         End Sub
 
-        Private Sub VerySetPicSize(Optional ByVal doX As Double = 0, Optional ByVal doY As Double = 0)
+        Private Sub SetFullPicSize(Optional ByVal doX As Double = 0, Optional ByVal doY As Double = 0)
             Dim vi_Width, vi_Height As Integer
             Dim iMargin, iCurrentLeft As Integer
             Dim iScrollMax As Integer
@@ -275,7 +275,7 @@ Namespace ImageViewer
                 If blVertical Then
                     Call SetPicSize()
                 Else
-                    Call VerySetPicSize(doX, doY)
+                    Call SetFullPicSize(doX, doY)
                 End If
                 fi_IsDragging = False
             Catch ex As Exception

@@ -57,7 +57,7 @@ Friend Module FileImporter
                 Dim dt As DataTable = .GetTable()
                 ' The five title and header rows go in first, so rowIndex starts at 5 for the
                 ' first data row.
-                _dataTrichDanhSach(dt, rowIndex, "REPORT_TITLE")
+                AddTitleRows(dt, rowIndex, "REPORT_TITLE")
                 .SetTable(dt)
 
                 For i = 0 To data.Length - 1
@@ -114,7 +114,7 @@ Friend Module FileImporter
     ''' Adds five rows in a fixed order: title, subtitle, blank spacer, header, subheader. Each row
     ''' advances i by one, so i grows by 5.
     ''' </summary>
-    Private Sub _dataTrichDanhSach(ByRef dt As DataTable, ByRef i As Integer, ByVal title As String)
+    Private Sub AddTitleRows(ByRef dt As DataTable, ByRef i As Integer, ByVal title As String)
         Dim dr1 As Object()
         Dim dr As TableCell
 

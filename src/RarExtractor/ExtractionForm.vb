@@ -33,9 +33,9 @@ Friend Class ExtractionForm
 
     End Sub
 
-    Private Sub DC_OnUnpack(ByVal RARFE As RARNET.Decompressor.RAREntry) Handles DC.OnUnpack
+    Private Sub DC_OnUnpack(ByVal entry As RARNET.Decompressor.RAREntry) Handles DC.OnUnpack
         FileNumber += 1
-        lb_Status.Text = "Đang giải nén (" & FileNumber & "/" & DC.RARTotalFiles & "): " & RARFE.FileName
+        lb_Status.Text = "Đang giải nén (" & FileNumber & "/" & DC.RARTotalFiles & "): " & entry.FileName
         If lb_Status.Text.Length > 60 Then
             lb_Status.Text = lb_Status.Text.Substring(0, 60) & "..."
         End If
