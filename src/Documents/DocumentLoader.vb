@@ -7,8 +7,7 @@ Namespace Documents
         ''' is missing, its extension is not recognised, or loading fails.
         ''' </summary>
         Public Function ReadDocument(source As Object, Optional key As Object = Nothing) As Object
-            Dim result As Object = LoadDocument(source, key)
-            Return result
+            Return LoadDocument(source, key)
         End Function
 
         Private Function LoadDocument(source As Object, Optional key As Object = Nothing) As Object

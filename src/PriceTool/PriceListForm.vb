@@ -40,9 +40,8 @@ Friend Class PriceListForm
 #End Region
 #Region "Su kien"
     Private Sub PriceListForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        Dim bEscape As Boolean = e.KeyCode = Keys.Escape
         ' This works because the designer sets KeyPreview.
-        If bEscape Then Me.DialogResult = DialogResult.Cancel
+        If e.KeyCode = Keys.Escape Then Me.DialogResult = DialogResult.Cancel
     End Sub
     Private Sub PriceListForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim tab As TabControl

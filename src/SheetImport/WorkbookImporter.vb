@@ -39,8 +39,7 @@ Namespace SheetImport
 
         '02.01. Hàm lấy dữ liệu TCKT
         Public Function Load() As Object
-            Dim e As Object = ImportData()
-            Return e
+            Return ImportData()
         End Function
 
         Private Function ImportData() As Object
