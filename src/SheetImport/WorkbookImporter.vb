@@ -156,7 +156,7 @@ Namespace SheetImport
             End Try
         End Function
 
-        Private Function ReadRows(ByVal e As IWorksheet, ByVal record As SheetRecord, ByVal form As OptionsForm) As String()
+        Private Function ReadRows(ByVal worksheet As IWorksheet, ByVal record As SheetRecord, ByVal form As OptionsForm) As String()
             Dim rows As String() = Nothing
             Dim column As String = ""
             Dim line As String = ""
@@ -168,7 +168,7 @@ Namespace SheetImport
             Try
                 ' The result is used as the zero-based index of the last row to read. It is
                 ' compared against StartRow and drives the progress range.
-                lastRow = SheetHelpers.FindLastDataRow(e)
+                lastRow = SheetHelpers.FindLastDataRow(worksheet)
                 ' The loop runs from StartRow - 1 to lastRow, so passing this check always yields
                 ' at least three lines. For example, StartRow 6 and lastRow 7 read sheet rows 6, 7
                 ' and 8.
@@ -182,7 +182,7 @@ Namespace SheetImport
                 ' to Maximum, so Value never falls outside the range the ProgressBar accepts.
                 form.ProgressBar1.Maximum = lastRow
                 form.ProgressBar1.Minimum = record.StartRow - 1
-                sheet = e
+                sheet = worksheet
 
                 ' rowIndex is zero-based and the address uses rowIndex + 1, so StartRow counts
                 ' from 1. With StartRow 6 and lastRow 20 the loop reads sheet rows 6 to 21, which
@@ -362,38 +362,38 @@ Namespace SheetImport
         ''' Returns the zero-based worksheet index, or -1 when there is no workbook, no sheets, no
         ''' match, or an exception.
         ''' </summary>
-        Friend Function FindSheetIndex(ByRef e As IWorkbook, Optional ByVal o As String = "") As Integer
+        Friend Function FindSheetIndex(ByRef book As IWorkbook, Optional ByVal name As String = "") As Integer
             Dim kind As Integer
             Dim sheetNames As String
             Dim sheetName As String
             Dim sheet As IWorksheet
             Try
-                If e Is Nothing Then
+                If book Is Nothing Then
                     Return -1
                 End If
 
-                If e.Worksheets.Count < 1 Then
+                If book.Worksheets.Count < 1 Then
                     Return -1
                 End If
 
                 sheetNames = StringTable.GetString(22506)
-                For i As Integer = 0 To e.Worksheets.Count - 1
-                    sheet = e.Worksheets(i)
+                For i As Integer = 0 To book.Worksheets.Count - 1
+                    sheet = book.Worksheets(i)
                     kind = SheetHelpers.GetMajorityFormatKind(sheet)
                     ' CByte throws if kind is outside 0 to 255. The Catch then returns -1 for the
                     ' whole workbook, not just this sheet.
-                    sheetName = ValueConverter.ConvertText(e.Worksheets(i).Name, CByte(kind)).ToLower()
+                    sheetName = ValueConverter.ConvertText(book.Worksheets(i).Name, CByte(kind)).ToLower()
 
-                    If o = "" Then
+                    If name = "" Then
                         ' The name is wrapped in the delimiters, so only a whole entry of the list
                         ' matches, not a part of one. The first matching sheet wins.
                         If sheetNames.ToLower().Contains(StringTable.GetString(22864) & sheetName & StringTable.GetString(22870)) Then
                             Return i
                         End If
                     Else
-                        ' An explicit name o is only lower-cased and is compared against the
+                        ' An explicit name is only lower-cased and is compared against the
                         ' converted sheet name.
-                        If o.ToLower() = sheetName Then
+                        If name.ToLower() = sheetName Then
                             Return i
                         End If
                     End If
@@ -406,35 +406,35 @@ Namespace SheetImport
             End Try
         End Function
 
-        Private Function CellMatches(ByVal e As IRange, ByVal o As String) As Boolean
+        Private Function CellMatches(ByVal cell As IRange, ByVal expected As String) As Boolean
             Dim text As String
             Dim kind As Integer
             Dim converted As String
             Try
                 ' A Nothing cell never matches. An empty cell matches only when the expected text
                 ' is also empty. Any exception, including a CByte overflow, counts as a mismatch.
-                If e IsNot Nothing Then
-                    text = ValueConverter.ToText(e.Value, "")
+                If cell IsNot Nothing Then
+                    text = ValueConverter.ToText(cell.Value, "")
                     If text <> "" Then
-                        If e.Font IsNot Nothing Then
+                        If cell.Font IsNot Nothing Then
                             ' When the cell has a font, only the conversion chosen from the font
                             ' name is tried. Without a font, conversions 0 and 1 are both tried.
                             ' Comparison ignores case and surrounding spaces.
-                            kind = SheetHelpers.ClassifyFontName(e.Font.Name)
+                            kind = SheetHelpers.ClassifyFontName(cell.Font.Name)
                             text = ValueConverter.ConvertText(text, CByte(kind))
-                            Return Trim(text.ToLower()) = Trim(o.ToLower())
+                            Return Trim(text.ToLower()) = Trim(expected.ToLower())
                         Else
                             converted = ValueConverter.ConvertText(text, 0)
-                            If Trim(converted.ToLower()) = Trim(o.ToLower()) Then
+                            If Trim(converted.ToLower()) = Trim(expected.ToLower()) Then
                                 Return True
                             End If
                             converted = ValueConverter.ConvertText(text, 1)
-                            If Trim(converted.ToLower()) = Trim(o.ToLower()) Then
+                            If Trim(converted.ToLower()) = Trim(expected.ToLower()) Then
                                 Return True
                             End If
                         End If
                     Else
-                        If o = "" Then
+                        If expected = "" Then
                             Return True
                         End If
                     End If
@@ -699,46 +699,46 @@ Namespace SheetImport
         End Function
 
         ''' <summary>
-        ''' Tells whether e contains the cell's text, as opposed to CellMatches, which requires
+        ''' Tells whether searchText contains the cell's text, as opposed to CellMatches, which requires
         ''' equality.
         ''' </summary>
-        Private Function TextContainsCell(ByVal e As String, ByVal o As IRange, Optional ByVal ignoreCase As Boolean = True) As Boolean
+        Private Function TextContainsCell(ByVal searchText As String, ByVal cell As IRange, Optional ByVal ignoreCase As Boolean = True) As Boolean
             Dim cellText As String
             Dim converted As String
             Dim kind As Integer
             Try
                 ' An empty search text, a Nothing cell or an empty cell all give False before any
                 ' comparison is made.
-                If e = "" Then
+                If searchText = "" Then
                     Return False
                 End If
 
-                If o Is Nothing Then
+                If cell Is Nothing Then
                     Return False
                 End If
 
-                cellText = ValueConverter.ToText(o.Value, "")
+                cellText = ValueConverter.ToText(cell.Value, "")
                 If cellText = "" Then
                     Return False
                 End If
 
-                If o.Font IsNot Nothing Then
-                    kind = SheetHelpers.ClassifyFontName(o.Font.Name)
+                If cell.Font IsNot Nothing Then
+                    kind = SheetHelpers.ClassifyFontName(cell.Font.Name)
                     cellText = ValueConverter.ConvertText(cellText, CByte(kind))
                     ' ignoreCase is used only when the cell has a font. The no-font path always
                     ' compares in upper case.
                     If ignoreCase Then
-                        Return e.ToUpper().Contains(cellText.ToUpper())
+                        Return searchText.ToUpper().Contains(cellText.ToUpper())
                     End If
-                    Return e.Contains(cellText)
+                    Return searchText.Contains(cellText)
                 End If
 
                 converted = ValueConverter.ConvertText(cellText, 0)
-                If e.ToUpper().Contains(converted.ToUpper()) Then
+                If searchText.ToUpper().Contains(converted.ToUpper()) Then
                     Return True
                 End If
                 converted = ValueConverter.ConvertText(cellText, 1)
-                If e.ToUpper().Contains(converted.ToUpper()) Then
+                If searchText.ToUpper().Contains(converted.ToUpper()) Then
                     Return True
                 End If
                 Return False
@@ -804,7 +804,7 @@ Namespace SheetImport
         ''' This is the fallback used when no fixed layout matches. It builds a record by finding
         ''' header cells, and it always returns a record, with Title "" on failure.
         ''' </summary>
-        Private Function DetectColumns(ByVal e As IWorksheet) As SheetRecord
+        Private Function DetectColumns(ByVal sheet As IWorksheet) As SheetRecord
             Dim thirdColumn As Integer
             Dim fourthColumn As Integer
             Dim firstColumn As Integer
@@ -816,17 +816,17 @@ Namespace SheetImport
                 ' Each search starts to the right of the previous hit, which keeps the columns in
                 ' left-to-right order. The first search looks only at rows 0 to 9 and columns 0 to
                 ' 6, which is A1:G10.
-                firstColumn = FindCellPosition(e, StringTable.GetString(25372), rows(0), 0, 9, 0, 6)
+                firstColumn = FindCellPosition(sheet, StringTable.GetString(25372), rows(0), 0, 9, 0, 6)
                 If firstColumn >= 0 Then
-                    secondColumn = FindCellPosition(e, StringTable.GetString(25454), rows(1), 0, 10, firstColumn + 1, 12)
+                    secondColumn = FindCellPosition(sheet, StringTable.GetString(25454), rows(1), 0, 10, firstColumn + 1, 12)
                 End If
                 If secondColumn >= 0 Then
-                    thirdColumn = FindCellPosition(e, StringTable.GetString(25720), rows(2), 0, 9, secondColumn + 1, 15)
+                    thirdColumn = FindCellPosition(sheet, StringTable.GetString(25720), rows(2), 0, 9, secondColumn + 1, 15)
                 End If
                 If secondColumn >= 0 Then
                     ' This search uses the same window as the one above and writes to the same
                     ' rows(2) slot, so its row replaces the one found for the third column.
-                    fourthColumn = FindCellPosition(e, StringTable.GetString(25816), rows(2), 0, 9, secondColumn + 1, 15)
+                    fourthColumn = FindCellPosition(sheet, StringTable.GetString(25816), rows(2), 0, 9, secondColumn + 1, 15)
                 End If
 
                 ' Title is set only when these three searches succeed. Otherwise Title stays "",
@@ -854,23 +854,23 @@ Namespace SheetImport
 
 #Region "IMPORT DATA"
 
-        Friend Function GetRecordForSheet(ByVal e As IWorkbook, ByVal o As Integer) As SheetRecord
+        Friend Function GetRecordForSheet(ByVal book As IWorkbook, ByVal index As Integer) As SheetRecord
             Dim record As SheetRecord
             Dim sheet As IWorksheet
 
             record = New SheetRecord("", "", "", 0, StringTable.GetString(25968), StringTable.GetString(25974), StringTable.GetString(25980), StringTable.GetString(25986), StringTable.GetString(25992), StringTable.GetString(25998), StringTable.GetString(26004), StringTable.GetString(26010), StringTable.GetString(26016), StringTable.GetString(26022), StringTable.GetString(26028), StringTable.GetString(26034), StringTable.GetString(26040), "", "", "", "", "", CBool(StringTable.GetString(26046)), CInt(StringTable.GetString(26052)))
 
-            ' A workbook-level match is checked first and takes priority over the sheet index o.
-            ' When it matches, the record is returned whatever o holds.
-            If HasRelevantSheets(e) Then
+            ' A workbook-level match is checked first and takes priority over the sheet index.
+            ' When it matches, the record is returned whatever index holds.
+            If HasRelevantSheets(book) Then
                 record = New SheetRecord(StringTable.GetString(26058), StringTable.GetString(26078), "", 6, StringTable.GetString(26086), StringTable.GetString(26092), StringTable.GetString(26098), StringTable.GetString(26104), StringTable.GetString(26110), StringTable.GetString(26116), StringTable.GetString(26122), StringTable.GetString(26128), StringTable.GetString(26134), StringTable.GetString(26140), StringTable.GetString(26146), StringTable.GetString(26152), StringTable.GetString(26158), StringTable.GetString(26164), StringTable.GetString(26170), StringTable.GetString(26176), StringTable.GetString(26182), StringTable.GetString(26188), CBool(StringTable.GetString(26212)), CInt(StringTable.GetString(26220)))
                 Return record
             End If
 
-            ' When o is -1 and the workbook test above fails, the default record returned below
+            ' When index is -1 and the workbook test above fails, the default record returned below
             ' has Title "".
-            If o > -1 Then
-                sheet = e.Worksheets(o)
+            If index > -1 Then
+                sheet = book.Worksheets(index)
                 record = New SheetRecord("", "", "", 0, StringTable.GetString(26226), StringTable.GetString(26232), StringTable.GetString(26238), StringTable.GetString(26244), StringTable.GetString(26250), StringTable.GetString(26256), StringTable.GetString(26262), StringTable.GetString(26268), StringTable.GetString(26274), StringTable.GetString(26280), StringTable.GetString(26286), StringTable.GetString(26292), StringTable.GetString(26298), "", "", "", "", "", CBool(StringTable.GetString(26304)), CInt(StringTable.GetString(26310)))
                 Try
                     If sheet Is Nothing Then
@@ -928,28 +928,28 @@ Namespace SheetImport
             Return record
         End Function
 
-        Friend Function HasRelevantSheets(ByVal e As IWorkbook) As Boolean
+        Friend Function HasRelevantSheets(ByVal book As IWorkbook) As Boolean
             Dim matchCount As Integer
             Dim secondIndex As Integer
             Dim firstIndex As Integer
             Dim text As String
             Dim names As String
             Try
-                If e Is Nothing Then
+                If book Is Nothing Then
                     Return False
                 End If
 
-                If e.Worksheets.Count < 1 Then
+                If book.Worksheets.Count < 1 Then
                     Return False
                 End If
 
                 names = StringTable.GetString(28936)
                 firstIndex = -1
                 secondIndex = -1
-                For i As Integer = 0 To e.Worksheets.Count - 1
+                For i As Integer = 0 To book.Worksheets.Count - 1
                     ' Sheet names are lower-cased before comparison, so the string-table names
                     ' must match in lower case.
-                    text = e.Worksheets(i).Name.ToLower()
+                    text = book.Worksheets(i).Name.ToLower()
                     If text = StringTable.GetString(28942) Then
                         firstIndex = i
                     ElseIf text = StringTable.GetString(28966) Then
@@ -967,7 +967,7 @@ Namespace SheetImport
 
                 ' Both named sheets must exist before any content is inspected. A
                 ' Thirteenth-layout header on the first one is enough on its own.
-                If IsThirteenthLayout(e.Worksheets(firstIndex)) Then
+                If IsThirteenthLayout(book.Worksheets(firstIndex)) Then
                     Return True
                 End If
 
@@ -975,7 +975,7 @@ Namespace SheetImport
                 ' Scans A1:P1. ElseIf means each cell adds at most 1, so three different header
                 ' cells must hit before the workbook counts as relevant.
                 For column As Integer = 0 To 15
-                    text = ValueConverter.ToText(e.Worksheets(firstIndex).Cells(0, column).Value, "")
+                    text = ValueConverter.ToText(book.Worksheets(firstIndex).Cells(0, column).Value, "")
                     If text <> "" Then
                         text = text.ToLower()
                         If text.Contains(StringTable.GetString(28988)) Then
@@ -996,7 +996,7 @@ Namespace SheetImport
                 ' Falls back to A1:A16, where a single hit is enough. Unlike CellMatches, this
                 ' text is only lower-cased and is not converted by font.
                 For row As Integer = 0 To 15
-                    text = ValueConverter.ToText(e.Worksheets(firstIndex).Cells(row, 0).Value, "")
+                    text = ValueConverter.ToText(book.Worksheets(firstIndex).Cells(row, 0).Value, "")
                     If text <> "" Then
                         text = text.ToLower()
                         If text.Contains(StringTable.GetString(29116)) Then
