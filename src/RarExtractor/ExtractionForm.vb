@@ -33,9 +33,9 @@ Friend Class ExtractionForm
 
     End Sub
 
-    Private Sub DC_OnUnpack(ByVal RARFE As RARNET.Decompressor.RAREntry) Handles DC.OnUnpack
+    Private Sub DC_OnUnpack(ByVal entry As RARNET.Decompressor.RAREntry) Handles DC.OnUnpack
         FileNumber += 1
-        lb_Status.Text = "Đang giải nén (" & FileNumber & "/" & DC.RARTotalFiles & "): " & RARFE.FileName
+        lb_Status.Text = "Đang giải nén (" & FileNumber & "/" & DC.RARTotalFiles & "): " & entry.FileName
         If lb_Status.Text.Length > 60 Then
             lb_Status.Text = lb_Status.Text.Substring(0, 60) & "..."
         End If
@@ -45,7 +45,7 @@ Friend Class ExtractionForm
         End If
     End Sub
 
-    Private Sub UnPackage_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub ExtractionForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             If (Not System.IO.File.Exists(Me.ArchivePath)) Then
                 MsgBox("File upadte này bị lỗi: " & Me.ArchivePath, MsgBoxStyle.OkOnly)
