@@ -15,16 +15,11 @@ Namespace FileReaders
                     While Not parser.EndOfData
                         Dim fields As String() = parser.ReadFields()
                         If fields IsNot Nothing AndAlso String.Join("", fields).Trim() <> "" Then
-                            Dim row As String = ""
-                            For i As Integer = 0 To 15
-                                row = row & If(i < fields.Length, fields(i).Trim(), "") & Reporting.Separators.Separator
-                            Next
-                            rows.Add(row)
+                            rows.Add(ByteSource.FormatRow(fields))
                         End If
                     End While
                 End Using
-                If rows.Count = 0 Then Return Nothing
-                Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
+                Return ByteSource.EncodeRows(rows)
             Catch ex As Exception
                 Logging.ErrorLogger.LogError(ex, "FileReaders.ResourceLoader.ReadCsvFile", filePath)
                 Return Nothing

@@ -14,14 +14,9 @@ Namespace FileReaders
                 Dim table As DataTable = data.Tables(0)
                 Dim rows As New List(Of String)
                 For Each record As DataRow In table.Rows
-                    Dim row As String = ""
-                    For i As Integer = 0 To 15
-                        row = row & If(i < table.Columns.Count, Converters.ValueConverter.ToText(record(i), "").Trim(), "") & Reporting.Separators.Separator
-                    Next
-                    rows.Add(row)
+                    rows.Add(ByteSource.FormatRow(Array.ConvertAll(record.ItemArray, Function(value) Converters.ValueConverter.ToText(value, ""))))
                 Next
-                If rows.Count = 0 Then Return Nothing
-                Return Security.BlobCodec.Encode(System.Text.Encoding.UTF8.GetBytes(String.Join(Reporting.Separators.RecordSeparator, rows)), Resources2.StringTable.GetString(22120))
+                Return ByteSource.EncodeRows(rows)
             Catch ex As Exception
                 Logging.ErrorLogger.LogError(ex, "FileReaders.ResourceReader.ReadXmlFile", filePath)
                 Return Nothing
